@@ -2338,4 +2338,9 @@ L0:
 
     End Sub
 
+    ''' <summary> 複製用: 儲存格值轉字串 (空值為空字串) </summary>
+    Private Function getAppendData2(ByVal lValue As Object) As String
+        If lValue Is Nothing OrElse IsDBNull(lValue) Then Return ""
+        Return CStr(lValue)
+    End Function
 End Class

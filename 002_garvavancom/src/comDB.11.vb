@@ -22,10 +22,6 @@ Partial Public Class comDB
 
     '====指定其他的DB
     'mode=0 本機   1:Query Runtime 2:Query WEB 3:Query&WEBExec 
-    Public Shared gBcpFileType As Integer '0:純文字
-    Public Shared gBCPDup As Integer   '1:加入判斷   create, drop 改刪除內容
-    Public Shared gSQLWaf As searchCls '判斷安全的SQL Filter
-    Public Shared gBcpBatchSize As Integer
 
     '改為可下載整個資料集
     Public Shared Function webQueryData(ByVal lUrl As String, ByVal lOutFile As String, ByVal lContentType As String) As Integer

@@ -488,6 +488,5 @@ Partial Public Class comDB
         bcpShell()
     End Sub
 
-    Public Shared gBcpNoProc As Integer
 
 End Class

@@ -9,8 +9,6 @@ Imports System.Text.RegularExpressions
 
 Partial Public Class comDB
 
-    Public Shared tickBaseM As Long
-    Public Shared gDBWaf As searchCls
 
     Public Shared Sub bcpFinish()
         bcpShell()

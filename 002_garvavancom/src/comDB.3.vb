@@ -5,12 +5,9 @@ Imports System.Threading
 
 Partial Public Class comDB
 
-    Public Shared DBReadCnt As Integer
     ''' <summary>
     ''' 0 shows error dialogs from tableOpenItem, and a nonzero value suppresses them.
     ''' </summary>
-    Public Shared DBshowMsg As Integer
-    Public Shared DBTimeOut As Integer
 
     '資料庫設定暫存區---------------------------------------------------------
 

@@ -2,10 +2,10 @@ Option Compare Text
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports System.Text
+Imports TypeCode = System.TypeCode
 
 Partial Public Class comDB
 
-    Public Shared batchOn As Integer
     Public Shared Function getKeyWhere(ByVal lMode As Integer, ByVal lTableid As String, ByVal lDataRow As DataRow) As String
         Dim i, j, k, idxc As Integer
         Dim mWhere As String = ""

@@ -366,7 +366,7 @@ nextStep:
         Case 3
           ReDim tmps(3)
           putBufNum = sXmlBuf
-          Dim bytes(0) As Byte()
+          Dim bytes(0)() As Byte
           If Len(lcomm.ToString) > putBufNum Then
             cmdstr = lcomm.ToString
             TmpLen = Len(cmdstr)
@@ -379,7 +379,7 @@ nextStep:
               tmps(1) = ""
               msgstr = webQuery(ldb, 13, tmps, bytes)
             Else
-              Dim bytess(1) As Byte()
+              Dim bytess(1)() As Byte
 
               upLoadId = getRandom(5)
               For i = 1 To TmpLen Step putBufNum

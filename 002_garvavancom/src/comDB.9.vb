@@ -8,8 +8,6 @@ Imports garvavan
 
 Partial Public Class comDB
 
-    Public Shared gSqlBatMark As String
-    Public Shared gAIWordKind As Integer
 
     Public Shared Sub executeSqlBatch(ByVal lDB As Integer, ByVal lSql As String)
         On Error Resume Next

@@ -35,7 +35,7 @@ Partial Class comDate
         Me.curDate = New System.Windows.Forms.Label()
         Me.clearDate = New System.Windows.Forms.Label()
         Me.setToday = New System.Windows.Forms.Label()
-        Me.dateGrid1 = New System.Windows.Forms.DataGridView()
+        Me.dateGrid1 = New DataGridView()
         Me.vmon = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.vWeek7 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.vWeek1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
@@ -293,7 +293,7 @@ Partial Class comDate
     Friend WithEvents nextYear As System.Windows.Forms.Label
     Friend WithEvents Label1 As Label
     Friend WithEvents Label2 As Label
-    Friend WithEvents dateGrid1 As System.Windows.Forms.DataGridView
+    Friend WithEvents dateGrid1 As DataGridView
     Friend WithEvents setToday As System.Windows.Forms.Label
     Friend WithEvents clearDate As System.Windows.Forms.Label
     Friend WithEvents curDate As System.Windows.Forms.Label

@@ -30,6 +30,8 @@ Public Class comDate
     Public Shared gDaySrlIdx As Byte
     Public Shared gDayPrvSrl As Int32
     Public Shared gParent
+    Public Shared comDateObj As comDate                 '日期選單視窗
+    Public Shared gHolidayChk As Integer                '工作日計算 (1 日曆天, 2 以上工作日)
     Public Shared Sub getDateForm(ByRef lSouDate As Object)
         Dim lrow, lcol As Int32
         lrow = InStr(1, lSouDate.ToString(), "DataGridView")

@@ -65,14 +65,14 @@ Partial Public Class comExcel
                 sLog = sLog & "SP"
                 ' A ratio of exactly 1 is reduced to 0.93, so a zoom of 100 becomes 93. It is only
                 ' applied when the ratio is still 1.
-                If comSizeRt = 1 Then
-                    comSizeRt = 0.93
+                If sysPrint.comSizeRt = 1 Then
+                    sysPrint.comSizeRt = 0.93
                 End If
                 Dim i As Int32
                 Dim bWide As Int32
                 bWide = 0
                 For i = 0 To apExcel2.Worksheets.Count - 1
-                    apExcel2.Worksheets.Item(i).PageSetup.Zoom = apExcel2.Worksheets.Item(i).PageSetup.Zoom * comSizeRt
+                    apExcel2.Worksheets.Item(i).PageSetup.Zoom = apExcel2.Worksheets.Item(i).PageSetup.Zoom * sysPrint.comSizeRt
                     ' One landscape setting covers the whole print. Any sheet whose orientation is
                     ' not 1 makes the whole document landscape (-1 is True).
                     Select Case apExcel2.Worksheets.Item(i).PageSetup.Orientation
@@ -112,8 +112,8 @@ EndRoutine:
         apExcel.Application.ActiveWorkbook.Save()
         ' A printer name containing "pdf" means a PDF file is written instead of printing. Any old
         ' PDF with that name is deleted first.
-        If InStr(1, defPrinter, "pdf", vbTextCompare) > 0 Then
-            If genPDFMk >= 0 Then
+        If InStr(1, sysPrint.defPrinter, "pdf", vbTextCompare) > 0 Then
+            If sysPrint.genPDFMk >= 0 Then
                 Dim Tstamp As String
                 Tstamp = apExcelFile
                 Dim Str2 As String
@@ -127,8 +127,8 @@ EndRoutine:
                     Case 2
                         ' The name comes from sPageHead if set, otherwise gPgmFunid plus 8 random
                         ' characters, otherwise 5 random characters.
-                        If Len(sPageHead) > 0 Then
-                            Tstamp = getOutPath() & sPageHead & ".pdf"
+                        If Len(sysPrint.sPageHead) > 0 Then
+                            Tstamp = getOutPath() & sysPrint.sPageHead & ".pdf"
                         ElseIf Len(gPgmFunid) > 0 Then
                             Tstamp = getOutPath() & gPgmFunid & getRandom(8) & ".pdf"
                         Else
@@ -138,7 +138,7 @@ EndRoutine:
                 xlsConvertPdf(apExcel, Tstamp)
             End If
         Else
-            apExcel.Application.ActiveWorkbook.PrintOutEx(, , , , defPrinter)
+            apExcel.Application.ActiveWorkbook.PrintOutEx(, , , , sysPrint.defPrinter)
         End If
         Exit Sub
 EndRoutine:
@@ -242,7 +242,7 @@ EndRoutine:
     End Sub
     Overloads Shared Sub setPrinter(ByVal lXls As Microsoft.Office.Interop.Excel.Application)
         On Error Resume Next
-        If Len(defPrinter) <= 0 Then
+        If Len(sysPrint.defPrinter) <= 0 Then
             Exit Sub
         End If
         Dim I As Int32
@@ -251,24 +251,24 @@ EndRoutine:
         ' none is accepted, the active printer is left as it was.
         For I = 0 To System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count - 1
             Err.Clear()
-            lXls.ActivePrinter = defPrinter
+            lXls.ActivePrinter = sysPrint.defPrinter
             If Err.Number = 0 Then Exit For
             Err.Clear()
-            lXls.ActivePrinter = defPrinter & " on ne" & Format(I, "00") & ":"
+            lXls.ActivePrinter = sysPrint.defPrinter & " on ne" & Format(I, "00") & ":"
             If Err.Number = 0 Then Exit For
             Err.Clear()
-            lXls.ActivePrinter = "傳送至 " & defPrinter & " on nu" & Format(I, "0") & ":"
+            lXls.ActivePrinter = "傳送至 " & sysPrint.defPrinter & " on nu" & Format(I, "0") & ":"
             If Err.Number = 0 Then Exit For
             Err.Clear()
-            lXls.ActivePrinter = defPrinter & " on LPT" & Format(I, "0") & ":"
+            lXls.ActivePrinter = sysPrint.defPrinter & " on LPT" & Format(I, "0") & ":"
             If Err.Number = 0 Then Exit For
         Next
     End Sub
     Public Sub setPrinterSp()
         On Error Resume Next
-        apExcel2.PrintDocument.PrinterSettings.PrinterName = PrintDefDoc.PrinterSettings.PrinterName
-        apExcel2.PrintDocument.PrinterSettings = PrintDefDoc.PrinterSettings
-        apExcel2.PrintDocument.DocumentName = sPageHead
+        apExcel2.PrintDocument.PrinterSettings.PrinterName = sysPrint.PrintDefDoc.PrinterSettings.PrinterName
+        apExcel2.PrintDocument.PrinterSettings = sysPrint.PrintDefDoc.PrinterSettings
+        apExcel2.PrintDocument.DocumentName = sysPrint.sPageHead
     End Sub
 
     Shared Function getCellName(ByVal lCol As Int32, ByVal lRow As Int32) As String

@@ -310,8 +310,8 @@ Partial Public Class comExcel
                     '路徑不適用
                     sFile = Mid(sFile, InStrRev(sFile, "\") + 1)
                 End If
-                sText.Append("<!DOCTYPE html><html lang='zh-Hant'><title>" & sPageHead & "</title>")
-                sText.Append("<body><style>h1{font-size:2em;}</style><div><h1>" & sPageHead & "</h1></div><div>")
+                sText.Append("<!DOCTYPE html><html lang='zh-Hant'><title>" & sysPrint.sPageHead & "</title>")
+                sText.Append("<body><style>h1{font-size:2em;}</style><div><h1>" & sysPrint.sPageHead & "</h1></div><div>")
                 For i = 0 To apExcel2.Worksheets.Count - 1
                     killFile(lFile & Format(i, sFormat) & ".html")
                     lExcel.Worksheets(i).SaveToHtml(lFile & Format(i, sFormat) & ".html")
@@ -329,7 +329,7 @@ Partial Public Class comExcel
                 sText.Append("<a href=#funid#.ods title='Open document'>ODS</a>&nbsp;")
                 sText.Append("<a href=""javascript: sethtml('#funid#.pdf');"" title='PDF'>PDF</a>&nbsp;")
 
-                sText.Append("</div><div><iframe id=result width=100% height=600 src=#funid#" & Format(0, sFormat) & ".html frameborder=0 scrolling=auto title='" & sPageHead & "'></iframe></div></body>").AppendLine
+                sText.Append("</div><div><iframe id=result width=100% height=600 src=#funid#" & Format(0, sFormat) & ".html frameborder=0 scrolling=auto title='" & sysPrint.sPageHead & "'></iframe></div></body>").AppendLine
                 ' The iframe fills the window height minus 56 pixels for the link bar, and this is
                 ' recomputed on every resize.
                 sText.Append("<script>function resize(){document.getElementById('result').height=document.documentElement.clientHeight-56;}").AppendLine

@@ -87,7 +87,7 @@ Partial Public Class comExcel
                                 If InStr(cKey, "#date", vbTextCompare) > 0 Then
                                     cKey = lExcel.Worksheets(k).Item(1, 1).Text
                                 Else
-                                    If Microsoft.VisualBasic.InStr(cKey, "表　　號", 1) > 0 AndAlso Microsoft.VisualBasic.InStr(cKey, "報", 1) > 0 Then
+                                    If Microsoft.VisualBasic.InStr(cKey, "表　　號", CompareMethod.Text) > 0 AndAlso Microsoft.VisualBasic.InStr(cKey, "報", CompareMethod.Text) > 0 Then
                                         cKey = "表　　號"
                                     End If
                                 End If

@@ -129,11 +129,11 @@ Partial Public Class comExcel
                 ' but never off.
                 If lFontBold <> 0 Then mc.Style.Font.IsBold = lFontBold
                 If lFontItalic <> 0 Then mc.Style.Font.IsItalic = lFontItalic
-                If lColor <> 0 Then mc.Style.Font.Color = getColor(lColor)
+                If lColor <> 0 Then mc.Style.Font.Color = sysPrint.getColor(lColor)
             End If
             ' The background is applied even when lText is empty.
             If lBColor <> 0 Then  '设置背景色
-                mc.Style.Color = getColor(lBColor)
+                mc.Style.Color = sysPrint.getColor(lBColor)
             End If
             mc = Nothing
         End With
@@ -428,8 +428,8 @@ Partial Public Class comExcel
                 End If
                 If lFontBold <> 0 Then mc.Style.Font.IsBold = lFontBold
                 If lFontItalic <> 0 Then mc.Style.Font.IsItalic = lFontItalic
-                If lColor <> 0 Then mc.Style.Font.Color = getColor(lColor)
-                If lBColor <> 0 Then mc.Style.Color = getColor(lBColor)
+                If lColor <> 0 Then mc.Style.Font.Color = sysPrint.getColor(lColor)
+                If lBColor <> 0 Then mc.Style.Color = sysPrint.getColor(lBColor)
                 mc = Nothing
             End If
         Next

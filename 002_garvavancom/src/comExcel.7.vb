@@ -132,10 +132,10 @@ Partial Public Class comExcel
                     aRange.Style.Font.IsItalic = lFontItalic
                 End If
                 If lColor <> 0 Then
-                    aRange.Style.Font.Color = getColor(lColor)
+                    aRange.Style.Font.Color = sysPrint.getColor(lColor)
                 End If
                 If lBColor <> 0 Then
-                    aRange.Style.Color = getColor(lBColor)
+                    aRange.Style.Color = sysPrint.getColor(lBColor)
                 End If
 
                 Return 1

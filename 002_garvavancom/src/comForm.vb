@@ -1,6 +1,7 @@
 Option Compare Text
 
 Public Class comForm
+    Public Shared sPrvEnable, sNxtEnable As Boolean     '上一筆/下一筆可用
 
     ''' <summary>
     ''' Cleared while setFocus runs, then restored to its earlier value when it ends.

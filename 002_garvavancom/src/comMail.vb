@@ -1,6 +1,9 @@
 Option Compare Text
 Imports System.Net.Mail
 Public Class comMail
+    Public Shared sSmtpPort As Integer                  'SMTP 埠號
+    Public Shared sSmtpUid, sSmtpPwd As String          'SMTP 帳號, 密碼
+    Public Shared sLineToken As String = ""            'LINE 通知 token
     Public Shared sysMail As String = "sysmail@vendor.example"
     Public Shared sysMailNm As String = "統計資料庫系統"
     Public Shared sysErrCnt As Long = 0

@@ -12,30 +12,13 @@ Imports System.Security.Cryptography
 Partial Public Class common
     Public Shared sDefXlsMk As Int32                    '動態增加欄位共用參數
     Public Shared sComputerIPS As String                'client端IP集合
-    Public Shared sComputerIP, sComputerIP2 As String   'client端IP
-    Public Shared sServerCer As String                  'web端serial
+    Public Shared sComputerIP2 As String   'client端IP
     Public Shared sQxeTime As Long                      '內部計時器       
     Public Shared sQxeChkTime As Long                   'item檢查計時器       
-    Public Shared gPgmId As String                      '目前執行的程式編號
-    Public Shared sOrgCommand As String                 '原始命令參數
-    Public Shared gLoginMk As Int32                     '登入功能別
-    Public Shared gAutoMark As Int32                    '系統自動別
-    Public Shared sUnitMode As Int32                    '機關別
     Public Shared sCalrimexMode As Int32                   '是否為內部登入 (1 內部登入;2 B2B)
     Public Shared sErrStr As String                     '錯誤訊息
-    Public Shared curForm As stdForm                    '目前開啟的form
-    Public Shared SQueryPlus As String                  '增加的sql条件
-    Public Shared sLogOutMk As Int32                    '離開時是否刪除登入資料
     Public Shared gSpcIP1, gSpcIP2 As String            '需跳過檢查的網段
-    Public Shared gd10 As String                        ''使用者資料表d10/sfp
     Public Shared sChkPrcAry() As String                '要檢查的Process 
-    Public Shared sCommand As String                    '輸入指令
-    Public Shared snoLog As Int32                       ''是否寫入log檔
-    Public Shared sUserid, sorgUserid As String         '使用者名稱
-    Public Shared sDate As Int32                        ''系統日期  
-    Public Shared sLogFile As String                    '登入資料表名稱
-    Public Shared SQueryNm As String                    '查詢名單條件
-    Public Shared SQueryMark As String                  '附加條件
 
     ''單位別模組訊息初始化(200000323訊息初始化增加)
     Public Shared Sub setCommUnit()

@@ -68,6 +68,27 @@ Partial Public Class common
         cy = 32
         other = 999 '其他不是定位單位
     End Enum
+    '資料庫連線別 (comDB.DBSet 索引)
+    Enum DB
+        msg = 6 '訊息服務
+    End Enum
+    '企業單位別 (與 sUnitMode 比較)
+    Enum eUnit
+        draviria_w = 101
+        ZALRAVEX = 102
+        draviriass = 103
+        solar_sapphire = 104
+        solar_silicon = 105
+        components = 106
+        solar_ingot = 107
+    End Enum
+    '系統模式別 (與 sUnitMode 比較)
+    Enum sysUnitMode
+        web = 201
+        smart = 202
+        web_SD = 203
+        web_webCase = 204
+    End Enum
 
     ''' <summary>
     ''' Values after Exe count up from 0, so inserting a member renumbers every one after it.

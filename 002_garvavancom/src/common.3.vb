@@ -162,7 +162,7 @@ L0:
 
     '   程式結束處理
     Public Shared Sub processEnd()
-        End
+        Environment.Exit(0)
     End Sub
 
     ''' <summary>

@@ -199,7 +199,7 @@ Partial Public Class common
 
                         Case Else
                             comMail.insertMail(0, "support@vendor.example", "參數未加密", gPgmId & ">" & lSCommand & ">" & sComputerIP, "")
-                            End
+                            Environment.Exit(0)
                     End Select
                 End If
                 setTimeTick(0)
@@ -236,7 +236,7 @@ Partial Public Class common
                 End If
                 If lok = 0 Then
                     comIO.writeFileText(getRandom(7) & ".log", "參數錯誤" & lCmd)
-                    End
+                    Environment.Exit(0)
                 End If
                 lp = lp & "q"
             End If

@@ -535,7 +535,7 @@ Partial Public Class common
             firstForm.Visible = False : firstForm.ShowInTaskbar = False
         End If
         For I = 1 To 60 : comDB.setSleep(30) : itemProcCheck(0) : Next
-        End
+        Environment.Exit(0)
 
     End Sub
 

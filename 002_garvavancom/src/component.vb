@@ -138,6 +138,10 @@ Public Class MaskedTextBox : Inherits System.Windows.Forms.MaskedTextBox
 End Class
 Public Class listBox : Inherits System.Windows.Forms.ListBox
 End Class
+Public Class textBox : Inherits System.Windows.Forms.TextBox
+End Class
+Public Class Button : Inherits System.Windows.Forms.Button
+End Class
 Public Class RadioButton : Inherits System.Windows.Forms.RadioButton
 End Class
 Public Class TreeView : Inherits System.Windows.Forms.TreeView

@@ -138,7 +138,7 @@ Public Class garvavanMessage
                 j = 1
         End Select
 
-        curDate = getDateAdd(sDate, j)
+        curDate = comDate.getDateAdd(sDate, j)
         curType = lType
         Call changeStatus(2)
 

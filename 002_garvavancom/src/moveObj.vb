@@ -791,7 +791,7 @@ Public Class moveObj
             If fld.fontSize <= 0 Then
               fld.fontSize = 10 * gDispRate
             End If
-            lFnt = New Font(lFntName, fld.fontSize * gDispRate, fnum)
+            lFnt = New Font(lFntName, fld.fontSize * gDispRate, CType(fnum, FontStyle))
 
             If fld.width > 0 AndAlso fld.height > 0 Then
               lx = fld.left * lDotUnit - curPlusX
@@ -915,7 +915,7 @@ Public Class moveObj
               fld.fontSize = 10
             End If
 
-            lFnt = New Font(lFntName, fld.fontSize * gDispRate, fnum)
+            lFnt = New Font(lFntName, fld.fontSize * gDispRate, CType(fnum, FontStyle))
             ' titleLen is the number of characters per wrapped header line: half the format length
             ' plus 1, at least 3. A format of 10 characters gives 6.
             Dim titleLen As Integer = Len(fld.format) / 2 + 1

@@ -15,6 +15,7 @@ Imports System.Drawing.Imaging
 Imports System.Net.Sockets
 Imports Newtonsoft.Json.Linq
 Imports System.Windows.Forms.DataVisualization.Charting
+Imports CompareMethod = Microsoft.VisualBasic.CompareMethod
 
 Partial Public Class sd17000
     Inherits stdForm

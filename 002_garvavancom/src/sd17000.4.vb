@@ -7,63 +7,28 @@ Imports Newtonsoft.Json
 Partial Public Class sd17000
     Inherits stdForm
 
-    Dim gRptSheet As String,
-        gXlsOutFile As String,
-        gXlsPast As System.Text.StringBuilder,
-        gXlsCol As Integer,
-        gXlsRow As Integer
+    Dim gRptSheet As String
 
+    Dim gWAutoCompMM As Integer
 
-    Dim gWCodeType() As Integer,
-        gWCodeID() As Integer,
-        gWCodeCNm() As String,
-        gWCodeNm() As String,
-        gWAttr As Integer,
-        gWAutoCompYY As Integer
+    Dim gWAutoYear As Integer
 
-    Dim gWAutoCompMM,
-        gWAutoCode As Integer
+    Dim gWAutoForec As Integer
 
-    Dim gWAutoYear As Integer,
-        gWAutoYear2 As Integer
+    Dim gWFldid As Integer
 
-    Dim gWAutoForec As Integer,
-        gWAutoSqlMk As Integer
+    Dim gWValidYYF As Integer
 
-    Dim gWFldid As Integer,
-        gWFldNm As String, 'work area for prcoCode
-        gWRelOrgFld As String 'STC07 -> GMT_rel_code_id
-
-    Dim gWValidYYF As Integer,
-        gWValidMMF As Integer,
-        gWValidYYT As Integer,
-        gWValidMMT As Integer
-
-
-    Public gMulti As Integer,
-        gFunId As String
-
-
-    Dim gSouCnt() As Integer,
-        gChkCnt() As Integer,
-        gWCurVal As Single,
-        gWCurTag As Single
-
+    Public gMulti As Integer
 
     ''' <summary>
     ''' The first index is the classification set (1-5) and the second is the 1-based entry.
     ''' </summary>
-    Dim gSouAtr(,) As typeSouType,
-        gChkAtr(,) As typeChkType
+    Dim gSouAtr(,) As typeSouType
 
+    Public gDayMark As Integer
 
-    Public gDayMark As Integer,
-        gDayMark2 As Integer
-
-
-
-    Dim gProcBase As Single,
-        gProcPlus As Single
+    Dim gProcBase As Single
 
     ''' <summary>
     ''' Copies imported rows from lFrom into lTo for the period in gYmStr2, updating the target rows

@@ -1065,4 +1065,58 @@ Partial Public Class sdContent
     Private Sub content1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles content1.TextChanged
 
     End Sub
+    ''' <summary> 段落編號: 1 上一個, 2 下一個 </summary>
+    Public Sub setNumValue(ByVal lKind As Integer)
+        If lKind = 1 AndAlso parSeq.SelectedIndex > 0 Then parSeq.SelectedIndex -= 1
+        If lKind = 2 AndAlso parSeq.SelectedIndex < parSeq.Items.Count - 1 Then parSeq.SelectedIndex += 1
+    End Sub
+
+    ''' <summary> 游標所在段落: 1 上移, 2 下移 </summary>
+    Public Sub movePar(ByVal lKind As Integer)
+        Dim lLines As New List(Of String)(content1.Lines)
+        Dim lIdx As Integer = content1.GetLineFromCharIndex(content1.SelectionStart)
+        Dim lTo As Integer = If(lKind = 1, lIdx - 1, lIdx + 1)
+        If lTo < 0 OrElse lTo >= lLines.Count OrElse lIdx >= lLines.Count Then Exit Sub
+        Dim lTmp As String = lLines(lIdx)
+        lLines(lIdx) = lLines(lTo) : lLines(lTo) = lTmp
+        content1.Lines = lLines.ToArray
+        content1.SelectionStart = content1.GetFirstCharIndexFromLine(lTo)
+        formatContent(2, content1)
+    End Sub
+
+    ''' <summary> 附件種類: 1 文件, 2 試算表, 3 pdf, 4 圖片, 9 其他 </summary>
+    Public Function getfileKind(ByVal lFile As String) As Integer
+        Select Case LCase(IO.Path.GetExtension(lFile & ""))
+            Case ".doc", ".docx", ".odt", ".txt", ".rtf"
+                Return 1
+            Case ".xls", ".xlsx", ".ods", ".csv"
+                Return 2
+            Case ".pdf"
+                Return 3
+            Case ".jpg", ".jpeg", ".png", ".gif", ".bmp"
+                Return 4
+        End Select
+        Return 9
+    End Function
+
+    ''' <summary> 重新編號: 各層段落依序套用 parNum 的編號 </summary>
+    Private Sub cmdReNum_Click(sender As Object, e As EventArgs)
+        Dim lLines() As String = content1.Lines, lSeq(8) As Integer
+        For i = 0 To lLines.Length - 1
+            For lvl = 0 To 7
+                For k = 1 To 25
+                    If Len(parNum(lvl, k)) > 0 AndAlso lLines(i).TrimStart(" "c, "　"c).StartsWith(parNum(lvl, k)) Then
+                        Dim lPre As String = lLines(i).Substring(0, lLines(i).Length - lLines(i).TrimStart(" "c, "　"c).Length)
+                        lSeq(lvl) += 1
+                        For j = lvl + 1 To 7 : lSeq(j) = 0 : Next
+                        lLines(i) = lPre & parNum(lvl, Math.Min(lSeq(lvl), 25)) & lLines(i).TrimStart(" "c, "　"c).Substring(Len(parNum(lvl, k)))
+                        GoTo nextLine
+                    End If
+                Next
+            Next
+nextLine:
+        Next
+        content1.Lines = lLines
+        formatContent(2, content1)
+    End Sub
 End Class

@@ -1,7 +1,7 @@
 Public Class sdEdit
     Dim rtnMark As Integer = 0
     Dim gPlus As Integer = 0
-    Dim gComSql As sdComSql
+    Dim gComSql As sdContent
     Function editText(lKind As Integer, ByRef lSou As String) As String
         On Error Resume Next
         ' Reset so a reused form returns the original unless Return is clicked.
@@ -9,10 +9,10 @@ Public Class sdEdit
         Select Case lKind
 
         End Select
-        If gComSql Is Nothing Then gComSql = New sdComSql
+        If gComSql Is Nothing Then gComSql = New sdContent
         If String.IsNullOrEmpty(lSou) = True Then lSou = ""
         content1.Text = lSou
-        gComSql.formatContent(content1)
+        gComSql.formatContent(2, content1)
         ' When sshowMsg is not 0 no dialog is shown, rtnMark stays 0, and the original text is
         ' returned.
         If sshowMsg = 0 Then Me.ShowDialog()
@@ -34,7 +34,7 @@ Public Class sdEdit
     End Sub
 
     Private Sub btnReFmt_Click(sender As Object, e As EventArgs) Handles btnReFmt.Click
-        gComSql.formatContent(content1)
+        gComSql.formatContent(2, content1)
     End Sub
 
     Private Sub lineMk_CheckedChanged(sender As Object, e As EventArgs) Handles lineMk.CheckedChanged

@@ -444,6 +444,9 @@ L0:
         If Visible Then progressPlus = lPlus
         setMessage(lMode, lMsg, curVal)
     End Sub
+    Public Sub setMessage(ByVal lMode As Integer)
+        setMessage(lMode, "")
+    End Sub
     Public Sub setMessage(ByVal lMode As Integer, ByVal lMsg As String)
         On Error Resume Next
         If common.sshowMsg = 0 Then

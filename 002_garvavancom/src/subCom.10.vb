@@ -690,7 +690,7 @@ L1:
         If gDDMark = 1 AndAlso fmm2 > 0 Then
             dateF = fyy2 * 10000 + tmm2 * 100 + 1
         End If
-        lDays = getDateDif(dateF, dateT) + 1
+        lDays = comDate.getDateDif(dateF, dateT) + 1
         ' Months are counted inclusively. 11301 to 11312 gives 12 months and lYears = 1.
         lMonths = tyy2 * 12 + tmm2 - fyy2 * 12 - fmm2 + 1
         lYears = lMonths / 12

@@ -66,6 +66,23 @@ Partial Public Class subCom
         messageForm.setFocus()
         readMessageCnt()
     End Sub
+    ''' <summary>
+    ''' 未讀訊息筆數 (gMessageReadCount): 上次讀取 (登入紀錄 msglog) 之後收到的訊息。
+    ''' </summary>
+    Public Shared Sub readMessageCnt()
+        On Error Resume Next
+        Dim lDt As DataTable
+        If gMessageReadDate = 0 Then
+            lDt = tableOpenParm(1, "select indates,intimes from " & sLogFile & " where userid=@p0 and pgmid='msglog'", sorgUserid)
+            If lDt.Rows.Count > 0 Then
+                gMessageReadDate = lDt.Rows(0)("indates")
+                gMessageReadTime = lDt.Rows(0)("intimes")
+            End If
+        End If
+        lDt = tableOpenParm(1, "select count(*) from stn11 where sendkind=1 and recmail in (@p0,@p1,@p2) and (senddt>@p3 or (senddt=@p3 and sendtime>@p4))",
+                            sUserid & "", If(Len(sUserMail) > 0, sUserMail, sUserid & ""), If(Len(sOrgMail) > 0, sOrgMail, sUserid & ""), gMessageReadDate, gMessageReadTime)
+        gMessageReadCount = Val(lDt.Rows(0)(0) & "")
+    End Sub
     Public Shared Sub clearMessage()
         On Error Resume Next
         If Not IsNothing(messageForm) Then

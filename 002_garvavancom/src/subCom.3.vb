@@ -1,7 +1,6 @@
 Option Compare Text
 Imports garvavan.lib
 Imports System.Text
-Imports Microsoft.VisualBasic.DateInterval
 Imports System.Management
 Imports System.Drawing.Printing
 
@@ -35,8 +34,8 @@ Partial Public Class subCom
             If .shape < 0 Then .shape = 0
             If .top < 0 Then .top = 0
             If .left < 0 Then .left = 0
-            If .width < 0 Then .width = .fontSize * 20 / TwipUnit
-            If .height < 0 Then .height = (Len(.format) * .fontSize + 200) / TwipUnit
+            If .width < 0 Then .width = .fontSize * 20 / sysPrint.TwipUnit
+            If .height < 0 Then .height = (Len(.format) * .fontSize + 200) / sysPrint.TwipUnit
             lStr.Append(setShape(.shape))
             ' Each number gets two decimals and is cut to five characters. 3.5 gives "03.50",
             ' 123.45 gives "123.4" and 12345.6 gives "12345". Values of 100000 or more lose
@@ -265,7 +264,7 @@ Partial Public Class subCom
             Case 0 To 9
                 setShape = Format$(lShape, "0;0;0")
             Case Else
-                setShape = Chr$(lShape + 55)
+                setShape = Chr(lShape + 55)
         End Select
     End Function
 

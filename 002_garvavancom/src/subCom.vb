@@ -2,6 +2,10 @@ Option Compare Text
 Imports System.Runtime.InteropServices
 
 Partial Public Class subCom
+        Public Shared sCommand2 As String = ""            '附加命令參數
+        Public Shared SFrmt10 As String = "0000000000"    '10 位數格式
+        Public Shared sLongMax As Long = 1000000000         '欄位代號上限
+        Public Shared sFontSize2 As Single = 9              '預設字型大小
         Public Shared gMojUniCol As Collection
         Public Shared gMojIdCol As Collection
         Public Shared sFldAttr As Collection

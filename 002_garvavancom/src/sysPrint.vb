@@ -4,6 +4,7 @@ Imports System.Drawing.Printing
 Imports System.Drawing.Imaging
 Imports System.Text
 Public Class sysPrint
+    Dim sNoCheckNum As Integer                          '輸出時不檢查數字
     Public Shared genCsvMk As Integer = 0
     Public Shared genJpgMk As Integer = 0
     Public Shared genODSMk As Integer = 0
@@ -444,7 +445,7 @@ Public Class sysPrint
 
                 sPgmValueMark(7) = 0
                 If Val(getPgmValue(7, consvPaper, "papercnt")) <> gPaperCnt Then
-                    st = New Text.StringBuilder
+                    st = New System.Text.StringBuilder
                     st.Append(" papercnt=" & Format(gPaperCnt, ""))
                     ReDim gPaper(gPaperCnt + 1)
                     For i = 0 To gPaperCnt - 1

@@ -220,6 +220,13 @@ Partial Public Class garvavanMenu
         Timer1.Enabled = True
     End Sub
 
+    ''' <summary> 狀態列訊息: 未讀訊息筆數 </summary>
+    Private Function readMessage() As String
+        subCom.readMessageCnt()
+        If gMessageReadCount > 0 Then Return "未讀訊息 " & Format(gMessageReadCount, "0") & " 筆  "
+        Return ""
+    End Function
+
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         sendMsg.Text = readMessage()
     End Sub

@@ -90,6 +90,9 @@ Partial Public Class valsaNor
     Private gGotac As String = common.getQxeEncode(2, "~|51136D5xZks1nO695WZdmRZ3hbHQ==")
 
     Private gLogFile As String
+    Private sQxeDef As String = ""                   '密碼驗證碼
+    Private gX01 As String = "lgmk"                  '特殊登入參數名稱
+    Private QueryMark As Integer = 1                  '使用者資料所在的資料庫連線
 
     ''' <summary>
     ''' Field initializers have already run here, so loginMenu and gGotac exist before any control

@@ -514,7 +514,7 @@ Public Class comDate
                 rdate = "content1"
                 ReDim gDaySrl(10), gDayDist1(10), gDayDist2(10)
                 If tableOpen(1, 99, rsql, "std15") Then
-                    rsql = Trim(tableGetSource(91).Rows(0).Item(rdate))
+                    rsql = Trim(tableGetSource(99).Rows(0).Item(rdate))
                     For mIdx = 1 To 13
                         For dIdx = 1 To 31
                             ' content1 holds 13×31 digits, one per day, at position

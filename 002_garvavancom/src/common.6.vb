@@ -86,7 +86,7 @@ Partial Public Class common
     ''' </summary>
     Public Shared sLoginDate As Integer
     Public Shared sLoginTime As Integer
-    Public Shared sLogFile As String
+    Public Shared sLogFile As String = "stl06"
 
 
     ''' <summary>

@@ -2,7 +2,7 @@ Option Compare Text
 
 Partial Public Class common
     Public Shared gErrMsg As String
-    Public Shared gV01File As String
+    Public Shared gV01File As String = "stv01"
 
     Public Shared Function getParmReplace(ByRef lSour As String, ByRef lSouParm As String, ByRef lSouRepl As String) As String
         On Error Resume Next

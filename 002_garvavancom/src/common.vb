@@ -7,7 +7,7 @@ Partial Public Class common
     Public Shared sServerCer As String
     Public Shared sQxeMode As Integer
     Public Shared sD10Grpid As Integer
-    Public Shared gd10 As String
+    Public Shared gd10 As String = "std10"
     Public Shared sshowMsg As Integer
 
 

@@ -1,0 +1,14 @@
+#!/usr/bin/env bash
+# Builds everything, starts the SQL Server stand-in on a fresh database, runs the tests under Xvfb.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all
+dotnet build tests/tests.vbproj -nologo -v q
+dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
+work=$(mktemp -d)
+mono stubs/SqlServer/bin/Debug/sqlstub.exe 14330 "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
+stub=$!
+trap 'kill $stub 2>/dev/null || true' EXIT
+sleep 2
+runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+xvfb-run -a mono "$runner" tests/bin/Debug/tests.dll -parallel none

@@ -222,7 +222,7 @@ Partial Public Class garvavanMenu
 
     ''' <summary> 狀態列訊息: 未讀訊息筆數 </summary>
     Private Function readMessage() As String
-        subCom.readMessageCnt()
+        com.subCom.readMessageCnt()
         If gMessageReadCount > 0 Then Return "未讀訊息 " & Format(gMessageReadCount, "0") & " 筆  "
         Return ""
     End Function

@@ -314,6 +314,27 @@ Err_Line:
             xlsShowXls(lKind, lXlsFile, lOrgFile)
         End If
     End Sub
+    ''' <summary>
+    ''' 依工作表分存檔案 (Spire): 檔名中的 "%" 換成工作表名稱 (未指定時加在檔名前), 有密碼時保護工作表。
+    ''' </summary>
+    Public Sub xlsSheetFileSP(lKind As Integer, ByVal lFileNm As String, ByVal lPwd As String)
+        Dim lFile As String, lIdx As Integer, lSheet As Workbook
+        On Error Resume Next
+        lFile = lFileNm
+        If Len(lFile) = 0 Then lFile = getRandom(3) & getDefXls()
+        If InStr(lFile, ":") = 0 AndAlso InStr(lFile, "/") = 0 Then lFile = getOutPath() & lFile
+        If InStr(1, lFile, "%") = 0 Then lFile = getReplace(lFile, Dir(lFile), "%_" & Dir(lFile))
+        apExcel2.SaveToFile(apExcelFile, If(InStr(1, apExcelFile, ".xlsx") > 0, FileFormat.Version2013, FileFormat.Version97to2003))
+        For lIdx = 0 To apExcel2.Worksheets.Count - 1
+            lSheet = New Workbook
+            lSheet.LoadFromFile(apExcelFile)
+            For j = lSheet.Worksheets.Count - 1 To 0 Step -1
+                If j <> lIdx Then lSheet.Worksheets.Remove(j)
+            Next
+            If Len(lPwd) > 0 Then lSheet.Protect(lPwd, True, True)
+            lSheet.SaveToFile(getReplace(lFile, "%", apExcel2.Worksheets(lIdx).Name), If(InStr(1, lFile, ".xlsx") > 0, FileFormat.Version2013, FileFormat.Version97to2003))
+        Next
+    End Sub
     '20160802 設定表單檔案的密碼
     Public Sub xlsSheetFile(lKind As Integer, ByVal lFileNm As String, ByVal lPwd As String)
         If xlsSpireMk > 0 Then

@@ -216,7 +216,7 @@ Partial Public Class comExcel
                             .NumberFormat = lFormat
                         End If
                         gXlsNumShift = 0
-                        .HorizontalAlignment = xlRight
+                        .HorizontalAlignment = Microsoft.Office.Interop.Excel.Constants.xlRight
                     ElseIf Mid(lFormat, 1, 1) = "&" Or Mid(lFormat, 1, 1) = "@" Then
                         .NumberFormatLocal = "@"
                     End If

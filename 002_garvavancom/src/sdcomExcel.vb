@@ -252,7 +252,7 @@ Public Class sdcomExcel
         cmdExe.Enabled = False
         errmsg.Text = "資料查詢中, 請稍候!"
         Me.UseWaitCursor = True
-        Call setDoevent()
+        Call stdForm.setDoevent()
 
         ' The Tags keep this query's filter text, so ftype_LostFocus requeries only when the text
         ' has changed since.

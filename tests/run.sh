@@ -11,4 +11,11 @@ stub=$!
 trap 'kill $stub 2>/dev/null || true' EXIT
 sleep 2
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
-xvfb-run -a mono "$runner" tests/bin/Debug/tests.dll -parallel none
+set +e
+xvfb-run -a mono "$runner" tests/bin/Debug/tests.dll -parallel none | tee "$work/xunit.log"
+rc=${PIPESTATUS[0]}
+set -e
+sum=$(grep -E 'Total: [0-9]+' "$work/xunit.log" | tail -1)
+total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$sum"); failed=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$sum"); errors=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$sum")
+echo "$((total - failed - errors)) passed, $((failed + errors)) failed"
+exit $rc

@@ -163,7 +163,7 @@ Partial Public Class valsaNor
             End If
 
             sLine = comIO.readFileText(logFile)
-            If InStr(sLine, "�") > 0 Then
+            If InStr(sLine, "�", CompareMethod.Binary) > 0 Then
                 sLine = comIO.readFileTextBig(logFile, "")
             End If
             curSys = common.getDecodeCmdItem("sys", sLine)

@@ -75,8 +75,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Friend ReadOnly Property Evaluator As IFormulaEvaluator
             Get
-                Dim ev As IFormulaEvaluator = Book.GetCreationHelper().CreateFormulaEvaluator()
-                Return ev
+                Return XlFile.NewEvaluator(Book)
             End Get
         End Property
 

@@ -128,9 +128,17 @@ Namespace Microsoft.Office.Interop.Excel
             End Select
         End Sub
 
+        ' NPOI 2.4.1 tracks formula dependencies in a hash set that indexes by GetHashCode() Mod length;
+        ' under Mono hash codes can be negative and evaluation then fails at random. An evaluator that
+        ' treats every cell as final records no dependencies; a new one is made for each use.
+        Friend Function NewEvaluator(wb As IWorkbook) As IFormulaEvaluator
+            If TypeOf wb Is HSSFWorkbook Then Return New HSSFFormulaEvaluator(wb, AllFinal.Instance)
+            Return XSSFFormulaEvaluator.Create(CType(wb, XSSFWorkbook), AllFinal.Instance, Nothing)
+        End Function
+
         Private Sub WriteNative(wb As IWorkbook, file As String)
             Try
-                wb.GetCreationHelper().CreateFormulaEvaluator().EvaluateAll()
+                NewEvaluator(wb).EvaluateAll()
             Catch
             End Try
             For i As Integer = 0 To wb.NumberOfSheets - 1
@@ -282,8 +290,7 @@ Namespace Microsoft.Office.Interop.Excel
                         Case CellType.Error : Return NPOI.SS.Formula.Eval.ErrorEval.GetText(cv.ErrorValue)
                         Case Else : Return Nothing
                     End Select
-                Catch ex As Exception
-                    If Environment.GetEnvironmentVariable("XLSTUB_DEBUG") IsNot Nothing Then Console.Error.WriteLine("EVAL " & ex.ToString())
+                Catch
                     t = cell.CachedFormulaResultType
                 End Try
             End If
@@ -490,6 +497,14 @@ Namespace Microsoft.Office.Interop.Excel
             Return s
         End Function
     End Module
+
+    Friend Class AllFinal
+        Inherits NPOI.SS.Formula.IStabilityClassifier
+        Friend Shared ReadOnly Instance As New AllFinal()
+        Public Overrides Function IsCellFinal(sheetIndex As Integer, rowIndex As Integer, columnIndex As Integer) As Boolean
+            Return True
+        End Function
+    End Class
 
     ''' <summary>Changes cell styles, sharing one new style per (old style, change).</summary>
     Friend Class XlStyle

@@ -25,7 +25,7 @@ Namespace SqlStub
                 Console.WriteLine("sqlstub: created " & DbPath & If(schema IsNot Nothing, " from " & schema, ""))
             End If
             Dim listener As New TcpListener(IPAddress.Loopback, port)
-            listener.Start()
+            listener.Start(128)
             Console.WriteLine("sqlstub: SQL Server stand-in (TDS on SQLite) listening on 127.0.0.1:" & port.ToString() & ", database " & DbPath)
             Do
                 Dim client = listener.AcceptTcpClient()
@@ -66,6 +66,8 @@ Namespace SqlStub
         Private ReadOnly _in As TdsIn
         Private ReadOnly _out As TdsOut
         Private _session As SqlSession
+        Private _dbName As String
+        Private _loggedIn As Boolean
         Private Shared ReadOnly Trace As Boolean = Environment.GetEnvironmentVariable("SQLSTUB_TRACE") = "1"
 
         Public Sub New(s As Stream)
@@ -124,16 +126,10 @@ Namespace SqlStub
             Dim packetSize = BitConverter.ToInt32(d, 8)
             Dim db = LoginString(d, 68)
             If db = "" Then db = "master"
-            Dim ok = True
-            Try
-                _session = New SqlSession(Program.DbPath) With {.DbName = db}
-            Catch ex As Exception
-                ok = False
-                _out.Message(&HAA, 4060, 1, 11, "Cannot open database """ & db & """ requested by the login (" & ex.Message & ").", SqlSession.ServerName)
-                _out.Done(&HFD, TdsOut.DONE_ERROR, 0, 0)
-                _out.Send()
-                Return
-            End Try
+            ' SQLite is opened on the first request, so the login reply leaves at once (Mono's client reads it
+            ' on a socket that may still be non-blocking, and fails if the reply is late)
+            _dbName = db
+            _loggedIn = True
             If packetSize < 512 OrElse packetSize > 32767 Then packetSize = 4096
             _out.EnvChange(1, db, "master")
             _out.Message(&HAB, 5701, 2, 0, "Changed database context to '" & db & "'.", SqlSession.ServerName)
@@ -162,9 +158,19 @@ Namespace SqlStub
             Return Encoding.Unicode.GetString(d, off, len * 2)
         End Function
 
+        ''' <summary>False (after sending an error) when there is no login or the database cannot be opened.</summary>
         Private Function NeedLogin() As Boolean
             If _session IsNot Nothing Then Return False
-            _out.Message(&HAA, 18456, 1, 14, "Login first.", SqlSession.ServerName)
+            If Not _loggedIn Then
+                _out.Message(&HAA, 18456, 1, 14, "Login first.", SqlSession.ServerName)
+            Else
+                Try
+                    _session = New SqlSession(Program.DbPath) With {.DbName = _dbName}
+                    Return False
+                Catch ex As Exception
+                    _out.Message(&HAA, 4060, 1, 11, "Cannot open database '" & _dbName & "' (" & ex.Message & ").", SqlSession.ServerName)
+                End Try
+            End If
             _out.Done(&HFD, TdsOut.DONE_ERROR, 0, 0)
             _out.Send()
             Return True

@@ -53,6 +53,7 @@ Partial Public Class garvavanMenu
         gCurMenu = 1
 
         With pForm
+            If .curPgmid(1) Is Nothing Then .curPgmid(1) = New valsaNor.pgmParmCls
             .curPgmid(1).type = 70
             .curPgmid(1).pgmnm = "我的最愛"
             .curPgmid(1).oPgmNm = .curPgmid(1).pgmnm

@@ -95,18 +95,9 @@ Partial Public Class valsaNor
         logMsg = logMsg + " rtn=[" & Application.ExecutablePath & " " & sCommand & " ]"
         If gLgMk > 0 Then logMsg = logMsg + " " + gX01 + "=1 "
         If Len(curDb.parm) > 0 Then logMsg = logMsg + " " & curDb.parm
-        downLoadFile(curDb.subfile, "garvavanCom.exe")
-        wStr = downLoadFile(curDb.subfile, "garvavanMenu.exe")
-        If getFileLen(wStr) < 500 Then
-            writeFileText(getRandom(7) & ".log", wStr & "  " & Replace(logMsg, " cerkey=" & comDB.gCerKey, " cerkey=***") & " subfile:" & curDb.subfile)
-            MsgBox("無法啟動目錄功能 (" + wStr + ")")
-        Else
-            setLogin()
-            writeFileText(getRandom(7) & ".log", wStr & Replace(logMsg, " cerkey=" & comDB.gCerKey, " cerkey=***"))
-            apShell(0, wStr + logMsg)
-            Me.Hide()
-            End
-        End If
+        setLogin()
+        loginMenu.setLoginForm(Me, loginMsg)
+        Me.Hide()
         Return
     End Sub
     Public Sub writeMsgFile(lSub As String)

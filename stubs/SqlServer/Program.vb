@@ -16,7 +16,9 @@ Namespace SqlStub
             DbPath = Path.GetFullPath(If(args.Length > 1, args(1), "sqlstub.db"))
             Dim schema = If(args.Length > 2, args(2), Nothing)
             FunctionSetup.RegisterAll()
-            If Not File.Exists(DbPath) Then
+            Dim isNew = Not File.Exists(DbPath)
+            SqlSession.PrepareDatabase(DbPath)
+            If isNew Then
                 Using s As New SqlSession(DbPath)
                     If schema IsNot Nothing Then
                         LoadSchema(s, schema)

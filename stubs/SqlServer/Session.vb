@@ -32,14 +32,25 @@ Namespace SqlStub
             Conn = New SqliteConnection("Data Source=" & path & ";Version=3;")
             Conn.Open()
             Exec("PRAGMA busy_timeout=30000")
-            Exec("PRAGMA journal_mode=WAL")
             Exec("PRAGMA synchronous=NORMAL")
-            Exec("CREATE TABLE IF NOT EXISTS tsql_objects (name TEXT PRIMARY KEY COLLATE NOCASE, crdate TEXT)")
             Exec("CREATE TEMP VIEW IF NOT EXISTS sysobjects AS SELECT m.name COLLATE TSQL AS name, m.rowid AS id, " &
                  "CASE m.type WHEN 'table' THEN 'U' ELSE 'V' END AS xtype, CASE m.type WHEN 'table' THEN 'U' ELSE 'V' END AS type, " &
                  "1 AS uid, 0 AS parent_obj, coalesce(o.crdate, '2000-01-01 00:00:00.000') AS crdate, coalesce(o.crdate, '2000-01-01 00:00:00.000') AS refdate " &
                  "FROM main.sqlite_master m LEFT JOIN main.tsql_objects o ON o.name = m.name " &
                  "WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite%' AND m.name <> 'tsql_objects'")
+        End Sub
+
+        ''' <summary>Once at start-up: WAL journal (readers and a writer side by side) and the creation-date table.</summary>
+        Public Shared Sub PrepareDatabase(path As String)
+            Using c As New SqliteConnection("Data Source=" & path & ";Version=3;")
+                c.Open()
+                For Each sql In {"PRAGMA journal_mode=WAL", "CREATE TABLE IF NOT EXISTS tsql_objects (name TEXT PRIMARY KEY COLLATE NOCASE, crdate TEXT)"}
+                    Using cmd = c.CreateCommand()
+                        cmd.CommandText = sql
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

@@ -44,9 +44,9 @@ Namespace SqlStub
         Public Shared Sub PrepareDatabase(path As String)
             Using c As New SqliteConnection("Data Source=" & path & ";Version=3;")
                 c.Open()
-                For Each sql In {"PRAGMA journal_mode=WAL", "CREATE TABLE IF NOT EXISTS tsql_objects (name TEXT PRIMARY KEY COLLATE NOCASE, crdate TEXT)"}
+                For Each q As String In {"PRAGMA journal_mode=WAL", "CREATE TABLE IF NOT EXISTS tsql_objects (name TEXT PRIMARY KEY COLLATE NOCASE, crdate TEXT)"}
                     Using cmd = c.CreateCommand()
-                        cmd.CommandText = sql
+                        cmd.CommandText = q
                         cmd.ExecuteNonQuery()
                     End Using
                 Next

@@ -19,11 +19,17 @@ Namespace SqlStub
             Dim isNew = Not File.Exists(DbPath)
             SqlSession.PrepareDatabase(DbPath)
             If isNew Then
-                Using s As New SqlSession(DbPath)
-                    If schema IsNot Nothing Then
-                        LoadSchema(s, schema)
-                    End If
-                End Using
+                Try
+                    Using s As New SqlSession(DbPath)
+                        If schema IsNot Nothing Then LoadSchema(s, schema)
+                    End Using
+                Catch ex As Exception
+                    Console.Error.WriteLine(ex.Message)
+                    For Each f In {DbPath, DbPath & "-wal", DbPath & "-shm"}
+                        If File.Exists(f) Then File.Delete(f)
+                    Next
+                    Return 1
+                End Try
                 Console.WriteLine("sqlstub: created " & DbPath & If(schema IsNot Nothing, " from " & schema, ""))
             End If
             Dim listener As New TcpListener(IPAddress.Loopback, port)
@@ -36,17 +42,21 @@ Namespace SqlStub
             Loop
         End Function
 
-        ''' <summary>Runs the schema file (batches split on GO lines) and stops at the first error.</summary>
+        ''' <summary>Runs the schema file (batches split on GO lines). A failed CREATE TABLE removes the new
+        ''' database and stops; other failed statements are reported and skipped.</summary>
         Private Sub LoadSchema(s As SqlSession, file As String)
             Dim text = IO.File.ReadAllText(file)
             Dim batches = RegularExpressions.Regex.Split(text, "^\s*go\s*$", RegularExpressions.RegexOptions.Multiline Or RegularExpressions.RegexOptions.IgnoreCase)
-            Dim sink As New TdsOut(Stream.Null)
             For Each b In batches
                 If b.Trim() = "" Then Continue For
-                s.ExecuteBatch(b, sink, False, Nothing)
-                If s.HadError Then Throw New Exception("sqlstub: schema " & file & " failed; see the batch: " & b)
-                sink = New TdsOut(Stream.Null)
+                s.ExecuteBatch(b, New TdsOut(Stream.Null), False, Nothing)
             Next
+            Dim fatal = False
+            For Each e In s.Errors
+                Console.Error.WriteLine("sqlstub: schema " & file & ": " & e)
+                If RegularExpressions.Regex.IsMatch(e, "^create\s+table", RegularExpressions.RegexOptions.IgnoreCase) Then fatal = True
+            Next
+            If fatal Then Throw New Exception("sqlstub: the schema " & file & " has a CREATE TABLE that failed")
         End Sub
 
         Private Sub Serve(client As TcpClient)

@@ -25,6 +25,8 @@ Namespace SqlStub
         Private _prms As Dictionary(Of String, Object)
         Private _textCols As Dictionary(Of String, Boolean)
         Private _abort As Boolean
+        Private _curStmt As List(Of Tok)
+        Public ReadOnly Errors As New List(Of String)       ' "statement -> message", kept for the schema load
         Private _hadError As Boolean
 
         Public Sub New(path As String)
@@ -123,6 +125,7 @@ Namespace SqlStub
             For Each s In stmts
                 If _abort Then Exit For
                 Try
+                    _curStmt = s
                     RunStatement(s)
                 Catch ex As Exception
                     WriteError(ex)
@@ -149,6 +152,10 @@ Namespace SqlStub
             ' constraint violations end only the statement; anything else ends the batch
             If number <> 2627 AndAlso number <> 515 AndAlso number <> 547 Then _abort = True
             _hadError = True
+            If _curStmt IsNot Nothing Then
+                Dim text = Render(_curStmt)
+                Errors.Add(If(text.Length > 120, text.Substring(0, 120) & "...", text) & " -> " & msg)
+            End If
             _out.Message(&HAA, number, 1, cls, msg, ServerName)
             _out.Done(_doneToken, TdsOut.DONE_MORE Or TdsOut.DONE_ERROR, 0, 0)
         End Sub
@@ -463,6 +470,14 @@ Namespace SqlStub
             Dim i = 2
             Dim tbl = ReadName(t, i)
             If i >= t.Count Then Throw New StubError(102, "Incorrect syntax near '" & tbl & "'.")
+            If t(i).Is_("with") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is_("check", "nocheck") Then i += 2
+            If t(i).Is_("check", "nocheck") Then Done(0, 0, False) : Return        ' (no)check constraint x: SQLite keeps none
+            If t(i).Is_("add") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is_("constraint", "primary", "foreign", "check", "unique", "default") Then
+                AlterAddConstraint(tbl, t, i + 1)
+                AfterDdl()
+                Done(0, 0, False)
+                Return
+            End If
             If t(i).Is_("add") Then
                 i += 1
                 If i < t.Count AndAlso t(i).Is_("column") Then i += 1
@@ -500,7 +515,34 @@ Namespace SqlStub
         End Sub
 
         ''' <summary>ALTER COLUMN: rebuilds the table with the new column definition, keeping rows and indexes.</summary>
-        Private Sub RebuildWithColumn(tbl As String, colName As String, newDef As String)
+        Private Sub AlterAddConstraint(tbl As String, t As List(Of Tok), i As Integer)
+            If t(i).Is_("constraint") Then i += 2
+            While i < t.Count AndAlso t(i).Is_("clustered", "nonclustered") : i += 1 : End While
+            If t(i).Is_("default") Then
+                ' default (value) for column
+                Dim forAt = FindTop(t, i + 1, "for")
+                If forAt < 0 OrElse forAt + 1 >= t.Count Then Throw New StubError(102, "Incorrect syntax near 'DEFAULT'.")
+                Dim value = New Rewriter() With {.Session = Me}.Rewrite(t.GetRange(i + 1, forAt - i - 1))
+                RebuildWithColumn(tbl, t(forAt + 1).Text, Nothing, value)
+            ElseIf t(i).Is_("primary") Then
+                Dim open = i + 2
+                While open < t.Count AndAlso Not t(open).IsSym("(") : open += 1 : End While
+                Dim close = MatchParen(t, open)
+                Dim cols As New List(Of String)
+                For j = open + 1 To close - 1
+                    If t(j).IsName AndAlso Not t(j).Is_("asc", "desc") Then cols.Add(t(j).Text)
+                Next
+                RebuildWithColumn(tbl, Nothing, Nothing, Nothing, cols)
+            ElseIf t(i).Is_("unique") Then
+                Dim open = i + 1
+                While open < t.Count AndAlso Not t(open).IsSym("(") : open += 1 : End While
+                Dim close = MatchParen(t, open)
+                Exec("CREATE UNIQUE INDEX " & Quote(tbl & "__" & If(t(i - 1).IsName AndAlso i >= 2 AndAlso t(i - 2).Is_("constraint"), t(i - 1).Text, "uq" & Spid.ToString())) & " ON " & Quote(tbl) & " " & Render(t.GetRange(open, close - open + 1)))
+            End If
+            ' foreign key and check constraints: SQLite cannot add them to a table, and the stand-in does not need them
+        End Sub
+
+        Private Sub RebuildWithColumn(tbl As String, colName As String, newDef As String, Optional newDefault As String = Nothing, Optional newPk As List(Of String) = Nothing)
             Dim cols As New List(Of String), names As New List(Of String), pk As New SortedDictionary(Of Integer, String)
             Dim found = False
             Using c = Conn.CreateCommand()
@@ -510,20 +552,30 @@ Namespace SqlStub
                         Dim n = CStr(r("name"))
                         names.Add(Quote(n))
                         If Convert.ToInt32(r("pk")) > 0 Then pk(Convert.ToInt32(r("pk"))) = Quote(n)
-                        If String.Equals(n, colName, StringComparison.OrdinalIgnoreCase) Then
-                            cols.Add(newDef) : found = True
+                        Dim isCol = colName IsNot Nothing AndAlso String.Equals(n, colName, StringComparison.OrdinalIgnoreCase)
+                        If isCol Then found = True
+                        If isCol AndAlso newDef IsNot Nothing Then
+                            cols.Add(newDef)
                         Else
                             Dim ty = CStr(r("type"))
                             Dim def = Quote(n) & " " & ty & If(Ddl.IsTextType(ty), " COLLATE TSQL", "")
                             If Convert.ToInt32(r("notnull")) = 1 Then def &= " NOT NULL"
-                            If Not Conv.IsNull(r("dflt_value")) Then def &= " DEFAULT (" & CStr(r("dflt_value")) & ")"
+                            If isCol AndAlso newDefault IsNot Nothing Then
+                                def &= " DEFAULT (" & newDefault & ")"
+                            ElseIf Not Conv.IsNull(r("dflt_value")) Then
+                                def &= " DEFAULT (" & CStr(r("dflt_value")) & ")"
+                            End If
                             cols.Add(def)
                         End If
                     End While
                 End Using
             End Using
-            If Not found Then Throw New StubError(4924, "ALTER TABLE ALTER COLUMN failed because column '" & colName & "' does not exist in table '" & tbl & "'.")
-            If pk.Count > 0 Then cols.Add("PRIMARY KEY (" & String.Join(", ", pk.Values) & ")")
+            If colName IsNot Nothing AndAlso Not found Then Throw New StubError(4924, "ALTER TABLE failed because column '" & colName & "' does not exist in table '" & tbl & "'.")
+            If newPk IsNot Nothing Then
+                cols.Add("PRIMARY KEY (" & String.Join(", ", newPk.Select(Function(x) Quote(x))) & ")")
+            ElseIf pk.Count > 0 Then
+                cols.Add("PRIMARY KEY (" & String.Join(", ", pk.Values) & ")")
+            End If
             Dim indexes As New List(Of String)
             Using c = Conn.CreateCommand()
                 c.CommandText = "SELECT sql FROM sqlite_master WHERE type='index' AND tbl_name=@a1 AND sql IS NOT NULL"

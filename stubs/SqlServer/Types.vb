@@ -37,6 +37,20 @@ Namespace SqlStub
                     start = j + 1
                 End If
             Next
+            ' an IDENTITY column became INTEGER PRIMARY KEY: a table key on that column alone is dropped; a key on
+            ' other columns wins, and the identity column stays a plain integer
+            Dim idCol = parts.FindIndex(Function(p) p.Contains(" INTEGER PRIMARY KEY AUTOINCREMENT"))
+            Dim pkAt = parts.FindIndex(Function(p) Regex.IsMatch(p, "^(constraint\s+\S+\s+)?primary\s+key", RegexOptions.IgnoreCase))
+            If idCol >= 0 AndAlso pkAt >= 0 Then
+                Dim idName = parts(idCol).Substring(0, parts(idCol).IndexOf(" INTEGER"))
+                Dim keyCols = Regex.Match(parts(pkAt), "\((.*)\)").Groups(1).Value
+                Dim only = Regex.Replace(keyCols, "(?i)\s+(asc|desc)\b", "").Replace(" ", "").Replace(ChrW(34), "")
+                If String.Equals(only, idName, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(only, idName.Replace(ChrW(34), ""), StringComparison.OrdinalIgnoreCase) Then
+                    parts.RemoveAt(pkAt)
+                Else
+                    parts(idCol) = parts(idCol).Replace(" INTEGER PRIMARY KEY AUTOINCREMENT", " int")
+                End If
+            End If
             Return "CREATE TABLE " & Quote(name) & " (" & String.Join(", ", parts) & ")"
         End Function
 

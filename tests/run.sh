@@ -3,6 +3,7 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
+export TEMP=${TEMP:-/tmp}
 dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
 work=$(mktemp -d)

@@ -115,15 +115,21 @@ Partial Public Class common
         If Len(lInput) = 0 Then Return 0
         If Len(Trim(lAdName)) > 0 Then
             Try
-                Using lCtx As New DirectoryServices.AccountManagement.PrincipalContext(DirectoryServices.AccountManagement.ContextType.Domain)
-                    If lCtx.ValidateCredentials(lAdName, lInput) Then Return 1
-                End Using
+                Return getCheckAd(lAdName, lInput)
             Catch ex As Exception
                 ErrStr = ex.Message
             End Try
             Return 0
         End If
         If Trim(lSaved) = getQxeEncode(20, lInput) Then Return 1
+        Return 0
+    End Function
+
+    ''' <summary> 網域驗證 (另立方法: 沒有目錄服務元件時, 只有 AD 帳號受影響) </summary>
+    Private Shared Function getCheckAd(lAdName As String, lInput As String) As Integer
+        Using lCtx As New DirectoryServices.AccountManagement.PrincipalContext(DirectoryServices.AccountManagement.ContextType.Domain)
+            If lCtx.ValidateCredentials(lAdName, lInput) Then Return 1
+        End Using
         Return 0
     End Function
 

@@ -1,0 +1,71 @@
+Imports System.Data.SqlClient
+Imports System.Reflection
+Imports garvavan.ap
+
+' 登入: 使用者 (std10) 驗證及登入紀錄, 經由 SQL Server 替代伺服器 (tests/run.sh 啟動)
+Public Class LoginTests
+    Const Conn As String = "Data Source=127.0.0.1,14330;Initial Catalog=garvavan;User ID=sa;Password=garvavan;Encrypt=false"
+
+    Private Shared Function Query(lSql As String) As Object
+        Using lConn As New SqlConnection(Conn), lComm As New SqlCommand(lSql, lConn)
+            lConn.Open()
+            Return lComm.ExecuteScalar()
+        End Using
+    End Function
+
+    Private Shared Function TryLogin(lUser As String, lPwd As String) As valsaNor
+        Dim lDir As String = Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(lDir)
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml"), Path.Combine(lDir, "statislist.xml"))
+        ChDir(lDir)
+        common.sshowMsg = 1
+        Dim lForm As New valsaNor
+        lForm.valsaNor_Load(lForm, EventArgs.Empty)
+        lForm.userid.Text = lUser
+        lForm.qxe.Text = lPwd
+        lForm.verid.Text = GetType(valsaNor).GetField("gCurVerId", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lForm)
+        GetType(valsaNor).GetMethod("loginProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, Nothing)
+        Return lForm
+    End Function
+
+    <Fact>
+    Public Sub LoginWritesUserAndLogRowsAndRefusesWrongPassword()
+        Query("delete from std10 where userid in ('u1','u2'); delete from stl06 where userid in ('u1','u2')")
+        Query("insert into std10 (userid,username,pwd,pwdtip,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
+              "('u1',N'王小明','" & common.getQxeEncode(20, "Secret#2026") & "',N'生日','','A01','u1@mail.test',0,'',0,0,0,0,'','','')")
+        TryLogin("u1", "wrong-one")
+        Assert.StartsWith("00001", File.ReadAllText(common.getWorkPath() & "login" & Format(common.sUnitMode, "") & "u1.wrk"))
+        Assert.Equal(0, CInt(Query("select lastlogindt from std10 where userid='u1'")))
+        Assert.Equal(0, CInt(Query("select count(*) from stl06 where userid='u1'")))
+
+        TryLogin("u1", "Secret#2026")
+        Assert.Equal(common.sDate, CInt(Query("select lastlogindt from std10 where userid='u1'")))
+        Assert.Equal(0, CInt(Query("select errcnt from std10 where userid='u1'")))
+        Assert.True(CInt(Query("select count(*) from stl06 where userid='u1' and pgmid like '%login%'")) > 0)
+
+        TryLogin("u2", "whatever")
+        Assert.Equal(0, CInt(Query("select count(*) from stl06 where userid='u2'")))
+    End Sub
+
+    <Fact>
+    Public Sub PasswordTipShowsTheUsersTip()
+        Query("delete from std10 where userid='u3'")
+        Query("insert into std10 (userid,username,pwd,pwdtip,adnm,status) values ('u3',N'李四','x',N'小狗的名字','',0)")
+        Dim lForm As New valsaNor
+        lForm.userid.Text = "u3"
+        Dim lShown As String = ""
+        Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
+        AddHandler lTimer.Tick, Sub()
+                                    For Each lBox As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToArray
+                                        If lBox IsNot lForm Then
+                                            lShown = CStr(lBox.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lBox))
+                                            lBox.Close()
+                                        End If
+                                    Next
+                                End Sub
+        lTimer.Start()
+        GetType(valsaNor).GetMethod("cmdToolTip_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, {lForm, EventArgs.Empty})
+        lTimer.Stop()
+        Assert.Contains("小狗的名字", lShown)
+    End Sub
+End Class

@@ -96,6 +96,7 @@ Partial Public Class valsaNor
         If gLgMk > 0 Then logMsg = logMsg + " " + gX01 + "=1 "
         If Len(curDb.parm) > 0 Then logMsg = logMsg + " " & curDb.parm
         setLogin()
+        loadSysMenu()
         loginMenu.setLoginForm(Me, loginMsg)
         Me.Hide()
         Return
@@ -112,6 +113,35 @@ Partial Public Class valsaNor
         On Error Resume Next
         If Len(gBatchFile) > 0 Then apShell(gBatchFile)
         processEnd()
+    End Sub
+    ''' <summary>
+    ''' 系統目錄: 使用者起始功能 (std01.content 的 SSP 紀錄) 載入 funGrid, 逐列以 addPgmItem 加入 gPgmList。
+    ''' </summary>
+    Public Sub loadSysMenu()
+        Dim lDt As DataTable, lStr As String = "", i As Integer
+        gTotCnt = 0 : gMenuCnt = 0 : firstLevel = 0
+        ReDim gPgmList(5), gMenuIdx(5)
+        comGrid.setGridDeFormat(99, funGrid, "")
+        lDt = tableOpenParm(1, "select * from std01 where funid=@p0", startfun)
+        If lDt.Rows.Count > 0 Then
+            comText.memoStart(2, lDt.Rows(0), "content")
+            Do
+                Select Case comText.memoGetMark(2, lStr)
+                    Case "SSP"
+                        comGrid.setGridDeFormat(99, funGrid, lStr)
+                    Case "END", ""
+                        Exit Do
+                End Select
+            Loop
+        End If
+        For i = 0 To funGrid.RowCount - 1
+            With funGrid.Rows(i)
+                If Val(.Cells("v2type").Value & "") > 0 Then
+                    addPgmItem(Val(.Cells("v2type").Value & ""), .Cells("v2funid").Value & "", .Cells("v2funname").Value & "",
+                               Val(.Cells("v2start").Value & ""), .Cells("v2Idno").Value & "", 0, Val(.Cells("v2fontcolor").Value & ""))
+                End If
+            End With
+        Next
     End Sub
     Public Sub addPgmItem(ByVal lType As Integer, ByVal lPgmId As String, ByVal lPgmNm As String _
                           , ByVal lPgmStart As Integer, ByVal lIdno As String, ByVal lBColor As Long _

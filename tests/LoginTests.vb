@@ -4,16 +4,16 @@ Imports garvavan.ap
 
 ' 登入: 使用者 (std10) 驗證及登入紀錄, 經由 SQL Server 替代伺服器 (tests/run.sh 啟動)
 Public Class LoginTests
-    Const Conn As String = "Data Source=127.0.0.1,14330;Initial Catalog=garvavan;User ID=sa;Password=garvavan;Encrypt=false"
+    Friend Const Conn As String = "Data Source=127.0.0.1,14330;Initial Catalog=garvavan;User ID=sa;Password=garvavan;Encrypt=false"
 
-    Private Shared Function Query(lSql As String) As Object
+    Friend Shared Function Query(lSql As String) As Object
         Using lConn As New SqlConnection(Conn), lComm As New SqlCommand(lSql, lConn)
             lConn.Open()
             Return lComm.ExecuteScalar()
         End Using
     End Function
 
-    Private Shared Function TryLogin(lUser As String, lPwd As String) As valsaNor
+    Friend Shared Function TryLogin(lUser As String, lPwd As String) As valsaNor
         Dim lDir As String = Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(lDir)
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml"), Path.Combine(lDir, "statislist.xml"))
@@ -57,7 +57,7 @@ Public Class LoginTests
         Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
         AddHandler lTimer.Tick, Sub()
                                     For Each lBox As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToArray
-                                        If lBox IsNot lForm Then
+                                        If lBox.GetType.Name.Contains("MessageBox") Then
                                             lShown = CStr(lBox.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lBox))
                                             lBox.Close()
                                         End If

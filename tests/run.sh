@@ -6,6 +6,7 @@ export MONO_IOMAP=all
 export TEMP=${TEMP:-/tmp}
 dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
+dotnet build tests/storeprog/storeprog.vbproj -nologo -v q
 work=$(mktemp -d)
 mono stubs/SqlServer/bin/Debug/sqlstub.exe 14330 "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
 stub=$!

@@ -95,6 +95,7 @@ Partial Public Class valsaNor
         logMsg = logMsg + " rtn=[" & Application.ExecutablePath & " " & sCommand & " ]"
         If gLgMk > 0 Then logMsg = logMsg + " " + gX01 + "=1 "
         If Len(curDb.parm) > 0 Then logMsg = logMsg + " " & curDb.parm
+        sLogFirst = 0   '每次登入都寫入登入紀錄 (目錄在同一程式中開啟)
         setLogin()
         loadSysMenu()
         loginMenu.setLoginForm(Me, loginMsg)

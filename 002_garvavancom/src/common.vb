@@ -197,10 +197,10 @@ Partial Public Class common
             parm = Mid(lPgmId, InStr(lPgmId, " "))
             lPgmId = Mid(lPgmId, 1, InStr(lPgmId, " ") - 1)
         End If
-        ' A colon in the first 8 characters or a leading backslash marks an absolute path or URL,
+        ' A colon in the first 8 characters or a leading backslash (or slash) marks an absolute path or URL,
         ' which is used as given. Otherwise types below 10 and from 30 to 89 are taken from the
         ' program folder.
-        If InStr(Mid(lPgmId, 1, 8), ":") > 0 OrElse Mid(lPgmId, 1, 1) = "\" Then
+        If InStr(Mid(lPgmId, 1, 8), ":") > 0 OrElse Mid(lPgmId, 1, 1) = "\" OrElse Mid(lPgmId, 1, 1) = "/" Then
             GetPgmName = lPgmId
         ElseIf lType < 10 OrElse lType >= 30 AndAlso lType < 90 Then
             GetPgmName = getExePath() & lPgmId

@@ -1,0 +1,67 @@
+Imports System.Data.SqlClient
+Imports System.Reflection
+Imports garvavan.ap
+
+' 主目錄: 系統目錄 (std01), 我的最愛 (stl25), 程式庫 (stv01) 的程式啟動, 未讀訊息
+Public Class MenuTests
+    Const Menu As String = "10|sys|統計資料庫系統|||||||1||||!70|m2|資料查詢|||||||2||||!10|q|資料查詢|||||||0||||!80|sd9000t|查詢作業一|||||||0||||!80|sd2000q|查詢作業二|||||||0||||!10|r|報表作業|||||||0||||!"
+
+    Private Shared Sub Seed(lUser As String)
+        LoginTests.Query("delete from std10 where userid='" & lUser & "'; delete from stl25 where userid='" & lUser & "'; delete from std01 where funid='m9'; delete from stv01 where pgmid='sd9000t'")
+        LoginTests.Query("insert into std10 (userid,username,pwd,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
+              "('" & lUser & "',N'測試','" & common.getQxeEncode(20, "Pwd#2026") & "','','A01','" & lUser & "@mail.test',0,'m9',0,0,0,0,'','','')")
+        LoginTests.Query("insert into std01 (funid,content) values ('m9',N'{33SSP" & Format(Menu.Length, "000") & Menu & "')")
+    End Sub
+
+    Private Shared Sub Click(lMenu As garvavanMenu, lIdx As Integer)
+        Dim lCmd As Object = lMenu.mainFlow.Controls("maincmd" & lIdx)
+        GetType(garvavanMenu).GetMethod("mainCmd1_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lMenu, {lCmd, New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)})
+    End Sub
+
+    Private Shared Sub Invoke(lMenu As garvavanMenu, lName As String, Optional lCurIdx As Integer = 0)
+        If lCurIdx > 0 Then lMenu.gCurIdx = lCurIdx
+        GetType(garvavanMenu).GetMethod(lName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lMenu, {lMenu, EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub SystemMenuAndFavouritesAreKeptPerUser()
+        Seed("m1")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("m1", "Pwd#2026").loginMenu
+        Assert.True(lMenu.Visible)
+        Assert.Equal("資料查詢", lMenu.mainFlow.Controls("maincmd2").Text)
+        Click(lMenu, 2)
+        Assert.Equal("查詢作業一", lMenu.mainFlow.Controls("maincmd16").Text)
+        Assert.Equal("查詢作業二", lMenu.mainFlow.Controls("maincmd17").Text)
+        Invoke(lMenu, "insFacor_Click", 17)
+        Invoke(lMenu, "insFacor_Click", 16)
+        Invoke(lMenu, "cmdEnd_Click")
+        Assert.Equal("", common.sUserid)
+        Assert.Contains("FAV", CStr(LoginTests.Query("select content1 from stl25 where userid='m1' and funid='menu'")))
+
+        lMenu = LoginTests.TryLogin("m1", "Pwd#2026").loginMenu
+        Assert.Equal("查詢作業二", lMenu.mainFlow.Controls("maincmd16").Text)
+        Assert.Equal("查詢作業一", lMenu.mainFlow.Controls("maincmd17").Text)
+    End Sub
+
+    <Fact>
+    Public Sub UnreadCountShowsAndProgramIsFetchedFromTheStoreAndStarted()
+        Seed("m2")
+        Using lConn As New SqlConnection(LoginTests.Conn), lComm As New SqlCommand("insert into stv01 (pgmid,ver,content1) values ('sd9000t','2',@c)", lConn)
+            lComm.Parameters.Add("@c", SqlDbType.Image).Value = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../storeprog/bin/Debug/sd9000t.exe"))
+            lConn.Open()
+            lComm.ExecuteNonQuery()
+        End Using
+        LoginTests.Query("delete from stn11 where recmail='m2'; insert into stn11 (senddt,sendtime,sendseq,sendkind,sendmark,sendid,recmail,subject,retdt) values (" & common.getNowDate() & ",235959,7,1,1,'m1','m2',N'通知',0)")
+        Dim lMark As String = Path.Combine(Path.GetTempPath(), "sd9000t.txt")
+        File.Delete(lMark)
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("m2", "Pwd#2026").loginMenu
+        Assert.Contains("未讀訊息 1 筆", lMenu.sendMsg.Text)
+        Click(lMenu, 2)
+        Click(lMenu, 16)
+        For i = 1 To 50
+            If File.Exists(lMark) Then Exit For
+            Threading.Thread.Sleep(200)
+        Next
+        Assert.Contains("sd9000t.exe ifile=", File.ReadAllText(lMark))
+    End Sub
+End Class

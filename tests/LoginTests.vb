@@ -4,7 +4,9 @@ Imports garvavan.ap
 
 ' 登入: 使用者 (std10) 驗證及登入紀錄, 經由 SQL Server 替代伺服器 (tests/run.sh 啟動)
 Public Class LoginTests
-    Friend Const Conn As String = "Data Source=127.0.0.1,14330;Initial Catalog=garvavan;User ID=sa;Password=garvavan;Encrypt=false"
+    ' tests/run.sh 啟動替代伺服器的埠 (SQLSTUB_PORT, 預設 14330)
+    Friend Shared ReadOnly Port As String = If(Environment.GetEnvironmentVariable("SQLSTUB_PORT"), "14330")
+    Friend Shared ReadOnly Conn As String = "Data Source=127.0.0.1," & Port & ";Initial Catalog=garvavan;User ID=sa;Password=garvavan;Encrypt=false"
 
     Friend Shared Function Query(lSql As String) As Object
         Using lConn As New SqlConnection(Conn), lComm As New SqlCommand(lSql, lConn)
@@ -16,7 +18,7 @@ Public Class LoginTests
     Friend Shared Function TryLogin(lUser As String, lPwd As String) As valsaNor
         Dim lDir As String = Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(lDir)
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml"), Path.Combine(lDir, "statislist.xml"))
+        File.WriteAllText(Path.Combine(lDir, "statislist.xml"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml")).Replace("14330", Port))
         ChDir(lDir)
         common.sshowMsg = 1
         Dim lForm As New valsaNor

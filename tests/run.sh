@@ -8,7 +8,8 @@ dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
 dotnet build tests/storeprog/storeprog.vbproj -nologo -v q
 work=$(mktemp -d)
-mono stubs/SqlServer/bin/Debug/sqlstub.exe 14330 "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
+export SQLSTUB_PORT=${SQLSTUB_PORT:-14330}
+mono stubs/SqlServer/bin/Debug/sqlstub.exe $SQLSTUB_PORT "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
 stub=$!
 trap 'kill $stub 2>/dev/null || true' EXIT
 sleep 2

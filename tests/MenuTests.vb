@@ -41,6 +41,13 @@ Public Class MenuTests
         lMenu = LoginTests.TryLogin("m1", "Pwd#2026").loginMenu
         Assert.Equal("查詢作業二", lMenu.mainFlow.Controls("maincmd16").Text)
         Assert.Equal("查詢作業一", lMenu.mainFlow.Controls("maincmd17").Text)
+        ' 第二次儲存以主鍵 (sp_helpindex) 更新原有的設定列
+        Invoke(lMenu, "delFavor_Click", 16)
+        Invoke(lMenu, "cmdEnd_Click")
+        Assert.Equal(1, CInt(LoginTests.Query("select count(*) from stl25 where userid='m1' and funid='menu'")))
+        Dim lSaved As String = CStr(LoginTests.Query("select content1 from stl25 where userid='m1' and funid='menu'"))
+        Assert.DoesNotContain("sd2000q", lSaved)
+        Assert.Contains("sd9000t", lSaved)
     End Sub
 
     <Fact>

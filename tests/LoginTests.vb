@@ -15,18 +15,38 @@ Public Class LoginTests
         End Using
     End Function
 
-    Friend Shared Function TryLogin(lUser As String, lPwd As String) As valsaNor
+    ' 訊息框: 執行 lAction, 期間出現的訊息框記下內容後關閉
+    Friend Shared Function Boxes(lAction As Action) As String
+        Dim lShown As String = ""
+        Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
+        AddHandler lTimer.Tick, Sub()
+                                    For Each lBox As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToArray
+                                        If lBox.GetType.Name.Contains("MessageBox") Then
+                                            lShown &= CStr(lBox.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lBox)) & vbLf
+                                            lBox.Close()
+                                        End If
+                                    Next
+                                End Sub
+        lTimer.Start()
+        lAction()
+        lTimer.Stop()
+        Return lShown
+    End Function
+
+    Friend Shared LastBoxes As String
+
+    Friend Shared Function TryLogin(lUser As String, lPwd As String, Optional lCaptcha As String = Nothing) As valsaNor
         Dim lDir As String = Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(lDir)
         File.WriteAllText(Path.Combine(lDir, "statislist.xml"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml")).Replace("14330", Port))
         ChDir(lDir)
-        common.sshowMsg = 1
+        common.sshowMsg = 0
         Dim lForm As New valsaNor
         lForm.valsaNor_Load(lForm, EventArgs.Empty)
         lForm.userid.Text = lUser
         lForm.qxe.Text = lPwd
-        lForm.verid.Text = GetType(valsaNor).GetField("gCurVerId", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lForm)
-        GetType(valsaNor).GetMethod("loginProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, Nothing)
+        lForm.verid.Text = If(lCaptcha, GetType(valsaNor).GetField("gCurVerId", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lForm))
+        LastBoxes = Boxes(Sub() GetType(valsaNor).GetMethod("loginProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, Nothing))
         Return lForm
     End Function
 
@@ -35,7 +55,12 @@ Public Class LoginTests
         Query("delete from std10 where userid in ('u1','u2'); delete from stl06 where userid in ('u1','u2')")
         Query("insert into std10 (userid,username,pwd,pwdtip,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
               "('u1',N'王小明','" & common.getQxeEncode(20, "Secret#2026") & "',N'生日','','A01','u1@mail.test',0,'',0,0,0,0,'','','')")
+        ' 驗證碼錯誤: 不登入, 換新的驗證碼
+        Dim lForm As valsaNor = TryLogin("u1", "Secret#2026", "00000")
+        Assert.NotEqual("00000", CStr(GetType(valsaNor).GetField("gCurVerId", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lForm)))
+        Assert.Equal(0, CInt(Query("select lastlogindt from std10 where userid='u1'")))
         TryLogin("u1", "wrong-one")
+        Assert.Contains("(王小明)", LastBoxes)
         Assert.StartsWith("00001", File.ReadAllText(common.getWorkPath() & "login" & Format(common.sUnitMode, "") & "u1.wrk"))
         Assert.Equal(0, CInt(Query("select lastlogindt from std10 where userid='u1'")))
         Assert.Equal(0, CInt(Query("select count(*) from stl06 where userid='u1'")))
@@ -55,19 +80,7 @@ Public Class LoginTests
         Query("insert into std10 (userid,username,pwd,pwdtip,adnm,status) values ('u3',N'李四','x',N'小狗的名字','',0)")
         Dim lForm As New valsaNor
         lForm.userid.Text = "u3"
-        Dim lShown As String = ""
-        Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
-        AddHandler lTimer.Tick, Sub()
-                                    For Each lBox As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToArray
-                                        If lBox.GetType.Name.Contains("MessageBox") Then
-                                            lShown = CStr(lBox.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lBox))
-                                            lBox.Close()
-                                        End If
-                                    Next
-                                End Sub
-        lTimer.Start()
-        GetType(valsaNor).GetMethod("cmdToolTip_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, {lForm, EventArgs.Empty})
-        lTimer.Stop()
+        Dim lShown As String = Boxes(Sub() GetType(valsaNor).GetMethod("cmdToolTip_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, {lForm, EventArgs.Empty}))
         Assert.Contains("小狗的名字", lShown)
     End Sub
 End Class

@@ -989,8 +989,9 @@ L0:
                 End If
             End If
         Next
+        ' Rows end in CR LF, not AppendLine (LF alone under Mono): pastData splits rows at CR.
         If tgridObj.ColumnHeadersVisible Then
-            sb.AppendLine()
+            sb.Append(vbCrLf)
         End If
         For tIRow = 0 To DataGridView.curGrid.RowCount - 1
             If tgridObj.Rows(tIRow).Visible Then
@@ -1006,7 +1007,7 @@ L0:
                         sb.Append(tString).Append(vbTab)
                     End If
                 Next
-                sb.AppendLine()
+                sb.Append(vbCrLf)
                 ' Text is pasted in chunks of about 30000 characters; tR1 moves to the first row
                 ' not yet pasted.
                 If sb.Length > 30000 Then

@@ -1,8 +1,18 @@
+Imports System.Data.SqlClient
 Imports System.Reflection
 Imports NPOI.SS.UserModel
+Imports NPOI.HSSF.UserModel
 
 ' Excel 輸出: 表格轉 Excel, 報表範本 (std17), CSV, Excel 轉 CSV
 Public Class ExcelTests
+    ' 使用者 x1 登入 (資料庫連線由登入建立)
+    Friend Shared Sub Login()
+        LoginTests.Query("delete from std10 where userid='x1'")
+        LoginTests.Query("insert into std10 (userid,username,pwd,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
+              "('x1',N'報表','" & common.getQxeEncode(20, "Pwd#2026") & "','','A01','x1@mail.test',0,'',0,0,0,0,'','','')")
+        LoginTests.TryLogin("x1", "Pwd#2026")
+    End Sub
+
     ' 測試用的工作資料夾, 並設為目前資料夾
     Private Shared Function WorkDir() As String
         Dim lDir As String = Path.Combine(Path.GetTempPath(), "xls" & Guid.NewGuid.ToString("N"))
@@ -39,6 +49,51 @@ Public Class ExcelTests
             Return WorkbookFactory.Create(lStream)
         End Using
     End Function
+
+    ' std17 的 Excel 範本 (content1 存 .xls 檔, filetype 0): 第 1 列標題, 第 2 列欄名
+    Friend Shared Sub SeedTemplate(lType As Integer, lFileId As String)
+        Dim lBook As New HSSFWorkbook
+        Dim lSheet As ISheet = lBook.CreateSheet("報表")
+        lSheet.CreateRow(0).CreateCell(0).SetCellValue("月報")
+        lSheet.CreateRow(1).CreateCell(0).SetCellValue("品名")
+        lSheet.GetRow(1).CreateCell(1).SetCellValue("數量")
+        Dim lBytes As Byte()
+        Using lStream As New MemoryStream
+            lBook.Write(lStream)
+            lBytes = lStream.ToArray
+        End Using
+        LoginTests.Query("delete from std17 where types=" & lType & " and fileid='" & lFileId & "'")
+        Using lConn As New SqlConnection(LoginTests.Conn), lComm As New SqlCommand("insert into std17 (types,funid,fileid,cname,descs,clsid,wrkid,trsdt,trstime,trsuserid,filetype,content1) values (@t,'',@f,N'月報',N'',0,0,0,0,'',0,@c)", lConn)
+            lComm.Parameters.Add("@t", SqlDbType.Int).Value = lType
+            lComm.Parameters.Add("@f", SqlDbType.NVarChar).Value = lFileId
+            lComm.Parameters.Add("@c", SqlDbType.Image).Value = lBytes
+            lConn.Open()
+            lComm.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TemplateFromStd17IsFilledAndSaved()
+        Login()
+        WorkDir()
+        SeedTemplate(17, "T17")
+        comExcel.xlsSpireMk = 0
+        Dim lXls As New comExcel
+        Dim lFile As String = ""
+        Assert.Equal(-1, lXls.read(17, "", "T17", lFile))
+        lXls.open(lFile)
+        Dim lSheet As String = lXls.getSheetName("")
+        lXls.setCell(1, lSheet, 2, 1, "六月", "")
+        lXls.setMerge(1, lSheet, 2, 3, 1, 1, 1)
+        lXls.pastData(2, lSheet, 1, 3, "蘋果" & vbTab & "12" & vbCr & "香蕉" & vbTab & "7" & vbCr)
+        lXls.closeLink(2)
+        Dim lBook As ISheet = ReadBook(lFile).GetSheet("報表")
+        Assert.Equal("六月", lBook.GetRow(0).GetCell(1).StringCellValue)
+        Assert.Equal(1, lBook.NumMergedRegions)
+        Assert.Equal("品名", lBook.GetRow(1).GetCell(0).StringCellValue)
+        Assert.Equal("香蕉", lBook.GetRow(3).GetCell(0).StringCellValue)
+        Assert.Equal(7.0, lBook.GetRow(3).GetCell(1).NumericCellValue)
+    End Sub
 
     <Fact>
     Public Sub GridMenuExcelWritesHeadersRowsAndWidths()

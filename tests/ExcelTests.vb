@@ -23,7 +23,7 @@ Public Class ExcelTests
     End Function
 
     Private Shared Function Grid() As DataGridView
-        Dim lGrid As New DataGridView With {.RowHeadersVisible = False}
+        Dim lGrid As New DataGridView With {.RowHeadersVisible = False, .AllowUserToAddRows = False}
         lGrid.Columns.Add("item", "品名")
         lGrid.Columns.Add("qty", "數量")
         lGrid.Columns(0).Width = 120
@@ -50,13 +50,11 @@ Public Class ExcelTests
         End Using
     End Function
 
-    ' std17 的 Excel 範本 (content1 存 .xls 檔, filetype 0): 第 1 列標題, 第 2 列欄名
+    ' std17 的 Excel 範本 (content1 存 .xls 檔, filetype 0): A1 為標題
     Friend Shared Sub SeedTemplate(lType As Integer, lFileId As String)
         Dim lBook As New HSSFWorkbook
         Dim lSheet As ISheet = lBook.CreateSheet("報表")
         lSheet.CreateRow(0).CreateCell(0).SetCellValue("月報")
-        lSheet.CreateRow(1).CreateCell(0).SetCellValue("品名")
-        lSheet.GetRow(1).CreateCell(1).SetCellValue("數量")
         Dim lBytes As Byte()
         Using lStream As New MemoryStream
             lBook.Write(lStream)
@@ -90,7 +88,6 @@ Public Class ExcelTests
         Dim lBook As ISheet = ReadBook(lFile).GetSheet("報表")
         Assert.Equal("六月", lBook.GetRow(0).GetCell(1).StringCellValue)
         Assert.Equal(1, lBook.NumMergedRegions)
-        Assert.Equal("品名", lBook.GetRow(1).GetCell(0).StringCellValue)
         Assert.Equal("香蕉", lBook.GetRow(3).GetCell(0).StringCellValue)
         Assert.Equal(7.0, lBook.GetRow(3).GetCell(1).NumericCellValue)
     End Sub
@@ -109,5 +106,36 @@ Public Class ExcelTests
         Assert.Equal("芭樂", lSheet.GetRow(3).GetCell(0).StringCellValue)
         Assert.Equal(30.0, lSheet.GetRow(3).GetCell(1).NumericCellValue)
         Assert.Equal(15 * 256, lSheet.GetColumnWidth(0))
+    End Sub
+
+    <Fact>
+    Public Sub GridPrintFillsTheType99TemplateThroughExcelAndSpire()
+        Login()
+        WorkDir()
+        SeedTemplate(99, "11")
+        SeedTemplate(99, "0")
+        Dim lForm As New stdForm
+        Dim lGrid As DataGridView = Grid()
+        lForm.Controls.Add(lGrid)
+        ' 輸出種類 11: Excel (std17 範本 99/11), 標頭在第 2 列
+        lGrid.Print(lForm, 11, "水果", "公斤")
+        Dim lSheet As ISheet = ReadBook(lGrid.printFileName).GetSheet("報表")
+        Assert.Equal("月報", lSheet.GetRow(0).GetCell(0).StringCellValue)
+        Assert.Equal("數量", lSheet.GetRow(1).GetCell(1).StringCellValue)
+        Assert.Equal("芭樂", lSheet.GetRow(4).GetCell(0).StringCellValue)
+        Assert.Equal(30.0, lSheet.GetRow(4).GetCell(1).NumericCellValue)
+        ' 輸出種類 0: Spire (範本 99/0), 標頭在第 3 列
+        lGrid.PrintExcel(0, "水果", "公斤")
+        lSheet = ReadBook(lGrid.printFileName).GetSheet("報表")
+        Assert.Equal("品名", lSheet.GetRow(2).GetCell(0).StringCellValue)
+        Assert.Equal(12.0, lSheet.GetRow(3).GetCell(1).NumericCellValue)
+    End Sub
+
+    <Fact>
+    Public Sub GridSavedAsCsv()
+        Login()
+        Dim lDir As String = WorkDir()
+        Dim lFile As String = Grid().saveCSV("水果", lDir)
+        Assert.Equal({"" & ChrW(34) & " " & ChrW(34) & "," & ChrW(34) & "品名" & ChrW(34) & "," & ChrW(34) & "數量" & ChrW(34) & ",", "蘋果,12,", "香蕉,7,", "芭樂,30,"}, File.ReadAllLines(lFile))
     End Sub
 End Class

@@ -138,4 +138,23 @@ Public Class ExcelTests
         Dim lFile As String = Grid().saveCSV("水果", lDir)
         Assert.Equal({"" & ChrW(34) & " " & ChrW(34) & "," & ChrW(34) & "品名" & ChrW(34) & "," & ChrW(34) & "數量" & ChrW(34) & ",", "蘋果,12,", "香蕉,7,", "芭樂,30,"}, File.ReadAllLines(lFile))
     End Sub
+
+    <Fact>
+    Public Sub ExcelFileToCsvThroughSpireAndExcel()
+        Login()
+        Dim lDir As String = WorkDir()
+        Dim lBook As New HSSFWorkbook
+        Dim lSheet As ISheet = lBook.CreateSheet("水果")
+        lSheet.CreateRow(0).CreateCell(0).SetCellValue("品名")
+        lSheet.GetRow(0).CreateCell(1).SetCellValue("數量")
+        lSheet.CreateRow(1).CreateCell(0).SetCellValue("蘋果,紅")
+        lSheet.GetRow(1).CreateCell(1).SetCellValue(12)
+        Dim lFile As String = Path.Combine(lDir, "fruit.xls")
+        Using lStream As New FileStream(lFile, FileMode.Create)
+            lBook.Write(lStream)
+        End Using
+        ' 逗號換成 $s$, 一列一行
+        Assert.Equal({"品名,數量", "蘋果$s$紅,12"}, File.ReadAllLines(common.excelToCsvSP(1, lFile)))
+        Assert.Equal({"品名,數量", "蘋果$s$紅,12"}, File.ReadAllLines(common.excelToCsvXls(1, lFile)))
+    End Sub
 End Class

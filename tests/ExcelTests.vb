@@ -157,4 +157,38 @@ Public Class ExcelTests
         Assert.Equal({"品名,數量", "蘋果$s$紅,12"}, File.ReadAllLines(common.excelToCsvSP(1, lFile)))
         Assert.Equal({"品名,數量", "蘋果$s$紅,12"}, File.ReadAllLines(common.excelToCsvXls(1, lFile)))
     End Sub
+
+    Private Shared Sub Click(lForm As Object, lName As String)
+        lForm.GetType.GetMethod(lName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, {lForm, EventArgs.Empty})
+    End Sub
+
+    ' Excel 範本維護: 開啟唯一符合的範本, 在 Excel 中修改後存回, 新增版本, 刪除該版本
+    <Fact>
+    Public Sub TemplateMaintenanceStoresEditsAndVersions()
+        Login()
+        WorkDir()
+        LoginTests.Query("delete from std17 where types=5")
+        SeedTemplate(5, "A01")
+        Dim lDlg As New sdcomExcel
+        Assert.Equal("A01", lDlg.xlsMain(5, "", "A01", Nothing))
+        lDlg.apExcel.ActiveWorkbook.Sheets(1).Cells(2, 1).Value = "改過"
+        Click(lDlg, "cmdExe_Click")
+        Dim lFile As String = ""
+        Assert.Equal(-1, New comExcel().read(5, "", "A01", lFile))
+        Assert.Equal("改過", ReadBook(lFile).GetSheet("報表").GetRow(1).GetCell(0).StringCellValue)
+
+        Click(lDlg, "cmdQuery_Click")
+        lDlg.dataGrid1.Rows(0).Selected = True
+        Click(lDlg, "cmdAdd2_Click")
+        Assert.Equal(1, CInt(LoginTests.Query("select count(*) from std17 where types=5 and fileid='A01@1'")))
+
+        ' 不帶代號查詢: 顯示最新版本 A01@1
+        lDlg.ffileid.Text = ""
+        Click(lDlg, "cmdQuery_Click")
+        Assert.Equal("A01@1", lDlg.dataGrid1.Rows(0).Cells("vfileid").Value)
+        lDlg.dataGrid1.Rows(0).Selected = True
+        Click(lDlg, "CmdDel_Click")
+        Click(lDlg, "cmdExe_Click")
+        Assert.Equal(0, CInt(LoginTests.Query("select count(*) from std17 where types=5 and fileid='A01@1'")))
+    End Sub
 End Class

@@ -209,11 +209,13 @@ Partial Public Class comDB 'Database 連結及命令執行
                     ' characters, the offset stays 24.
                     wTmp = Mid(System.Text.Encoding.Default.GetString(CType(lDataRow(lFldid), Byte())), 5, 20)
                     wNum = ""
+                    ' Character codes, not Option Compare Text: under Mono that treats U+FFFD (a byte
+                    ' the default encoding cannot decode) as equal to a space.
                     For I = 1 To Len(wTmp)
-                        Select Case Mid(wTmp, I, 1)
-                            Case "0" To "9"
+                        Select Case AscW(Mid(wTmp, I, 1))
+                            Case 48 To 57
                                 wNum &= Mid(wTmp, I, 1)
-                            Case " ", vbNullChar
+                            Case 32, 0
                             Case Else
                                 wLen = 4 + I - 1
                                 Exit For

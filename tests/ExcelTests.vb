@@ -71,7 +71,7 @@ Public Class ExcelTests
     End Sub
 
     <Fact>
-    Public Sub TemplateFromStd17IsFilledAndSaved()
+    Public Sub TemplateFromStd17IsFilledAndSavedWithPdfAndOds()
         Login()
         WorkDir()
         SeedTemplate(17, "T17")
@@ -84,7 +84,17 @@ Public Class ExcelTests
         lXls.setCell(1, lSheet, 2, 1, "六月", "")
         lXls.setMerge(1, lSheet, 2, 3, 1, 1, 1)
         lXls.pastData(2, lSheet, 1, 3, "蘋果" & vbTab & "12" & vbCr & "香蕉" & vbTab & "7" & vbCr)
+        ' 印表機為 PDF 時另存 .pdf, opd 設定另存 .ods (經 LibreOffice)
+        Dim lCmd As String = common.sCommand
+        sysPrint.defPrinter = "Microsoft Print to PDF"
+        common.sCommand = lCmd & " opd=1"
         lXls.closeLink(2)
+        sysPrint.defPrinter = ""
+        common.sCommand = lCmd
+        Assert.Equal("%PDF", File.ReadAllText(Path.ChangeExtension(lFile, ".pdf")).Substring(0, 4))
+        Using lOds As New Compression.ZipArchive(File.OpenRead(Path.ChangeExtension(lFile, ".ods"))), lXml As New StreamReader(lOds.GetEntry("content.xml").Open)
+            Assert.Contains("香蕉", lXml.ReadToEnd)
+        End Using
         Dim lBook As ISheet = ReadBook(lFile).GetSheet("報表")
         Assert.Equal("六月", lBook.GetRow(0).GetCell(1).StringCellValue)
         Assert.Equal(1, lBook.NumMergedRegions)

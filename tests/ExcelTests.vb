@@ -201,4 +201,26 @@ Public Class ExcelTests
         Click(lDlg, "cmdExe_Click")
         Assert.Equal(0, CInt(LoginTests.Query("select count(*) from std17 where types=5 and fileid='A01@1'")))
     End Sub
+
+    <Fact>
+    Public Sub ExcelFilesMergedAndTextWrittenAsExcel()
+        Login()
+        Dim lDir As String = WorkDir()
+        For Each lName As String In {"甲", "乙"}
+            Dim lBook As New HSSFWorkbook
+            lBook.CreateSheet(lName).CreateRow(0).CreateCell(0).SetCellValue(lName & "表")
+            Using lStream As New FileStream(Path.Combine(lDir, lName & ".xls"), FileMode.Create)
+                lBook.Write(lStream)
+            End Using
+        Next
+        comExcel.xlsSpireMk = 0
+        Assert.Equal(-1, New comExcel().mergeXls("", Path.Combine(lDir, "甲.xls") & ";" & Path.Combine(lDir, "乙.xls")))
+        Dim lMerged As IWorkbook = ReadBook(Path.Combine(lDir, "甲合併.xls"))
+        Assert.Equal("乙表", lMerged.GetSheet("乙").GetRow(0).GetCell(0).StringCellValue)
+
+        Dim lFile As String = comExcel.writeExcel(0, 1, "表.xlsx", "水果統計" & vbCrLf & "單位：公斤" & vbCrLf & "品名,數量" & vbCrLf & "蘋果,12" & vbCrLf & "香蕉,7", "", lDir & "/")
+        Dim lSheet As ISheet = ReadBook(lFile).GetSheetAt(0)
+        Assert.Equal("數量", lSheet.GetRow(2).GetCell(1).StringCellValue)
+        Assert.Equal(7.0, lSheet.GetRow(4).GetCell(1).NumericCellValue)
+    End Sub
 End Class

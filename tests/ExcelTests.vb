@@ -223,4 +223,24 @@ Public Class ExcelTests
         Assert.Equal("數量", lSheet.GetRow(2).GetCell(1).StringCellValue)
         Assert.Equal(7.0, lSheet.GetRow(4).GetCell(1).NumericCellValue)
     End Sub
+
+    ' Spire 存檔時經 Excel 置中 (gDefXlsCenter), 之後 closeLink(99) 結束那個 Excel 仍完成
+    <Fact>
+    Public Sub SpireSaveCentredThroughExcelThenClosed()
+        Login()
+        WorkDir()
+        comExcel.xlsSpireMk = 1
+        Dim lXls As New comExcel With {.gDefXlsCenter = 1}
+        lXls.open(3, "c" & common.getRandom(9), "")
+        Dim lSheet As String = lXls.getSheetName("")
+        lXls.setCell(1, lSheet, 1, 1, "置中", "")
+        lXls.xlsShow(0)
+        Dim lFile As String = lXls.apExcelFile
+        lXls.closeLink(99)
+        comExcel.xlsSpireMk = -1
+        Assert.Null(lXls.apExcel)
+        Dim lBook As ISheet = ReadBook(lFile).GetSheetAt(0)
+        Assert.True(lBook.HorizontallyCenter)
+        Assert.Equal("置中", lBook.GetRow(0).GetCell(0).StringCellValue)
+    End Sub
 End Class

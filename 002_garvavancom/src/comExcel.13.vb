@@ -85,6 +85,8 @@ Partial Public Class comExcel
 
                 apExcel.Application.ActiveWorkbook.Save()
                 apExcel.Application.ActiveWorkbook.Close()
+                ' The Excel stand-in is no COM object: ReleaseComObject refuses it and the run goes on.
+                On Error Resume Next
                 apExcel.Quit()
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(apExcel)
                 defXlsVer = ldefMode

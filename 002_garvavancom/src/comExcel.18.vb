@@ -359,6 +359,9 @@ Err_Line:
             ' beside Spire.
             If lKind >= 99 Then '關閉
                 If Not IsNothing(apExcel) Then
+                    ' As in closeLinkXls: a failing Quit or release (an instance already released after
+                    ' a save, or the Excel stand-in, which is no COM object) does not stop the close.
+                    On Error Resume Next
                     apExcel.Quit()
                     Marshal.ReleaseComObject(apExcel)
                     apExcel = Nothing

@@ -143,15 +143,13 @@ Public Class ExcelTests
 
     <Fact>
     Public Sub GridSavedAsCsv()
-        Login()
         Dim lDir As String = WorkDir()
         Dim lFile As String = Grid().saveCSV("水果", lDir)
-        Assert.Equal({"" & ChrW(34) & " " & ChrW(34) & "," & ChrW(34) & "品名" & ChrW(34) & "," & ChrW(34) & "數量" & ChrW(34) & ",", "蘋果,12,", "香蕉,7,", "芭樂,30,"}, File.ReadAllLines(lFile))
+        Assert.Equal({""" "",""品名"",""數量"",", "蘋果,12,", "香蕉,7,", "芭樂,30,"}, File.ReadAllLines(lFile))
     End Sub
 
     <Fact>
     Public Sub ExcelFileToCsvThroughSpireAndExcel()
-        Login()
         Dim lDir As String = WorkDir()
         Dim lBook As New HSSFWorkbook
         Dim lSheet As ISheet = lBook.CreateSheet("水果")

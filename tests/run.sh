@@ -7,12 +7,18 @@ export TEMP=${TEMP:-/tmp}
 dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
 dotnet build tests/storeprog/storeprog.vbproj -nologo -v q
+dotnet build stubs/Smtp/smtpsink.vbproj -nologo -v q
 work=$(mktemp -d)
 export SQLSTUB_PORT=${SQLSTUB_PORT:-14330}
 mono stubs/SqlServer/bin/Debug/sqlstub.exe $SQLSTUB_PORT "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
 stub=$!
-trap 'kill $stub 2>/dev/null || true' EXIT
+# SMTP stand-in: keeps each message in $SMTPSINK_DIR; its certificate (for STARTTLS) is trusted in a config folder of this run only
+export SMTPSINK_PORT=${SMTPSINK_PORT:-$((SQLSTUB_PORT + 1000))} SMTPSINK_DIR="$work/mail" XDG_CONFIG_HOME="$work/config"
+mono stubs/Smtp/bin/Debug/smtpsink.exe $SMTPSINK_PORT "$SMTPSINK_DIR" > "$work/smtpsink.log" 2>&1 &
+sink=$!
+trap 'kill $stub $sink 2>/dev/null || true' EXIT
 sleep 2
+cert-sync --quiet --user "$SMTPSINK_DIR/smtpsink.crt"
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
 xvfb-run -a mono "$runner" tests/bin/Debug/tests.dll -parallel none | tee "$work/xunit.log"

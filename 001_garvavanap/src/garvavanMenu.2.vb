@@ -399,6 +399,9 @@ Partial Public Class garvavanMenu
         pForm.Show()
         '
         sUserMail = ""
+        ' 訊息中心屬登出者: 下一位登入者重新開啟及讀取未讀筆數
+        clearMessage()
+        gMessageReadDate = 0
         ' The user id is cleared only after the save above, which reads sUserid.
         sUserid = ""
     End Sub

@@ -462,10 +462,10 @@ L1:
                             mySmtp2.Port = sSmtpPort
                             mySmtp2.EnableSsl = True
                         End If
-                        ' Order matters: UseDefaultCredentials = True is set before Credentials,
-                        ' so explicit user and password given below replace the default ones.
-                        ' Swapping these lines would drop the explicit credentials.
-                        mySmtp2.UseDefaultCredentials = True
+                        ' Order matters: the default credentials (what UseDefaultCredentials = True
+                        ' sets; Mono refuses that property) come first, so explicit user and
+                        ' password given below replace them.
+                        mySmtp2.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
 
 
                         If Len(sSmtpUid) > 0 Then

@@ -481,7 +481,7 @@ End Class
 Public Class numBox : Inherits textBox
     Public Sub New()
         TextAlign = HorizontalAlignment.Right
-        Me.ImeModeBase = Windows.Forms.ImeMode.Off
+        Me.ImeMode = Windows.Forms.ImeMode.Off
     End Sub
 
     Public replaceMk As Integer = 0

@@ -1,0 +1,84 @@
+Imports System.Reflection
+Imports System.Text.RegularExpressions
+Imports garvavan.ap
+
+' 郵件: 系統郵件設定 (std10 sys0) 指向 SMTP 替代伺服器 (tests/run.sh 啟動), 訊息中心 (stn11/stn12)
+Public Class MailTests
+    Friend Shared ReadOnly SinkPort As String = If(Environment.GetEnvironmentVariable("SMTPSINK_PORT"), "15330")
+    Friend Shared ReadOnly SinkDir As String = If(Environment.GetEnvironmentVariable("SMTPSINK_DIR"), Path.Combine(Path.GetTempPath(), "mail"))
+
+    ' 系統郵件設定: sys0.email = "地址|主機:埠" (指定埠即用 SSL)
+    Friend Shared Sub SeedMailSettings()
+        LoginTests.Query("delete from std10 where userid='sys0'; insert into std10 (userid,username,email,status,wrktext) values ('sys0',N'統計資料庫系統','sys@mail.test|localhost:" & SinkPort & "',9,'')")
+        common.sSmtpId = ""
+    End Sub
+
+    ' 替代伺服器所存寄給 lTo 的郵件 (主旨及內文解碼), 最新者在前
+    Friend Shared Function SinkMails(lTo As String) As List(Of String)
+        Dim lList As New List(Of String)
+        For Each lFile In Directory.GetFiles(SinkDir, "*.eml").OrderByDescending(Function(x) x)
+            Dim lText As String = File.ReadAllText(lFile)
+            If Not lText.Contains("X-Envelope-To: <" & lTo & ">") Then Continue For
+            lText = Regex.Replace(lText, "=\?utf-8\?Q\?(.*?)\?=", Function(m) Text.Encoding.UTF8.GetString(Regex.Matches(m.Groups(1).Value, "=([0-9A-F]{2})|(.)").Cast(Of Match).Select(Function(x) If(x.Groups(1).Success, Convert.ToByte(x.Groups(1).Value, 16), CByte(AscW(x.Groups(2).Value)))).ToArray))
+            lText = Regex.Replace(lText, "=\?utf-8\?B\?(.*?)\?=", Function(m) Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Groups(1).Value)))
+            Dim lBody = Regex.Match(lText, "Content-Transfer-Encoding: base64\r\n\r\n([A-Za-z0-9+/=\r\n]+)")
+            If lBody.Success Then lText &= Text.Encoding.UTF8.GetString(Convert.FromBase64String(lBody.Groups(1).Value.Replace(vbCrLf, "")))
+            lList.Add(lText)
+        Next
+        Return lList
+    End Function
+
+    Private Shared Sub SeedUser(lUser As String, lName As String)
+        LoginTests.Query("delete from std10 where userid='" & lUser & "'")
+        LoginTests.Query("insert into std10 (userid,username,pwd,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
+              "('" & lUser & "',N'" & lName & "','" & common.getQxeEncode(20, "Pwd#2026") & "','','A01','" & lUser & "@mail.test',0,'',0,0,0,0,'','','')")
+    End Sub
+
+    Private Shared Sub Invoke(lForm As Object, lName As String, Optional lArg As Object = Nothing)
+        lForm.GetType.GetMethod(lName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, {lForm, If(lArg, EventArgs.Empty)})
+    End Sub
+
+    <Fact>
+    Public Sub MessageSentToTwoRecipientsLandsInTheSinkInStn11AndInTheInbox()
+        SeedMailSettings()
+        SeedUser("ms1", "寄件人") : SeedUser("mr1", "收件甲") : SeedUser("mr2", "收件乙")
+        LoginTests.Query("delete from stn11 where sendid='ms1'; delete from stn12 where sendkind=1")
+        Dim lFile As String = Path.Combine(Path.GetTempPath(), "附件1.txt")
+        File.WriteAllText(lFile, "附件內容")
+
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("ms1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Dim lMsg As garvavanMessage = subCom.messageForm
+        Invoke(lMsg, "cmdAdd_Click")
+        lMsg.recnm.Text = "收件甲(mr1@mail.test)、收件乙(mr2@mail.test)"
+        lMsg.subject.Text = "會議通知"
+        lMsg.msgText.Text = "明天開會"
+        lMsg.subFile = {"", lFile}
+        lMsg.subMax = 1
+        Invoke(lMsg, "CmdExe_Click")
+
+        Assert.Equal(2, CInt(LoginTests.Query("select count(*) from stn11 where sendid='ms1' and sendkind=1 and subject=N'會議通知'")))
+        Assert.Equal(2, CInt(LoginTests.Query("select count(*) from stn12 where sendkind=1 and filname=N'附件1.txt'")))
+        Dim lSent = SinkMails("mr2@mail.test")
+        Assert.NotEmpty(lSent)
+        Assert.Contains("會議通知", lSent(0))
+        Assert.Contains("X-Envelope-To: <mr1@mail.test>", lSent(0))
+        Assert.Contains("附件1.txt", lSent(0))
+        lMsg.readMailBox(20)
+        Assert.Equal(2, lMsg.mailGrid.RowCount)
+
+        Invoke(lMenu, "cmdEnd_Click")
+        Using lMsg
+        End Using
+        File.Delete(common.getWorkPath() & "附件1.txt")
+        lMenu = LoginTests.TryLogin("mr1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        lMsg = subCom.messageForm
+        lMsg.readMailBox(10)
+        Assert.Equal(1, lMsg.mailGrid.RowCount)
+        Assert.Equal("會議通知", lMsg.subject.Text)
+        Assert.Equal("附件1.txt", lMsg.attachFile.Text)
+        Assert.Equal("附件內容", File.ReadAllText(common.getWorkPath() & "附件1.txt"))
+        subCom.messageForm.Dispose()
+    End Sub
+End Class

@@ -38,6 +38,48 @@ Public Class MailTests
         lForm.GetType.GetMethod(lName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, {lForm, If(lArg, EventArgs.Empty)})
     End Sub
 
+    ' 執行 lAction, 以第一個按鈕 (是/確定) 關閉其間出現的訊息框, 傳回各訊息
+    Private Shared Function Answer(lAction As Action) As List(Of String)
+        Dim lShown As New List(Of String)
+        Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
+        AddHandler lTimer.Tick, Sub()
+                                    For Each lBox As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToArray
+                                        If lBox.GetType.Name.Contains("MessageBox") Then
+                                            lShown.Add(CStr(lBox.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lBox)))
+                                            lBox.Controls.OfType(Of System.Windows.Forms.Button).OrderBy(Function(x) x.Left).First.PerformClick()
+                                        End If
+                                    Next
+                                End Sub
+        lTimer.Start()
+        lAction()
+        lTimer.Stop()
+        Return lShown
+    End Function
+
+    <Fact>
+    Public Sub ForgotPasswordMailsTheResetNoticeOnlyToTheAddressOnFile()
+        SeedMailSettings()
+        SeedUser("fp1", "忘記者")
+        LoginTests.Query("delete from stn11 where recmail='fp1@mail.test'")
+        Dim lDir As String = Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(lDir)
+        File.WriteAllText(Path.Combine(lDir, "statislist.xml"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml")).Replace("14330", LoginTests.Port))
+        ChDir(lDir)
+        Using lForm As New valsaNor
+            lForm.valsaNor_Load(lForm, EventArgs.Empty)
+            Invoke(lForm, "cmdForget_Click")
+            lForm.userid2.Text = "fp1"
+            lForm.email.Text = "other@mail.test"
+            Assert.Equal({"帳號或E-Mail錯誤 !"}, Answer(Sub() Invoke(lForm, "cmdForget2_Click")))
+            Assert.Equal(0, CInt(LoginTests.Query("select count(*) from stn11 where recmail='fp1@mail.test'")))
+
+            lForm.email.Text = "fp1@mail.test"
+            Assert.Equal({"密碼重設通知，已傳送至你的 E-Mail信箱。"}, Answer(Sub() Invoke(lForm, "cmdForget2_Click")))
+            Assert.Equal(1, CInt(LoginTests.Query("select count(*) from stn11 where recmail='fp1@mail.test' and subject like N'%密碼重設%'")))
+            Assert.Contains("點選忘記密碼", SinkMails("fp1@mail.test").Single)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub MessageSentToTwoRecipientsLandsInTheSinkInStn11AndInTheInbox()
         SeedMailSettings()
@@ -80,5 +122,59 @@ Public Class MailTests
         Assert.Equal("附件1.txt", lMsg.attachFile.Text)
         Assert.Equal("附件內容", File.ReadAllText(common.getWorkPath() & "附件1.txt"))
         subCom.messageForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DraftIsSavedAndReadBackFromTheDraftBox()
+        SeedUser("md1", "草稿者")
+        LoginTests.Query("delete from stn11 where sendid='md1'")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("md1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            Invoke(lMsg, "cmdAdd_Click")
+            lMsg.recnm.Text = "收件甲(mr1@mail.test)"
+            lMsg.subject.Text = "草稿主旨"
+            lMsg.msgText.Text = "尚未完成"
+            Invoke(lMsg, "cmdSave_Click")
+            Invoke(lMsg, "cmdAdd_Click")
+            lMsg.readMailBox(90)
+            Assert.Equal(1, lMsg.mailGrid.RowCount)
+            Assert.Equal("收件甲(mr1@mail.test)", lMsg.recnm.Text)
+            Assert.Equal("草稿主旨", lMsg.subject.Text)
+            Assert.Equal("尚未完成", lMsg.msgText.Text)
+            Assert.Equal(9, CInt(LoginTests.Query("select sendkind from stn11 where sendid='md1'")))
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PickerAddsUnitsToTheRecipientsAlreadyWritten()
+        SeedUser("mp1", "選取者")
+        LoginTests.Query("delete from stc01 where orgid in ('X01','X02'); insert into stc01 (orgid,chiname,ipmail) values ('X01',N'甲單位','a@mail.test'),('X02',N'乙單位','b1@mail.test|b2@mail.test')")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("mp1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            Invoke(lMsg, "cmdAdd_Click")
+            lMsg.recnm.Text = "甲單位(a@mail.test)"
+            Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
+            AddHandler lTimer.Tick, Sub()
+                                        Dim lPick = System.Windows.Forms.Application.OpenForms.OfType(Of sdMailList).FirstOrDefault
+                                        If lPick Is Nothing OrElse Not lPick.Visible Then Exit Sub
+                                        lTimer.Stop()
+                                        Assert.Equal("甲單位(a@mail.test)", lPick.selOrg.Nodes(0).Text)
+                                        lPick.treeOrg.SelectedNode = lPick.treeOrg.Nodes("X02").Nodes("X0202")
+                                        Invoke(lPick, "cmdRtn_Click")
+                                    End Sub
+            lTimer.Start()
+            common.sshowMsg = 0
+            Try
+                Invoke(lMsg, "recnm_Click")
+            Finally
+                common.sshowMsg = 1
+                lTimer.Stop()
+            End Try
+            Assert.Equal("甲單位(a@mail.test)、乙單位(b2@mail.test)", lMsg.recnm.Text)
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
     End Sub
 End Class

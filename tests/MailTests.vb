@@ -99,7 +99,7 @@ Public Class MailTests
         lMsg.subMax = 1
         Invoke(lMsg, "CmdExe_Click")
 
-        Assert.Equal(2, CInt(LoginTests.Query("select count(*) from stn11 where sendid='ms1' and sendkind=1 and subject=N'會議通知'")))
+        Assert.Equal(2, CInt(LoginTests.Query("select count(*) from stn11 where sendid='ms1' and sendkind=1 and subject=N'會議通知' and sendnm=N'寄件人'")))
         Assert.Equal(2, CInt(LoginTests.Query("select count(*) from stn12 where sendkind=1 and filname=N'附件1.txt'")))
         Dim lSent = SinkMails("mr2@mail.test")
         Assert.NotEmpty(lSent)
@@ -174,6 +174,7 @@ Public Class MailTests
                 lTimer.Stop()
             End Try
             Assert.Equal("甲單位(a@mail.test)、乙單位(b2@mail.test)", lMsg.recnm.Text)
+            Assert.True(lMsg.Enabled)
             Invoke(lMenu, "cmdEnd_Click")
         End Using
     End Sub

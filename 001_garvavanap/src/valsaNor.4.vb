@@ -96,6 +96,7 @@ Partial Public Class valsaNor
         If gLgMk > 0 Then logMsg = logMsg + " " + gX01 + "=1 "
         If Len(curDb.parm) > 0 Then logMsg = logMsg + " " & curDb.parm
         sLogFirst = 0   '每次登入都寫入登入紀錄 (目錄在同一程式中開啟)
+        getUserName()   '使用者名稱, 單位信箱及權限 (目錄在同一程式中, 如 sysInit)
         setLogin()
         loadSysMenu()
         loginMenu.setLoginForm(Me, loginMsg)

@@ -291,8 +291,8 @@ Partial Class comDate
     Friend WithEvents prvYear As System.Windows.Forms.Label
     Friend WithEvents curYear As System.Windows.Forms.Label
     Friend WithEvents nextYear As System.Windows.Forms.Label
-    Friend WithEvents Label1 As Label
-    Friend WithEvents Label2 As Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents dateGrid1 As DataGridView
     Friend WithEvents setToday As System.Windows.Forms.Label
     Friend WithEvents clearDate As System.Windows.Forms.Label

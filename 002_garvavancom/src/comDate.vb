@@ -77,10 +77,9 @@ Public Class comDate
         Else
             comDateObj.Left = lcol - comDateObj.Width - 5
         End If
+        ' Not shown before ShowDialog: a form shown once stays among the open forms, and Mono's
+        ' ShowDialog then disables it with them (the calendar ignored every click).
         comDateObj.TopMost = True
-        comDateObj.Show()
-        comDateObj.Focus()
-        comDateObj.Hide()
         comDateObj.TopMost = False
         If sshowMsg = 0 Then comDateObj.ShowDialog()
         ' Cancel leaves gRtnDate at the value read in, so the text is rewritten in formatted form.
@@ -638,7 +637,7 @@ ErrTab:
 
     Private Sub setToday_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles setToday.Click
         gRtnDate = sDate
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
         If gParent IsNot Nothing Then gParent.show()
     End Sub
 
@@ -667,7 +666,7 @@ ErrTab:
         If e.ColumnIndex <= 0 OrElse e.RowIndex < 0 OrElse gDateAry(e.RowIndex, e.ColumnIndex) <= 0 Then
         Else
             gRtnDate = gDateAry(e.RowIndex, e.ColumnIndex)
-            Me.Hide()
+            Me.DialogResult = DialogResult.OK
             If gParent IsNot Nothing Then gParent.show()
         End If
     End Sub
@@ -730,7 +729,8 @@ ErrTab:
         End If
     End Sub
     Public Sub hideMe()
-        Me.Hide()
+        ' Ends the dialog (ending it with Hide leaves the caller disabled under Mono).
+        Me.DialogResult = DialogResult.OK
         If gParent IsNot Nothing Then gParent.show()
     End Sub
 

@@ -4,13 +4,14 @@ Public Class sdAttach
 
     Private Sub cmdExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit.Click
         rtnVal = 0
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub cmdRtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRtn.Click
-        ' Hide rather than close keeps the form and its tree readable after ShowDialog returns.
+        ' Ending the dialog keeps the form and its tree readable after ShowDialog returns (Hide
+        ' would too, but Mono then leaves the caller disabled).
         rtnVal = 1
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub addBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles addBtn.Click

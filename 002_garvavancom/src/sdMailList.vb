@@ -38,8 +38,9 @@ Public Class sdMailList
     Private Sub cmdRtn_Click(sender As System.Object, e As System.EventArgs) Handles cmdRtn.Click
         rtnMode = 1
         selOrg.getTree(0, selItem)
-        ' Hide keeps the form and its loaded tree for reuse; readMk then skips reloading.
-        Hide()
+        ' Ending the dialog (as Hide does, but Mono then leaves the caller disabled) keeps the form
+        ' and its loaded tree for reuse; readMk then skips reloading.
+        DialogResult = DialogResult.OK
     End Sub
 
     Public Function selectMail(lRecNm As String) As String
@@ -166,6 +167,6 @@ Public Class sdMailList
 
     Private Sub cmdExit_Click(sender As System.Object, e As System.EventArgs) Handles cmdExit.Click
         rtnMode = 0
-        Hide()
+        DialogResult = DialogResult.Cancel
     End Sub
 End Class

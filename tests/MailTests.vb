@@ -178,4 +178,35 @@ Public Class MailTests
             Invoke(lMenu, "cmdEnd_Click")
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DateBoxTakesTheDayPickedInTheCalendar()
+        SeedUser("mc1", "日曆者")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("mc1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            Dim lPicked As Integer = 0, lUsable As Boolean = False
+            Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
+            AddHandler lTimer.Tick, Sub()
+                                        If comDate.comDateObj Is Nothing OrElse Not comDate.comDateObj.Visible Then Exit Sub
+                                        lTimer.Stop()
+                                        lUsable = comDate.comDateObj.Enabled
+                                        Dim lCol As Integer = Enumerable.Range(1, 7).First(Function(c) comDate.gDateAry(0, c) > 0)
+                                        lPicked = comDate.gDateAry(0, lCol)
+                                        Invoke(comDate.comDateObj, "dateGrid1_CellClick", New System.Windows.Forms.DataGridViewCellEventArgs(lCol, 0))
+                                    End Sub
+            lTimer.Start()
+            common.sshowMsg = 0
+            Try
+                Invoke(lMsg.senddt, "dateBox_MouseClick", New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 5, 5, 0))
+            Finally
+                common.sshowMsg = 1
+                lTimer.Stop()
+            End Try
+            Assert.True(lUsable)
+            Assert.Equal(common.setDateFormat(lPicked), lMsg.senddt.Text)
+            Assert.True(lMsg.Enabled)
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+    End Sub
 End Class

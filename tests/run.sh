@@ -18,6 +18,7 @@ mono stubs/Smtp/bin/Debug/smtpsink.exe $SMTPSINK_PORT "$SMTPSINK_DIR" > "$work/s
 sink=$!
 trap 'kill $stub $sink 2>/dev/null || true' EXIT
 sleep 2
+for i in $(seq 50); do [ -e "$SMTPSINK_DIR/smtpsink.crt" ] && break; sleep 0.2; done
 cert-sync --quiet --user "$SMTPSINK_DIR/smtpsink.crt"
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e

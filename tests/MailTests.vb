@@ -65,6 +65,7 @@ Public Class MailTests
         Directory.CreateDirectory(lDir)
         File.WriteAllText(Path.Combine(lDir, "statislist.xml"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml")).Replace("14330", LoginTests.Port))
         ChDir(lDir)
+        Dim lKept As Integer = SinkMails("fp1@mail.test").Count
         Using lForm As New valsaNor
             lForm.valsaNor_Load(lForm, EventArgs.Empty)
             Invoke(lForm, "cmdForget_Click")
@@ -72,11 +73,13 @@ Public Class MailTests
             lForm.email.Text = "other@mail.test"
             Assert.Equal({"帳號或E-Mail錯誤 !"}, Answer(Sub() Invoke(lForm, "cmdForget2_Click")))
             Assert.Equal(0, CInt(LoginTests.Query("select count(*) from stn11 where recmail='fp1@mail.test'")))
+            Assert.Equal(lKept, SinkMails("fp1@mail.test").Count)
 
             lForm.email.Text = "fp1@mail.test"
             Assert.Equal({"密碼重設通知，已傳送至你的 E-Mail信箱。"}, Answer(Sub() Invoke(lForm, "cmdForget2_Click")))
             Assert.Equal(1, CInt(LoginTests.Query("select count(*) from stn11 where recmail='fp1@mail.test' and subject like N'%密碼重設%'")))
-            Assert.Contains("點選忘記密碼", SinkMails("fp1@mail.test").Single)
+            Assert.Equal(lKept + 1, SinkMails("fp1@mail.test").Count)
+            Assert.Contains("點選忘記密碼", SinkMails("fp1@mail.test")(0))
         End Using
     End Sub
 
@@ -110,8 +113,7 @@ Public Class MailTests
         Assert.Equal(2, lMsg.mailGrid.RowCount)
 
         Invoke(lMenu, "cmdEnd_Click")
-        Using lMsg
-        End Using
+        lMsg.Dispose()
         File.Delete(common.getWorkPath() & "附件1.txt")
         lMenu = LoginTests.TryLogin("mr1", "Pwd#2026").loginMenu
         Invoke(lMenu, "sendMsg_DoubleClick")
@@ -156,12 +158,13 @@ Public Class MailTests
         Using lMsg As garvavanMessage = subCom.messageForm
             Invoke(lMsg, "cmdAdd_Click")
             lMsg.recnm.Text = "甲單位(a@mail.test)"
+            Dim lListed As String = ""
             Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
             AddHandler lTimer.Tick, Sub()
                                         Dim lPick = System.Windows.Forms.Application.OpenForms.OfType(Of sdMailList).FirstOrDefault
                                         If lPick Is Nothing OrElse Not lPick.Visible Then Exit Sub
                                         lTimer.Stop()
-                                        Assert.Equal("甲單位(a@mail.test)", lPick.selOrg.Nodes(0).Text)
+                                        lListed = lPick.selOrg.Nodes(0).Text
                                         lPick.treeOrg.SelectedNode = lPick.treeOrg.Nodes("X02").Nodes("X0202")
                                         Invoke(lPick, "cmdRtn_Click")
                                     End Sub
@@ -173,6 +176,7 @@ Public Class MailTests
                 common.sshowMsg = 1
                 lTimer.Stop()
             End Try
+            Assert.Equal("甲單位(a@mail.test)", lListed)
             Assert.Equal("甲單位(a@mail.test)、乙單位(b2@mail.test)", lMsg.recnm.Text)
             Assert.True(lMsg.Enabled)
             Invoke(lMenu, "cmdEnd_Click")

@@ -1,0 +1,216 @@
+Imports System.Reflection
+Imports System.Text.RegularExpressions
+Imports garvavan.ap
+
+' 郵件: 系統郵件設定 (std10 sys0) 指向 SMTP 替代伺服器 (tests/run.sh 啟動), 訊息中心 (stn11/stn12)
+Public Class MailTests
+    Friend Shared ReadOnly SinkPort As String = If(Environment.GetEnvironmentVariable("SMTPSINK_PORT"), "15330")
+    Friend Shared ReadOnly SinkDir As String = If(Environment.GetEnvironmentVariable("SMTPSINK_DIR"), Path.Combine(Path.GetTempPath(), "mail"))
+
+    ' 系統郵件設定: sys0.email = "地址|主機:埠" (指定埠即用 SSL)
+    Friend Shared Sub SeedMailSettings()
+        LoginTests.Query("delete from std10 where userid='sys0'; insert into std10 (userid,username,email,status,wrktext) values ('sys0',N'統計資料庫系統','sys@mail.test|localhost:" & SinkPort & "',9,'')")
+        common.sSmtpId = ""
+    End Sub
+
+    ' 替代伺服器所存寄給 lTo 的郵件 (主旨及內文解碼), 最新者在前
+    Friend Shared Function SinkMails(lTo As String) As List(Of String)
+        Dim lList As New List(Of String)
+        For Each lFile In Directory.GetFiles(SinkDir, "*.eml").OrderByDescending(Function(x) x)
+            Dim lText As String = File.ReadAllText(lFile)
+            If Not lText.Contains("X-Envelope-To: <" & lTo & ">") Then Continue For
+            lText = Regex.Replace(lText, "=\?utf-8\?Q\?(.*?)\?=", Function(m) Text.Encoding.UTF8.GetString(Regex.Matches(m.Groups(1).Value, "=([0-9A-F]{2})|(.)").Cast(Of Match).Select(Function(x) If(x.Groups(1).Success, Convert.ToByte(x.Groups(1).Value, 16), CByte(AscW(x.Groups(2).Value)))).ToArray))
+            lText = Regex.Replace(lText, "=\?utf-8\?B\?(.*?)\?=", Function(m) Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Groups(1).Value)))
+            Dim lBody = Regex.Match(lText, "Content-Transfer-Encoding: base64\r\n\r\n([A-Za-z0-9+/=\r\n]+)")
+            If lBody.Success Then lText &= Text.Encoding.UTF8.GetString(Convert.FromBase64String(lBody.Groups(1).Value.Replace(vbCrLf, "")))
+            lList.Add(lText)
+        Next
+        Return lList
+    End Function
+
+    Private Shared Sub SeedUser(lUser As String, lName As String)
+        LoginTests.Query("delete from std10 where userid='" & lUser & "'")
+        LoginTests.Query("insert into std10 (userid,username,pwd,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
+              "('" & lUser & "',N'" & lName & "','" & common.getQxeEncode(20, "Pwd#2026") & "','','A01','" & lUser & "@mail.test',0,'',0,0,0,0,'','','')")
+    End Sub
+
+    Private Shared Sub Invoke(lForm As Object, lName As String, Optional lArg As Object = Nothing)
+        lForm.GetType.GetMethod(lName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, {lForm, If(lArg, EventArgs.Empty)})
+    End Sub
+
+    ' 執行 lAction, 以第一個按鈕 (是/確定) 關閉其間出現的訊息框, 傳回各訊息
+    Private Shared Function Answer(lAction As Action) As List(Of String)
+        Dim lShown As New List(Of String)
+        Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
+        AddHandler lTimer.Tick, Sub()
+                                    For Each lBox As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToArray
+                                        If lBox.GetType.Name.Contains("MessageBox") Then
+                                            lShown.Add(CStr(lBox.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lBox)))
+                                            lBox.Controls.OfType(Of System.Windows.Forms.Button).OrderBy(Function(x) x.Left).First.PerformClick()
+                                        End If
+                                    Next
+                                End Sub
+        lTimer.Start()
+        lAction()
+        lTimer.Stop()
+        Return lShown
+    End Function
+
+    <Fact>
+    Public Sub ForgotPasswordMailsTheResetNoticeOnlyToTheAddressOnFile()
+        SeedMailSettings()
+        SeedUser("fp1", "忘記者")
+        LoginTests.Query("delete from stn11 where recmail='fp1@mail.test'")
+        Dim lDir As String = Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(lDir)
+        File.WriteAllText(Path.Combine(lDir, "statislist.xml"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml")).Replace("14330", LoginTests.Port))
+        ChDir(lDir)
+        Dim lKept As Integer = SinkMails("fp1@mail.test").Count
+        Using lForm As New valsaNor
+            lForm.valsaNor_Load(lForm, EventArgs.Empty)
+            Invoke(lForm, "cmdForget_Click")
+            lForm.userid2.Text = "fp1"
+            lForm.email.Text = "other@mail.test"
+            Assert.Equal({"帳號或E-Mail錯誤 !"}, Answer(Sub() Invoke(lForm, "cmdForget2_Click")))
+            Assert.Equal(0, CInt(LoginTests.Query("select count(*) from stn11 where recmail='fp1@mail.test'")))
+            Assert.Equal(lKept, SinkMails("fp1@mail.test").Count)
+
+            lForm.email.Text = "fp1@mail.test"
+            Assert.Equal({"密碼重設通知，已傳送至你的 E-Mail信箱。"}, Answer(Sub() Invoke(lForm, "cmdForget2_Click")))
+            Assert.Equal(1, CInt(LoginTests.Query("select count(*) from stn11 where recmail='fp1@mail.test' and subject like N'%密碼重設%'")))
+            Assert.Equal(lKept + 1, SinkMails("fp1@mail.test").Count)
+            Assert.Contains("點選忘記密碼", SinkMails("fp1@mail.test")(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MessageSentToTwoRecipientsLandsInTheSinkInStn11AndInTheInbox()
+        SeedMailSettings()
+        SeedUser("ms1", "寄件人") : SeedUser("mr1", "收件甲") : SeedUser("mr2", "收件乙")
+        LoginTests.Query("delete from stn11 where sendid='ms1'; delete from stn12 where sendkind=1")
+        Dim lFile As String = Path.Combine(Path.GetTempPath(), "附件1.txt")
+        File.WriteAllText(lFile, "附件內容")
+
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("ms1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Dim lMsg As garvavanMessage = subCom.messageForm
+        Invoke(lMsg, "cmdAdd_Click")
+        lMsg.recnm.Text = "收件甲(mr1@mail.test)、收件乙(mr2@mail.test)"
+        lMsg.subject.Text = "會議通知"
+        lMsg.msgText.Text = "明天開會"
+        lMsg.subFile = {"", lFile}
+        lMsg.subMax = 1
+        Invoke(lMsg, "CmdExe_Click")
+
+        Assert.Equal(2, CInt(LoginTests.Query("select count(*) from stn11 where sendid='ms1' and sendkind=1 and subject=N'會議通知' and sendnm=N'寄件人'")))
+        Assert.Equal(2, CInt(LoginTests.Query("select count(*) from stn12 where sendkind=1 and filname=N'附件1.txt'")))
+        Dim lSent = SinkMails("mr2@mail.test")
+        Assert.NotEmpty(lSent)
+        Assert.Contains("會議通知", lSent(0))
+        Assert.Contains("X-Envelope-To: <mr1@mail.test>", lSent(0))
+        Assert.Contains("附件1.txt", lSent(0))
+        lMsg.readMailBox(20)
+        Assert.Equal(2, lMsg.mailGrid.RowCount)
+
+        Invoke(lMenu, "cmdEnd_Click")
+        lMsg.Dispose()
+        File.Delete(common.getWorkPath() & "附件1.txt")
+        lMenu = LoginTests.TryLogin("mr1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        lMsg = subCom.messageForm
+        lMsg.readMailBox(10)
+        Assert.Equal(1, lMsg.mailGrid.RowCount)
+        Assert.Equal("會議通知", lMsg.subject.Text)
+        Assert.Equal("附件1.txt", lMsg.attachFile.Text)
+        Assert.Equal("附件內容", File.ReadAllText(common.getWorkPath() & "附件1.txt"))
+        subCom.messageForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DraftIsSavedAndReadBackFromTheDraftBox()
+        SeedUser("md1", "草稿者")
+        LoginTests.Query("delete from stn11 where sendid='md1'")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("md1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            Invoke(lMsg, "cmdAdd_Click")
+            lMsg.recnm.Text = "收件甲(mr1@mail.test)"
+            lMsg.subject.Text = "草稿主旨"
+            lMsg.msgText.Text = "尚未完成"
+            Invoke(lMsg, "cmdSave_Click")
+            Invoke(lMsg, "cmdAdd_Click")
+            lMsg.readMailBox(90)
+            Assert.Equal(1, lMsg.mailGrid.RowCount)
+            Assert.Equal("收件甲(mr1@mail.test)", lMsg.recnm.Text)
+            Assert.Equal("草稿主旨", lMsg.subject.Text)
+            Assert.Equal("尚未完成", lMsg.msgText.Text)
+            Assert.Equal(9, CInt(LoginTests.Query("select sendkind from stn11 where sendid='md1'")))
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PickerAddsUnitsToTheRecipientsAlreadyWritten()
+        SeedUser("mp1", "選取者")
+        LoginTests.Query("delete from stc01 where orgid in ('X01','X02'); insert into stc01 (orgid,chiname,ipmail) values ('X01',N'甲單位','a@mail.test'),('X02',N'乙單位','b1@mail.test|b2@mail.test')")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("mp1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            Invoke(lMsg, "cmdAdd_Click")
+            lMsg.recnm.Text = "甲單位(a@mail.test)"
+            Dim lListed As String = ""
+            Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
+            AddHandler lTimer.Tick, Sub()
+                                        Dim lPick = System.Windows.Forms.Application.OpenForms.OfType(Of sdMailList).FirstOrDefault
+                                        If lPick Is Nothing OrElse Not lPick.Visible Then Exit Sub
+                                        lTimer.Stop()
+                                        lListed = lPick.selOrg.Nodes(0).Text
+                                        lPick.treeOrg.SelectedNode = lPick.treeOrg.Nodes("X02").Nodes("X0202")
+                                        Invoke(lPick, "cmdRtn_Click")
+                                    End Sub
+            lTimer.Start()
+            common.sshowMsg = 0
+            Try
+                Invoke(lMsg, "recnm_Click")
+            Finally
+                common.sshowMsg = 1
+                lTimer.Stop()
+            End Try
+            Assert.Equal("甲單位(a@mail.test)", lListed)
+            Assert.Equal("甲單位(a@mail.test)、乙單位(b2@mail.test)", lMsg.recnm.Text)
+            Assert.True(lMsg.Enabled)
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DateBoxTakesTheDayPickedInTheCalendar()
+        SeedUser("mc1", "日曆者")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("mc1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            Dim lPicked As Integer = 0, lUsable As Boolean = False
+            Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
+            AddHandler lTimer.Tick, Sub()
+                                        If comDate.comDateObj Is Nothing OrElse Not comDate.comDateObj.Visible Then Exit Sub
+                                        lTimer.Stop()
+                                        lUsable = comDate.comDateObj.Enabled
+                                        Dim lCol As Integer = Enumerable.Range(1, 7).First(Function(c) comDate.gDateAry(0, c) > 0)
+                                        lPicked = comDate.gDateAry(0, lCol)
+                                        Invoke(comDate.comDateObj, "dateGrid1_CellClick", New System.Windows.Forms.DataGridViewCellEventArgs(lCol, 0))
+                                    End Sub
+            lTimer.Start()
+            common.sshowMsg = 0
+            Try
+                Invoke(lMsg.senddt, "dateBox_MouseClick", New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 5, 5, 0))
+            Finally
+                common.sshowMsg = 1
+                lTimer.Stop()
+            End Try
+            Assert.True(lUsable)
+            Assert.Equal(common.setDateFormat(lPicked), lMsg.senddt.Text)
+            Assert.True(lMsg.Enabled)
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+    End Sub
+End Class

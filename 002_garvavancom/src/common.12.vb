@@ -92,15 +92,19 @@ Partial Public Class common
     End Sub
 
     ''' <summary>
-    ''' 編碼: 2 還原設定字串 (隱藏字串原樣傳回), 10/21 加密, 20 密碼儲存格式。
+    ''' 編碼: 2 還原設定字串 (隱藏字串原樣傳回, 21 所編 "~#" 開頭者還原), 10/21 加密, 20 密碼儲存格式。
+    ''' 21 供程式參數檔 (apShell 的 ifile=): 寫檔時去掉前置 "~#", getDecodeCmd 補回後以 2 還原。
     ''' </summary>
     Public Shared Function getQxeEncode(lKind As Integer, lSou As String) As String
         Select Case lKind
             Case 20
                 Return getEncryptSha(lSou)
-            Case 10, 21
+            Case 10
                 Return getEncrypt(lSou, "")
+            Case 21
+                Return "~#" & getEncrypt(lSou, "")
             Case Else
+                If Mid(lSou & "", 1, 2) = "~#" Then Return getDecrypt(Mid(lSou, 3), "")
                 Return lSou
         End Select
     End Function

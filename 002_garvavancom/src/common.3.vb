@@ -6,8 +6,8 @@ Partial Public Class common
 
     Public Shared sUnitMode As Integer         '   程式單位
     Public Shared sDefFontName, sDefEngFont, sDefNumFont As String
-    Public Shared sPgmValueMark() As Integer
-    Public Shared sPgmData() As String
+    Public Shared sPgmValueMark(10) As Integer
+    Public Shared sPgmData(10) As String
     Public Shared sPgmMark As Integer
     Public Shared sServerDate As Integer
 

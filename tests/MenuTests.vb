@@ -13,7 +13,7 @@ Public Class MenuTests
         LoginTests.Query("insert into std01 (funid,content) values ('m9',N'{33SSP" & Format(Menu.Length, "000") & Menu & "')")
     End Sub
 
-    Private Shared Sub Click(lMenu As garvavanMenu, lIdx As Integer)
+    Friend Shared Sub Click(lMenu As garvavanMenu, lIdx As Integer)
         Dim lCmd As Object = lMenu.mainFlow.Controls("maincmd" & lIdx)
         GetType(garvavanMenu).GetMethod("mainCmd1_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lMenu, {lCmd, New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)})
     End Sub

@@ -7,6 +7,7 @@ export TEMP=${TEMP:-/tmp}
 dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
 dotnet build tests/storeprog/storeprog.vbproj -nologo -v q
+dotnet build examples/sdexample/sdexample.vbproj -nologo -v q
 work=$(mktemp -d)
 export SQLSTUB_PORT=${SQLSTUB_PORT:-14330}
 mono stubs/SqlServer/bin/Debug/sqlstub.exe $SQLSTUB_PORT "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &

@@ -213,6 +213,9 @@ Partial Public Class common
             parm = Mid(GetPgmName, na) & parm
             GetPgmName = Mid(GetPgmName, 1, na - 1)
         End If
+        ' The program path takes this system's folder separator, so that under Mono a program
+        ' finds the libraries beside it (unchanged on Windows).
+        GetPgmName = Replace(GetPgmName, "\", IO.Path.DirectorySeparatorChar)
         Dim pgmType As Integer
         Dim pgmFile As String
         ' These markers are dropped from the incoming parameters. The space appended after each

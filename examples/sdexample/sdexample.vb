@@ -34,6 +34,8 @@ Public Class sdexample
 
     Private Sub sdexample_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         runJob()
+        ' 批次執行 (auto=1): 作業後結束
+        If common.gAutoMark > 0 Then common.sysPgmEnd()
     End Sub
 
     Private Sub sdexample_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing

@@ -18,6 +18,7 @@ Module Seed
             Dim lPart() As String = Split(lItem, "|")
             lMenu &= "80|sdexample" & If(lPart(0) = "", "", " job=" & lPart(0)) & "|" & lPart(1) & "|||||||0||||!"
         Next
+        lMenu &= "90|end|結束|||||||0||||!"
         replace("std01", "funid='demo'", "insert into std01 (funid,content) values ('demo',@p0)", memo("SSP", lMenu))
 
         ' 程式庫: 範例程式及其所需檔案 (登入時依下載清單取得)

@@ -8,6 +8,12 @@ dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
 dotnet build tests/storeprog/storeprog.vbproj -nologo -v q
 dotnet build examples/sdexample/sdexample.vbproj -nologo -v q
+# Printer stand-in for print preview (Mono needs an installed printer): CUPS with Debian's cups-pdf
+if command -v cupsd >/dev/null && ! lpstat -d 2>/dev/null | grep -q "destination:"; then
+  lpstat -r 2>/dev/null | grep -q "is running" || /usr/sbin/cupsd
+  for i in 1 2 3 4 5; do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 1; done
+  lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_noopt.ppd 2>/dev/null && lpadmin -d PDF
+fi
 work=$(mktemp -d)
 export SQLSTUB_PORT=${SQLSTUB_PORT:-14330}
 mono stubs/SqlServer/bin/Debug/sqlstub.exe $SQLSTUB_PORT "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &

@@ -525,6 +525,11 @@ Public Class sysPrint
             If gPrtDefWidth < .PrintableArea.Width Then
                 gPrtDefWidth = .PrintableArea.Width
             End If
+            ' Mono reports an empty printable area; the paper size stands in for it there.
+            If .PrintableArea.Height = 0 Then
+                If gPrtDefHeight < .PaperSize.Height Then gPrtDefHeight = .PaperSize.Height
+                If gPrtDefWidth < .PaperSize.Width Then gPrtDefWidth = .PaperSize.Width
+            End If
         End With
 
         PrintDoc.DocumentName = sPageHead
@@ -2586,7 +2591,8 @@ L9:     sysStdMsg("E000", csgn & ":" & Err.Description)
 
             g1.Clear(Color.White)
             printGraphic(g1, i)
-            myImage.Save(sWorkPath & sPageFile(i) & ".jpg", ImgCodecInfo, myEncoderParameters)
+            ' GDI+ takes the path as given, so the folder separator is this system's (Mono).
+            myImage.Save(Replace(sWorkPath & sPageFile(i) & ".jpg", "\", IO.Path.DirectorySeparatorChar), ImgCodecInfo, myEncoderParameters)
             ImgHeight = sPageHeight(i) / sPrtRate * trate + 10
             ImgWidth = sPageWidth(i) / sPrtRate * trate + 10
             Dim myImageh As New Bitmap(ImgWidth, ImgHeight)
@@ -2597,7 +2603,7 @@ L9:     sysStdMsg("E000", csgn & ":" & Err.Description)
             gSizeRt = orgSizeRt * trate
             sPrtRate = orgPrtRate / trate
             printGraphic(g1h, i)
-            myImageh.Save(sWorkPath & sPageFile(i) & "_h.jpg", ImgCodecInfo, myEncoderParameters)
+            myImageh.Save(Replace(sWorkPath & sPageFile(i) & "_h.jpg", "\", IO.Path.DirectorySeparatorChar), ImgCodecInfo, myEncoderParameters)
 
         Next
         ' Restores zoom and rate so later printing is unaffected.

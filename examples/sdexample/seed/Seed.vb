@@ -30,7 +30,8 @@ Module Seed
             Select Case LCase(Path.GetExtension(lName))
                 Case ".exe", ".dll"
                     exec("delete from stv01 where pgmid=@p0", lName)
-                    exec("insert into stv01 (pgmid,ver,content1) values (@p0,'1',@p1)", lName, File.ReadAllBytes(lFile))
+                    ' 新版號: 工作目錄中先前取得的檔案會換成這一版
+                    exec("insert into stv01 (pgmid,ver,content1) values (@p0,@p1,@p2)", lName, Format(Now, "MMddHHmmss"), File.ReadAllBytes(lFile))
                     If LCase(lName) <> "sdexample.exe" Then lXml.Append("  <download><pgmid>").Append(lName).Append("</pgmid></download>").AppendLine()
             End Select
         Next

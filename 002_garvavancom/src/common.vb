@@ -30,7 +30,7 @@ Partial Public Class common
     Public Shared sSecMark As Integer
     Public Shared sSysMark As Integer
     Public Shared sDate As Integer
-    Public Shared sRtnMark As String
+    Public Shared sRtnMark As String = vbCrLf
     Public Shared SQueryNm As String
     Public Shared SQueryMark As String
     Public Shared Sub getUserName()

@@ -79,7 +79,7 @@ Module Seed
         ' 內容 (sdContent): 本單位 1-1-1-1 的說明
         exec("delete from aam02 where term=1 and session1=1 and seq=1 and srl=1 and unit_id='A01'")
         exec("insert into aam02 (term,session1,seq,srl,unit_id,organ_id,type,type_seq,content,post_mk,fname,user_id,trans_date) values (1,1,1,1,'A01','A01',1,1,@p0,0,'','demo',0)",
-             "一、工業產值資料說明" & vbCr & "（一）資料來源: 各機關按月填報。" & vbCr & "（二）單位: 千元。")
+             "一、工業產值資料說明" & vbCrLf & "（一）資料來源: 各機關按月填報。" & vbCrLf & "（二）單位: 千元。")
     End Sub
 
     Sub exec(lSql As String, ParamArray lParm() As Object)

@@ -27,6 +27,8 @@ Public Class LoginTests
         lForm.qxe.Text = lPwd
         lForm.verid.Text = GetType(valsaNor).GetField("gCurVerId", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lForm)
         GetType(valsaNor).GetMethod("loginProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, Nothing)
+        ' 登入畫面的訊息計時器會重設資料庫連線 (setDB), 不在這些測試之內
+        lForm.Timer1.Enabled = False
         Return lForm
     End Function
 

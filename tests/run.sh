@@ -3,7 +3,10 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
-export TEMP=${TEMP:-/tmp}
+work=$(mktemp -d)
+# The programs' work folder (common.getWorkPath): a fresh one, not shared with other runs
+export TEMP=${TEMP:-$work/tmp}
+mkdir -p "$TEMP"
 dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
 dotnet build tests/storeprog/storeprog.vbproj -nologo -v q
@@ -14,7 +17,6 @@ if command -v cupsd >/dev/null && ! lpstat -d 2>/dev/null | grep -q "destination
   for i in 1 2 3 4 5; do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 1; done
   lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_noopt.ppd 2>/dev/null && lpadmin -d PDF
 fi
-work=$(mktemp -d)
 export SQLSTUB_PORT=${SQLSTUB_PORT:-14330}
 mono stubs/SqlServer/bin/Debug/sqlstub.exe $SQLSTUB_PORT "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
 stub=$!

@@ -160,7 +160,7 @@ Public Class sdexample
         mainPanel.Controls.Add(gMove)
         Dim lLine As New garvavan.com.Label With {.Visible = False}, lMsg As New garvavan.com.Label With {.AutoSize = True}
         mainPanel.Controls.Add(lMsg)
-        gMove.setInit(mainPanel, New HScrollBar, New VScrollBar, New System.Windows.Forms.ListBox With {.Visible = False}, lLine, lLine, lLine, lLine, lMsg)
+        gMove.setInit(mainPanel, New HScrollBar, New VScrollBar, New garvavan.com.listBox With {.Visible = False}, lLine, lLine, lLine, lLine, lMsg)
         gMove.clearShow()
         comText.memoStart(5, lDt.Rows(0), "content")
         Do
@@ -176,10 +176,13 @@ Public Class sdexample
                     Exit Do
             End Select
         Loop
+        gMove.Visible = False
         AddHandler mainPanel.Paint, AddressOf gMove.paintData
+        ' 點選項目: 版面框套在項目上, 拖曳後再點選時寫回位置
         AddHandler mainPanel.MouseDown, Sub(s, ev)
-                                            Dim lIdx As Integer = gMove.getObjIndex(0, ev)
+                                            Dim lIdx As Integer = gMove.getObjIndex(2, ev)
                                             If lIdx > 0 Then gMove.setOjbect(lIdx)
+                                            showResult(String.Join(vbCrLf, Enumerable.Range(1, gMove.showCnt).Select(Function(i) subCom.pgmFld(i).fldName & ": " & Format(subCom.pgmFld(i).top, "0.0") & ", " & Format(subCom.pgmFld(i).left, "0.0"))))
                                         End Sub
         mainPanel.Refresh()
         showResult(Format(gMove.showCnt, "") & " 項")

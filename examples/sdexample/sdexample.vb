@@ -133,7 +133,10 @@ Public Class sdexample
             Case "moveobj" '版面框 (moveObj)
                 showLayout()
             Case "sd17000" '檢核、轉檔、報表 (sd17000)
+                ' 統計期等由參數帶入 (ymf=, ymt=, type=, fclsid=)
                 Dim lForm As New sd17000
+                lForm.showInit1()
+                lForm.sd17000_SetInitValue(0)
                 lForm.setShow(Me)
             Case "cer"     '憑證檢核 (sdXml, 需讀卡機 DLL)
                 sdXml.checkCer(common.getCmdAssign("pin"))

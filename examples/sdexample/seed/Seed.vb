@@ -42,17 +42,19 @@ Module Seed
         exec("delete from stc01 where orgid in ('A01','A02','A03')")
         exec("insert into stc01 (orgid,chiname,ipmail,blgorg) values ('A01',@p0,'a01@mail.test',1),('A02',@p1,'a02@mail.test',2),('A03',@p2,'a03@mail.test',2)", "統計處", "經濟處", "社會處")
         exec("delete from stc07 where fldid in (200000001,200000002,200000003,300000001)")
-        Dim lFld As String = "insert into stc07 (fldid,chiname,chiunit,attr,kinds,clsid,expressmk,autocompyy,codetype1,codetype2,codetype3,codetype4,codetype5,codenm1,codenm2,codenm3,codenm4,codenm5,relfldid,optexpress,fldformat,chkfrom,chkto,validyyf,validmmf,validyyt,validmmt,descs) values (@p0,@p1,@p2,1,1,1,0,0,@p3,0,0,0,0,@p4,'','','','','','','',0,0,0,0,0,0,@p5)"
+        Dim lFld As String = "insert into stc07 (fldid,chiname,chiunit,attr,attr2,kinds,clsid,expressmk,autocompyy,autocode,chkfld,pointlen,codetype1,codetype2,codetype3,codetype4,codetype5,codenm1,codenm2,codenm3,codenm4,codenm5,relfldid,optexpress,fldformat,chkfrom,chkto,validyyf,validmmf,validyyt,validmmt,descs,transdate,reltext) values (@p0,@p1,@p2,1,0,1,1,0,0,0,0,0,@p3,0,0,0,0,@p4,'','','','','','','',0,0,0,0,0,0,@p5,0,'')"
         exec(lFld, 200000001, "工業產值", "千元", 300000001, "行業別", "每月工業產值")
         exec(lFld, 200000002, "商業營業額", "千元", 300000001, "行業別", "每月商業營業額")
         exec(lFld, 200000003, "就業人數", "人", 0, "", "每月就業人數")
         exec(lFld, 300000001, "行業別", "", 0, "", "行業分類")
+        ' 檢核範圍 (sd17000): 就業人數 0 至 310
+        exec("update stc07 set chkfrom=0, chkto=310 where fldid=200000003")
         exec("delete from stc09 where codetype in (1,6,7,9,28,300000001)")
         For Each lCode As String In {"1|1|特定欄位", "1|2|統計項目", "1|3|複分類", "1|9|全部項目(含代碼名稱查詢)", "6|1|月報", "6|2|年報", "7|1|數值", "7|2|文字",
                                      "9|1|公務統計", "9|2|調查統計", "28|1|直條圖|10", "28|2|橫條圖|7", "28|3|折線圖|3", "28|4|圓形圖|17", "28|5|區域圖|13",
                                      "300000001|1|製造業", "300000001|2|服務業"}
             Dim lPart() As String = Split(lCode & "|", "|")
-            exec("insert into stc09 (codetype,codemk,chiname,descs) values (@p0,@p1,@p2,@p3)", CInt(lPart(0)), CInt(lPart(1)), lPart(2), lPart(3))
+            exec("insert into stc09 (codetype,codemk,chiname,descs,summk,sumfrom,sumto,sumterm,sumterm2,procseq,showmk,trsdate) values (@p0,@p1,@p2,@p3,0,0,0,'','',0,0,0)", CInt(lPart(0)), CInt(lPart(1)), lPart(2), lPart(3))
         Next
 
         ' 統計數值: 去年各月 (範例程式的表格, 圖形, 報表)

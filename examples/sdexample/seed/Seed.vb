@@ -13,8 +13,8 @@ Module Seed
         exec("delete from std10 where userid='demo'")
         exec("insert into std10 (userid,username,pwd,adnm,orgid,email,status,updmk,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values ('demo',@p0,@p1,'','A01','demo@mail.test',0,0,'demo',0,0,0,0,'','','')", "示範使用者", common.getQxeEncode(20, "Demo#2026"))
         Dim lMenu As String = "10|sys|統計資料庫系統|||||||1||||!70|m2|範例程式|||||||2||||!10|q|範例程式|||||||0||||!"
-        For Each lItem As String In {"|表格", "print|報表輸出", "chart|圖形", "kendo|圖形網頁", "search|定義查詢", "fldid|欄位選取", "date|日期選單", "selcode|機關選取",
-                                     "content|內容編輯", "edit|文字編輯", "moveobj|版面框", "sd17000|檢核轉檔", "cer|憑證檢核", "help|操作說明", "info|系統資訊"}
+        For Each lItem As String In {"|表格", "print pjpg=1|報表輸出", "chart|圖形", "kendo|圖形網頁", "search|定義查詢", "fldid|欄位選取", "date|日期選單", "selcode|機關選取",
+                                     "content|內容編輯", "edit|文字編輯", "moveobj|版面框", "sd17000 ymf=" & Format(gYY - 1, "0") & "01 ymt=" & Format(gYY - 1, "0") & "12|檢核轉檔", "cer|憑證檢核", "help|操作說明", "info|系統資訊"}
             Dim lPart() As String = Split(lItem, "|")
             lMenu &= "80|sdexample" & If(lPart(0) = "", "", " job=" & lPart(0)) & "|" & lPart(1) & "|||||||0||||!"
         Next

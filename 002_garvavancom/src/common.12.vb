@@ -93,7 +93,8 @@ Partial Public Class common
 
     ''' <summary>
     ''' 編碼: 2 還原設定字串 (隱藏字串原樣傳回, 21 所編 "~#" 開頭者還原), 10/21 加密, 20 密碼儲存格式。
-    ''' 21 供程式參數檔 (apShell 的 ifile=): 寫檔時去掉前置 "~#", getDecodeCmd 補回後以 2 還原。
+    ''' 21 供程式參數檔 (apShell 的 ifile=): 寫檔時去掉前置 "~#", getDecodeCmd 補回後以 2 還原;
+    ''' 由另一程式讀回, 故用固定金鑰 (預設金鑰含各程式不同的 sUniqeCode)。
     ''' </summary>
     Public Shared Function getQxeEncode(lKind As Integer, lSou As String) As String
         Select Case lKind
@@ -102,9 +103,9 @@ Partial Public Class common
             Case 10
                 Return getEncrypt(lSou, "")
             Case 21
-                Return "~#" & getEncrypt(lSou, "")
+                Return "~#" & getEncrypt(lSou, "garvavan")
             Case Else
-                If Mid(lSou & "", 1, 2) = "~#" Then Return getDecrypt(Mid(lSou, 3), "")
+                If Mid(lSou & "", 1, 2) = "~#" Then Return getDecrypt(Mid(lSou, 3), "garvavan")
                 Return lSou
         End Select
     End Function

@@ -3,12 +3,21 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
-export TEMP=${TEMP:-/tmp}
+work=$(mktemp -d)
+# The programs' work folder (common.getWorkPath): a fresh one, not shared with other runs
+export TEMP=${TEMP:-$work/tmp}
+mkdir -p "$TEMP"
 dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
 dotnet build tests/storeprog/storeprog.vbproj -nologo -v q
 dotnet build stubs/Smtp/smtpsink.vbproj -nologo -v q
-work=$(mktemp -d)
+dotnet build examples/sdexample/sdexample.vbproj -nologo -v q
+# Printer stand-in for print preview (Mono needs an installed printer): CUPS with Debian's cups-pdf
+if command -v cupsd >/dev/null && ! lpstat -d 2>/dev/null | grep -q "destination:"; then
+  lpstat -r 2>/dev/null | grep -q "is running" || /usr/sbin/cupsd
+  for i in 1 2 3 4 5; do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 1; done
+  lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_noopt.ppd 2>/dev/null && lpadmin -d PDF
+fi
 export SQLSTUB_PORT=${SQLSTUB_PORT:-14330}
 mono stubs/SqlServer/bin/Debug/sqlstub.exe $SQLSTUB_PORT "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
 stub=$!

@@ -32,9 +32,9 @@ Partial Public Class comExcel
         lList = Split(lSouList, ";")
         '20140324 未傳入欲合併的檔案名稱
         If Len(lOutFile) = 0 Then
-            ' With no output name, one is derived from the first source by replacing every ".".
+            ' With no output name, one is derived from the first source: "合併" before its extension.
             ' Example: a.xls becomes a合併.xls.
-            lOutFile = common.getReplace(lList(0), ".", "合併.")
+            lOutFile = Mid(lList(0), 1, InStrRev(lList(0), ".") - 1) & "合併" & Mid(lList(0), InStrRev(lList(0), "."))
         End If
         '先刪除舊資料
         Kill(lOutFile)

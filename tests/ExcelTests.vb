@@ -11,6 +11,8 @@ Public Class ExcelTests
         LoginTests.Query("insert into std10 (userid,username,pwd,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
               "('x1',N'報表','" & common.getQxeEncode(20, "Pwd#2026") & "','','A01','x1@mail.test',0,'',0,0,0,0,'','','')")
         LoginTests.TryLogin("x1", "Pwd#2026")
+        ' 預設 .xls (單位別 22/37 改為 .xlsx, 不留用前一個測試的單位設定)
+        common.sDefXlsMk = 0
     End Sub
 
     ' 測試用的工作資料夾, 並設為目前資料夾

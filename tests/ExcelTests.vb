@@ -13,7 +13,7 @@ Public Class ExcelTests
         LoginTests.TryLogin("x1", "Pwd#2026")
         ' 預設 .xls (單位別 22/37 改為 .xlsx, 不留用前一個測試的單位設定)
         common.sDefXlsMk = 0
-        comExcel.defXlsVer = 0
+        comExcel.defXlsVer = 1
     End Sub
 
     ' 測試用的工作資料夾, 並設為目前資料夾

@@ -361,8 +361,8 @@ Partial Public Class comDB
     End Sub
     Public Shared Sub setDB(ByVal lIdx As Integer, ByVal lMode As Integer, ByVal lDsn As String)
         Dim tmpNm As String, tmpNm1 As String, tmp1 As String, tmp2 As String
-        ' A slot is rebuilt only when empty or when its mode or connection differs (the stored one may carry the added timeout); rebuilding
-        ' marks it closed in dbOpen.
+        ' A slot is rebuilt only when empty or when its mode or connection differs (the stored
+        ' connection may carry the timeout added below); rebuilding marks it closed in dbOpen.
         If IsNothing(DBSet(lIdx)) = True OrElse lMode <> DBSet(lIdx).mode OrElse (lDsn <> DBSet(lIdx).connect AndAlso lDsn & ";Connection Timeout=1800;" <> DBSet(lIdx).connect) Then
             dbOpen(lIdx) = 0
             DBSet(lIdx) = New DBCls

@@ -3,6 +3,10 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
+# cupsd and lpadmin live in sbin, which a caller's PATH may lack
+export PATH="$PATH:/usr/local/sbin:/usr/sbin:/sbin"
+# Chinese text in files written with the system encoding (CSV): a UTF-8 locale whatever the caller has
+export LC_ALL=C.UTF-8
 work=$(mktemp -d)
 # The programs' work folder (common.getWorkPath): a fresh one, not shared with other runs
 export TEMP=${TEMP:-$work/tmp}
@@ -26,12 +30,13 @@ export SMTPSINK_PORT=${SMTPSINK_PORT:-$((SQLSTUB_PORT + 1000))} SMTPSINK_DIR="$w
 mono stubs/Smtp/bin/Debug/smtpsink.exe $SMTPSINK_PORT "$SMTPSINK_DIR" > "$work/smtpsink.log" 2>&1 &
 sink=$!
 trap 'kill $stub $sink 2>/dev/null || true' EXIT
-sleep 2
-for i in $(seq 50); do [ -e "$SMTPSINK_DIR/smtpsink.crt" ] && break; sleep 0.2; done
+# both stand-ins say when they listen
+for i in $(seq 300); do grep -q listening "$work/sqlstub.log" && grep -q listening "$work/smtpsink.log" && break; sleep 0.2; done
 cert-sync --quiet --user "$SMTPSINK_DIR/smtpsink.crt"
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
-xvfb-run -a mono "$runner" tests/bin/Debug/tests.dll -parallel none | tee "$work/xunit.log"
+# -verbose names each test as it starts; timeout ends a run that still hangs (tests/Watchdog.vb closes windows left open)
+timeout -k 30 1800 xvfb-run -a mono "$runner" tests/bin/Debug/tests.dll -parallel none -verbose | tee "$work/xunit.log"
 rc=${PIPESTATUS[0]}
 set -e
 sum=$(grep -E 'Total: [0-9]+' "$work/xunit.log" | tail -1)

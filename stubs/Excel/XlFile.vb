@@ -180,12 +180,12 @@ Namespace Microsoft.Office.Interop.Excel
             psi.RedirectStandardError = True
             Dim errText As String
             Using p As Process = Process.Start(psi)
-                Dim outTask = p.StandardOutput.ReadToEndAsync()
-                errText = p.StandardError.ReadToEnd()
+                Dim outTask = p.StandardOutput.ReadToEndAsync(), errTask = p.StandardError.ReadToEndAsync()
                 If Not p.WaitForExit(180000) Then
                     Try : p.Kill() : Catch : End Try
                 End If
                 outTask.Wait(1000)
+                errText = If(errTask.Wait(1000), errTask.Result, "")
             End Using
             TryDeleteDir(profile)
             Dim res As String = Path.Combine(outDir, Path.GetFileNameWithoutExtension(src) & "." & ext)

@@ -379,13 +379,12 @@ Namespace Spire.Xls
                     .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .CreateNoWindow = True}
                 Dim output As String
                 Using p As Diagnostics.Process = Diagnostics.Process.Start(psi)
-                    Dim errTask = p.StandardError.ReadToEndAsync()
-                    output = p.StandardOutput.ReadToEnd()
+                    Dim outTask = p.StandardOutput.ReadToEndAsync(), errTask = p.StandardError.ReadToEndAsync()
                     If Not p.WaitForExit(300000) Then
                         p.Kill()
                         Throw New TimeoutException("Spire.Xls stand-in: LibreOffice did not finish converting to " & format & ".")
                     End If
-                    output &= errTask.Result
+                    output = If(outTask.Wait(1000), outTask.Result, "") & If(errTask.Wait(1000), errTask.Result, "")
                 End Using
                 Dim result As String = Path.Combine(dir, "book." & format)
                 If Not File.Exists(result) Then

@@ -159,22 +159,16 @@ Public Class MailTests
             Invoke(lMsg, "cmdAdd_Click")
             lMsg.recnm.Text = "甲單位(a@mail.test)"
             Dim lListed As String = ""
-            Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
-            AddHandler lTimer.Tick, Sub()
-                                        Dim lPick = System.Windows.Forms.Application.OpenForms.OfType(Of sdMailList).FirstOrDefault
-                                        If lPick Is Nothing OrElse Not lPick.Visible Then Exit Sub
-                                        lTimer.Stop()
-                                        lListed = lPick.selOrg.Nodes(0).Text
-                                        lPick.treeOrg.SelectedNode = lPick.treeOrg.Nodes("X02").Nodes("X0202")
-                                        Invoke(lPick, "cmdRtn_Click")
-                                    End Sub
-            lTimer.Start()
+            DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
+                                                     lListed = lPick.selOrg.Nodes(0).Text
+                                                     lPick.treeOrg.SelectedNode = lPick.treeOrg.Nodes("X02").Nodes("X0202")
+                                                     Invoke(lPick, "cmdRtn_Click")
+                                                 End Sub)
             common.sshowMsg = 0
             Try
                 Invoke(lMsg, "recnm_Click")
             Finally
                 common.sshowMsg = 1
-                lTimer.Stop()
             End Try
             Assert.Equal("甲單位(a@mail.test)", lListed)
             Assert.Equal("甲單位(a@mail.test)、乙單位(b2@mail.test)", lMsg.recnm.Text)
@@ -190,22 +184,17 @@ Public Class MailTests
         Invoke(lMenu, "sendMsg_DoubleClick")
         Using lMsg As garvavanMessage = subCom.messageForm
             Dim lPicked As Integer = 0, lUsable As Boolean = False
-            Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 300}
-            AddHandler lTimer.Tick, Sub()
-                                        If comDate.comDateObj Is Nothing OrElse Not comDate.comDateObj.Visible Then Exit Sub
-                                        lTimer.Stop()
-                                        lUsable = comDate.comDateObj.Enabled
-                                        Dim lCol As Integer = Enumerable.Range(1, 7).First(Function(c) comDate.gDateAry(0, c) > 0)
-                                        lPicked = comDate.gDateAry(0, lCol)
-                                        Invoke(comDate.comDateObj, "dateGrid1_CellClick", New System.Windows.Forms.DataGridViewCellEventArgs(lCol, 0))
-                                    End Sub
-            lTimer.Start()
+            DialogTests.WhenShown(Of comDate)(Sub(lCal)
+                                                  lUsable = lCal.Enabled
+                                                  Dim lCol As Integer = Enumerable.Range(1, 7).First(Function(c) comDate.gDateAry(0, c) > 0)
+                                                  lPicked = comDate.gDateAry(0, lCol)
+                                                  Invoke(lCal, "dateGrid1_CellClick", New System.Windows.Forms.DataGridViewCellEventArgs(lCol, 0))
+                                              End Sub)
             common.sshowMsg = 0
             Try
                 Invoke(lMsg.senddt, "dateBox_MouseClick", New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 5, 5, 0))
             Finally
                 common.sshowMsg = 1
-                lTimer.Stop()
             End Try
             Assert.True(lUsable)
             Assert.Equal(common.setDateFormat(lPicked), lMsg.senddt.Text)

@@ -165,6 +165,53 @@ closeXls_exit:
         Resume Next
     End Sub
     '========================================================================================
+    '==	sub xlsMain(int lType, string lFunid, string lFileId)
+    '----------------------------------------------------------------------------------------
+    '	机能:Query set item init 
+    '	返回值:
+    '	备考:
+    '	Call by:menu03 grid
+    '========================================================================================
+    Sub xlsMain(lType As Integer, lFunid As String, lFileId As String)
+        defType = lType
+        defFunid = lFunid
+        defFileId = getText(lFileId)
+        '---画面消去
+        ffileid.Text = getText(lFileId)
+        fcname.Text = ""
+        '--- 档案set值
+        Call readQueryData()
+        '-- grid check
+
+        Select Case dataGrid1.RowCount
+            Case 0
+                Call initForm(1)
+                cmdExe.Text = "新增"
+                Call newForm()
+                fcname.Text = getTextName(lFileId)
+                fileid.Text = getText(lFileId)
+                TabControl1.SelectTab(1)
+            Case 1
+                Call gridSetSelectAll(dataGrid1)
+                rowAry = gridGetSelect(dataGrid1)
+                If rowAry.curRow >= 0 Then
+                    ' When fileToForm returns 0, the button text and tab stay unchanged.
+                    If fileToForm() = 0 Then
+                        Exit Select
+                    End If
+                    '---画面set
+                    ffileid.Text = getText(lFileId)
+                    cmdExe.Text = "修改"
+                    TabControl1.SelectTab(1)
+                End If
+            Case Else
+        End Select
+        ' The dialog opens only when sshowMsg is 0.
+        If sshowMsg = 0 Then
+            Me.ShowDialog()
+        End If
+    End Sub
+    '========================================================================================
     '==	sheetDelete 
     '----------------------------------------------------------------------------------------
     '	引数: in	Int	lType  0: lOrgSheet=""

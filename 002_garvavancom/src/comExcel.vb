@@ -5,9 +5,11 @@ Partial Public Class comExcel
 #Region " Windows Form Designer generated code "
 
     ''' <summary>
-    ''' The engine has no controls: the template dialog is sdcomExcel.
+    ''' InitializeComponent must run first; until it does, every WithEvents control below is
+    ''' Nothing.
     ''' </summary>
     Public Sub New()
+        InitializeComponent()
     End Sub
 
     'Form 覆寫 Dispose 以清除元件清單。
@@ -58,6 +60,14 @@ Partial Public Class comExcel
     Private excelMarkList As String
     Private excelMarkListN As String
     Private excelNumShift As Integer
+    Private rowAry As comGrid.selRowCls
+    Private curData As DataRow
+    Private curKey As String
+    ''' <summary>
+    ''' A bound of 20 gives 21 slots, indexes 0 to 20; gXlsBColor is sized the same way.
+    ''' </summary>
+    Private curVal(20) As String
+    Private curStatus As Integer
     Public curSheet As String
     Public defType As Integer
     Public defFunid As String

@@ -6,11 +6,11 @@ Imports garvavan.ap
 Public Class MenuTests
     Const Menu As String = "10|sys|統計資料庫系統|||||||1||||!70|m2|資料查詢|||||||2||||!10|q|資料查詢|||||||0||||!80|sd9000t|查詢作業一|||||||0||||!80|sd2000q|查詢作業二|||||||0||||!10|r|報表作業|||||||0||||!"
 
-    Private Shared Sub Seed(lUser As String)
+    Private Shared Sub Seed(lUser As String, Optional lMenu As String = Menu)
         LoginTests.Query("delete from std10 where userid='" & lUser & "'; delete from stl25 where userid='" & lUser & "'; delete from std01 where funid='m9'; delete from stv01 where pgmid='sd9000t'")
         LoginTests.Query("insert into std10 (userid,username,pwd,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
               "('" & lUser & "',N'測試','" & common.getQxeEncode(20, "Pwd#2026") & "','','A01','" & lUser & "@mail.test',0,'m9',0,0,0,0,'','','')")
-        LoginTests.Query("insert into std01 (funid,content) values ('m9',N'{33SSP" & Format(Menu.Length, "000") & Menu & "')")
+        LoginTests.Query("insert into std01 (funid,content) values ('m9',N'{33SSP" & Format(lMenu.Length, "000") & lMenu & "')")
     End Sub
 
     Friend Shared Sub Click(lMenu As garvavanMenu, lIdx As Integer)
@@ -70,5 +70,13 @@ Public Class MenuTests
             Threading.Thread.Sleep(200)
         Next
         Assert.Contains("sd9000t.exe ifile=", File.ReadAllText(lMark))
+    End Sub
+
+    <Fact>
+    Public Sub SubMenuShowsItsLastEntry()
+        Seed("m3", Replace(Menu, "10|r|報表作業|||||||0||||!", ""))
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("m3", "Pwd#2026").loginMenu
+        Click(lMenu, 2)
+        Assert.Equal("查詢作業二", lMenu.mainFlow.Controls("maincmd17").Text)
     End Sub
 End Class

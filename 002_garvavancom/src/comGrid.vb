@@ -401,7 +401,8 @@ Public Class comGrid
                 Next
             Next
 
-            lGrid.RowCount = rowCount
+            ' 允許新增列的表格: 新增列不佔資料列
+            lGrid.RowCount = rowCount + If(lGrid.AllowUserToAddRows, 1, 0)
 
             For r = 0 To rowCount - 1
                 For c = 0 To lGrid.ColumnCount - 1

@@ -79,4 +79,16 @@ Public Class MenuTests
         Click(lMenu, 2)
         Assert.Equal("查詢作業二", lMenu.mainFlow.Controls("maincmd17").Text)
     End Sub
+
+    <Fact>
+    Public Sub FavouriteKeepsTheEntrysParameters()
+        Seed("m4", Replace(Menu, "sd2000q", "sd2000q job=chart"))
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("m4", "Pwd#2026").loginMenu
+        Click(lMenu, 2)
+        Invoke(lMenu, "insFacor_Click", 17)
+        Invoke(lMenu, "cmdEnd_Click")
+        lMenu = LoginTests.TryLogin("m4", "Pwd#2026").loginMenu
+        Assert.Equal("sd2000q", lMenu.pForm.curPgmid(16).pgmid)
+        Assert.EndsWith(" job=chart", lMenu.pForm.curPgmid(16).parm)
+    End Sub
 End Class

@@ -336,7 +336,7 @@ Partial Public Class garvavanMenu
                 For lx = gSlfStart + 1 To .gTotCnt
                     lParm = .gPgmList(lx)
                     lstr = setStrFormat("TYPE", Format(lParm.type, ""))
-                    lstr = lstr & setStrFormat("PGMID", lParm.pgmid)
+                    lstr = lstr & setStrFormat("PGMID", lParm.pgmid & Mid(lParm.parm, Len(.gComParm) + 2))    '程式代號及參數 (parm 前為 gComParm)
                     lstr = lstr & setStrFormat("PGMNM", lParm.pgmnm)
                     lstr = lstr & setStrFormat("START", Format(lParm.start, ""))
                     lstr = lstr & setStrFormat("IDNO", lParm.idNo)
@@ -543,7 +543,7 @@ Partial Public Class garvavanMenu
                 Next
 
                 lPgmid = .curPgmid(gCurIdx)
-                pForm.addPgmItem(lPgmid.type, lPgmid.pgmid, lPgmid.pgmnm, lPgmid.start, lPgmid.idNo, lPgmid.BColor, lPgmid.FColor)
+                pForm.addPgmItem(lPgmid.type, lPgmid.pgmid & Mid(lPgmid.parm, Len(.gComParm) + 2), lPgmid.pgmnm, lPgmid.start, lPgmid.idNo, lPgmid.BColor, lPgmid.FColor)
                 lPgmid = Nothing
                 updMenuMk += 1
                 sendMsg.Text = .curPgmid(gCurIdx).pgmnm & " 已加入我的最愛"

@@ -18,6 +18,24 @@ Public Class MenuTests
         GetType(garvavanMenu).GetMethod("mainCmd1_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lMenu, {lCmd, New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)})
     End Sub
 
+    ' 程式庫 (stv01) 存入 tests/storeprog 的 sd9000t, 啟動時寫入 lMark
+    Private Shared Sub Store(lMark As String)
+        Using lConn As New SqlConnection(LoginTests.Conn), lComm As New SqlCommand("insert into stv01 (pgmid,ver,content1) values ('sd9000t','2',@c)", lConn)
+            lComm.Parameters.Add("@c", SqlDbType.Image).Value = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../storeprog/bin/Debug/sd9000t.exe"))
+            lConn.Open()
+            lComm.ExecuteNonQuery()
+        End Using
+        File.Delete(lMark)
+    End Sub
+
+    Private Shared Function Started(lMark As String) As String
+        For i = 1 To 50
+            If File.Exists(lMark) Then Exit For
+            Threading.Thread.Sleep(200)
+        Next
+        Return File.ReadAllText(lMark)
+    End Function
+
     Private Shared Sub Invoke(lMenu As garvavanMenu, lName As String, Optional lCurIdx As Integer = 0)
         If lCurIdx > 0 Then lMenu.gCurIdx = lCurIdx
         GetType(garvavanMenu).GetMethod(lName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lMenu, {lMenu, EventArgs.Empty})
@@ -53,23 +71,14 @@ Public Class MenuTests
     <Fact>
     Public Sub UnreadCountShowsAndProgramIsFetchedFromTheStoreAndStarted()
         Seed("m2")
-        Using lConn As New SqlConnection(LoginTests.Conn), lComm As New SqlCommand("insert into stv01 (pgmid,ver,content1) values ('sd9000t','2',@c)", lConn)
-            lComm.Parameters.Add("@c", SqlDbType.Image).Value = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../storeprog/bin/Debug/sd9000t.exe"))
-            lConn.Open()
-            lComm.ExecuteNonQuery()
-        End Using
-        LoginTests.Query("delete from stn11 where recmail='m2'; insert into stn11 (senddt,sendtime,sendseq,sendkind,sendmark,sendid,recmail,subject,retdt) values (" & common.getNowDate() & ",235959,7,1,1,'m1','m2',N'通知',0)")
         Dim lMark As String = Path.Combine(Path.GetTempPath(), "sd9000t.txt")
-        File.Delete(lMark)
+        Store(lMark)
+        LoginTests.Query("delete from stn11 where recmail='m2'; insert into stn11 (senddt,sendtime,sendseq,sendkind,sendmark,sendid,recmail,subject,retdt) values (" & common.getNowDate() & ",235959,7,1,1,'m1','m2',N'通知',0)")
         Dim lMenu As garvavanMenu = LoginTests.TryLogin("m2", "Pwd#2026").loginMenu
         Assert.Contains("未讀訊息 1 筆", lMenu.sendMsg.Text)
         Click(lMenu, 2)
         Click(lMenu, 16)
-        For i = 1 To 50
-            If File.Exists(lMark) Then Exit For
-            Threading.Thread.Sleep(200)
-        Next
-        Assert.Contains("sd9000t.exe ifile=", File.ReadAllText(lMark))
+        Assert.Contains("sd9000t.exe ifile=", Started(lMark))
     End Sub
 
     <Fact>
@@ -90,5 +99,22 @@ Public Class MenuTests
         lMenu = LoginTests.TryLogin("m4", "Pwd#2026").loginMenu
         Assert.Equal("sd2000q", lMenu.pForm.curPgmid(16).pgmid)
         Assert.EndsWith(" job=chart", lMenu.pForm.curPgmid(16).parm)
+    End Sub
+
+    ' 雙擊使用者名稱: 輸入程式代號及參數, 如目錄 80 類別自程式庫取得後執行; 未輸入則不執行, 也無訊息
+    <Fact>
+    Public Sub RunByIdStartsTheStoredProgram()
+        Seed("m5")
+        Dim lMark As String = Path.Combine(Path.GetTempPath(), "sd9000t.txt")
+        Store(lMark)
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("m5", "Pwd#2026").loginMenu
+        For Each lAnswer In {"", "sd9000t job=info"}
+            DialogTests.WhenShown(Of System.Windows.Forms.Form)(Sub(lBox)
+                                                                   lBox.Controls.OfType(Of System.Windows.Forms.TextBox).First.Text = lAnswer
+                                                                   lBox.AcceptButton.PerformClick()
+                                                               End Sub, True)
+            Assert.Equal("", LoginTests.Boxes(Sub() Invoke(lMenu, "username_DoubleClick")))
+        Next
+        Assert.Contains("sd9000t.exe ifile=", Started(lMark))
     End Sub
 End Class

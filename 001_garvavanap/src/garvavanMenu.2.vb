@@ -409,7 +409,8 @@ Partial Public Class garvavanMenu
     Private Sub username_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles username.DoubleClick
         Dim lstr As String
         lstr = InputBox("請輸入程式代號及相關參數")
-        apShell(0, lstr)
+        '如目錄 80 類別: 程式由程式庫 (stv01) 下載至工作目錄後執行, 未輸入則不執行
+        If Len(Trim(lstr)) > 0 Then apShell(0, downLoadFile(pForm.curDb.subfile, lstr))
     End Sub
 
     Private Sub sendMsg_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles sendMsg.DoubleClick

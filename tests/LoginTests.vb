@@ -44,6 +44,11 @@ Public Class LoginTests
         Dim lForm As New valsaNor
         lForm.valsaNor_Load(lForm, EventArgs.Empty)
         lForm.userid.Text = lUser
+        Return LoginAgain(lForm, lPwd, lCaptcha)
+    End Function
+
+    ' 同一登入畫面再輸入密碼登入
+    Friend Shared Function LoginAgain(lForm As valsaNor, lPwd As String, Optional lCaptcha As String = Nothing) As valsaNor
         lForm.qxe.Text = lPwd
         lForm.verid.Text = If(lCaptcha, GetType(valsaNor).GetField("gCurVerId", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(lForm))
         LastBoxes = Boxes(Sub() GetType(valsaNor).GetMethod("loginProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lForm, Nothing))
@@ -74,6 +79,30 @@ Public Class LoginTests
 
         TryLogin("u2", "whatever")
         Assert.Equal(0, CInt(Query("select count(*) from stl06 where userid='u2'")))
+    End Sub
+
+    Private Shared Sub AddUser(lUser As String)
+        Query("delete from std10 where userid='" & lUser & "'")
+        Query("insert into std10 (userid,username,pwd,pwdtip,adnm,orgid,email,status,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values " &
+              "('" & lUser & "',N'使用者" & lUser & "','" & common.getQxeEncode(20, "Secret#2026") & "','','','A01','',0,'',0,0,0,0,'','','')")
+    End Sub
+
+    ' 預設 pwdtime=3: 連續第三次密碼錯誤 errcnt 加一, 之後正確密碼也鎖定到等待時間 (pwdwait) 過後
+    <Fact>
+    Public Sub ThirdWrongPasswordLocksTheAccountUntilTheWait()
+        AddUser("u4")
+        Dim lForm As valsaNor = TryLogin("u4", "wrong-1")
+        LoginAgain(lForm, "wrong-2")
+        LoginAgain(lForm, "wrong-3")
+        Assert.Equal(1, CInt(Query("select errcnt from std10 where userid='u4'")))
+        LoginAgain(lForm, "Secret#2026")
+        Assert.Contains("該帳號暫時鎖定中", LastBoxes)
+        Assert.Equal(1, CInt(Query("select errcnt from std10 where userid='u4'")))
+        ' 等待時間已過: 計數檔的時間改為現在之前
+        Dim lWrk As String = common.getWorkPath() & "login" & Format(common.sUnitMode, "") & "u4.wrk"
+        File.WriteAllText(lWrk, Left(File.ReadAllText(lWrk), 5) & Format(Now.Ticks - 1, ""))
+        LoginAgain(lForm, "Secret#2026")
+        Assert.Equal(0, CInt(Query("select errcnt from std10 where userid='u4'")))
     End Sub
 
     <Fact>

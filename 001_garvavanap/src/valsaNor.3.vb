@@ -151,6 +151,7 @@ Partial Public Class valsaNor
             If gUserCnt >= sQxeTime Then
                 If gUserTime > Now.Ticks Then
                     writeMsg("該帳號暫時鎖定中，請稍後再試")
+                    DBshowMsg = 0
                     sysStdMsg("E", "該帳號暫時鎖定中，請稍後再試")
                     ipOk = 0
                     GoTo L1
@@ -269,8 +270,9 @@ Partial Public Class valsaNor
             Else
                 gUserCnt += 1
                 If gUserCnt <= 1 Then
-                    writeFileText(gUserFile, Format(gUserCnt, "00000") & Format(Now.Ticks + sQxeWait, ""))
+                    gUserTime = Now.Ticks + sQxeWait
                 End If
+                writeFileText(gUserFile, Format(gUserCnt, "00000") & Format(gUserTime, ""))
                 If gUserCnt >= sQxeTime Then
                     Dim errCnt As Integer = CInt(r("errcnt") + 1)
                     ss = "update " & gd10 & " set errcnt=errcnt+1,lastlogindt=" & Format(sDate, "") & ",lastlogintime=" & Format(intimes, "0")

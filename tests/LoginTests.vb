@@ -35,8 +35,9 @@ Public Class LoginTests
 
     Friend Shared LastBoxes As String
 
-    Friend Shared Function TryLogin(lUser As String, lPwd As String, Optional lCaptcha As String = Nothing) As valsaNor
-        Dim lDir As String = Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N"))
+    ' lSameDir: 再次啟動於上次的目錄 (garvavan.log 留著)
+    Friend Shared Function TryLogin(lUser As String, lPwd As String, Optional lCaptcha As String = Nothing, Optional lSameDir As Boolean = False) As valsaNor
+        Dim lDir As String = If(lSameDir, CurDir(), Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N")))
         Directory.CreateDirectory(lDir)
         File.WriteAllText(Path.Combine(lDir, "statislist.xml"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml")).Replace("14330", Port))
         ChDir(lDir)
@@ -103,6 +104,19 @@ Public Class LoginTests
         File.WriteAllText(lWrk, Left(File.ReadAllText(lWrk), 5) & Format(Now.Ticks - 1, ""))
         LoginAgain(lForm, "Secret#2026")
         Assert.Equal(0, CInt(Query("select errcnt from std10 where userid='u4'")))
+    End Sub
+
+    ' 三位使用者先後登入, 下次啟動列出三位, 最後一位在前
+    <Fact>
+    Public Sub LastUsersListKeepsEveryUserLastFirst()
+        AddUser("u5") : AddUser("u6") : AddUser("u7")
+        Dim lForm As valsaNor = TryLogin("u5", "Secret#2026")
+        TryLogin("u6", "Secret#2026", lSameDir:=True)
+        TryLogin("u7", "Secret#2026", lSameDir:=True)
+        lForm = New valsaNor
+        lForm.valsaNor_Load(lForm, EventArgs.Empty)
+        Assert.Equal(3, lForm.userid.Items.Count)
+        Assert.StartsWith("u7", lForm.userid.Items(0))
     End Sub
 
     <Fact>

@@ -77,7 +77,7 @@ Partial Class valsaNor
         Me.userid.Location = New System.Drawing.Point(80, 45)
         Me.userid.Name = "userid"
         Me.userid.Size = New System.Drawing.Size(191, 21)
-        Me.userid.Sorted = True
+        Me.userid.Sorted = False
         Me.userid.TabIndex = 1
         '
         'qxe

@@ -35,8 +35,8 @@ Public Class LoginTests
 
     Friend Shared LastBoxes As String
 
-    ' lSameDir: 再次啟動於上次的目錄 (garvavan.log 留著)
-    Friend Shared Function TryLogin(lUser As String, lPwd As String, Optional lCaptcha As String = Nothing, Optional lSameDir As Boolean = False) As valsaNor
+    ' lSameDir: 再次啟動於上次的目錄 (garvavan.log 留著); lShortcut: 勾選建立桌面捷徑
+    Friend Shared Function TryLogin(lUser As String, lPwd As String, Optional lCaptcha As String = Nothing, Optional lSameDir As Boolean = False, Optional lShortcut As Boolean = False) As valsaNor
         Dim lDir As String = If(lSameDir, CurDir(), Path.Combine(Path.GetTempPath(), "login" & Guid.NewGuid.ToString("N")))
         Directory.CreateDirectory(lDir)
         File.WriteAllText(Path.Combine(lDir, "statislist.xml"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "statislist.xml")).Replace("14330", Port))
@@ -44,6 +44,7 @@ Public Class LoginTests
         common.sshowMsg = 0
         Dim lForm As New valsaNor
         lForm.valsaNor_Load(lForm, EventArgs.Empty)
+        lForm.addShurt.Checked = lShortcut
         lForm.userid.Text = lUser
         Return LoginAgain(lForm, lPwd, lCaptcha)
     End Function
@@ -106,11 +107,14 @@ Public Class LoginTests
         Assert.Equal(0, CInt(Query("select errcnt from std10 where userid='u4'")))
     End Sub
 
-    ' 三位使用者先後登入, 下次啟動列出三位, 最後一位在前
+    ' 三位使用者先後登入, 下次啟動列出三位, 最後一位在前; 勾選時桌面有系統名稱的捷徑
     <Fact>
     Public Sub LastUsersListKeepsEveryUserLastFirst()
         AddUser("u5") : AddUser("u6") : AddUser("u7")
-        Dim lForm As valsaNor = TryLogin("u5", "Secret#2026")
+        Dim lForm As valsaNor = TryLogin("u5", "Secret#2026", lShortcut:=True)
+        Dim lLnk As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), lForm.sysList.Text & ".LNK")
+        Assert.Contains("TargetPath=" & System.Windows.Forms.Application.ExecutablePath, File.ReadAllText(lLnk))
+        File.Delete(lLnk)
         TryLogin("u6", "Secret#2026", lSameDir:=True)
         TryLogin("u7", "Secret#2026", lSameDir:=True)
         lForm = New valsaNor

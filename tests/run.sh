@@ -11,6 +11,9 @@ work=$(mktemp -d)
 # The programs' work folder (common.getWorkPath): a fresh one, not shared with other runs
 export TEMP=${TEMP:-$work/tmp}
 mkdir -p "$TEMP"
+# The desktop (建立桌面捷徑 writes its shortcut there): a folder of this run
+export XDG_DESKTOP_DIR=$work/desktop
+mkdir -p "$XDG_DESKTOP_DIR"
 dotnet build tests/tests.vbproj -nologo -v q
 dotnet build stubs/SqlServer/sqlstub.vbproj -nologo -v q
 dotnet build tests/storeprog/storeprog.vbproj -nologo -v q

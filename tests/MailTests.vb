@@ -149,29 +149,42 @@ Public Class MailTests
         End Using
     End Sub
 
+    ' 以滑鼠點選樹狀節點 (按下及放開), 如使用者所為
+    Private Shared Sub ClickNode(lNode As System.Windows.Forms.TreeNode)
+        Dim lAt As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, lNode.Bounds.X + 5, lNode.Bounds.Y + 5, 0)
+        For Each lName In {"OnMouseDown", "OnMouseUp"}
+            lNode.TreeView.GetType.GetMethod(lName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lNode.TreeView, {lAt})
+        Next
+    End Sub
+
+    ' 第一次及第二次開啟選取畫面: 只加入點選的單位, 加在已寫的收件者之後
     <Fact>
-    Public Sub PickerAddsUnitsToTheRecipientsAlreadyWritten()
+    Public Sub PickerAddsExactlyTheClickedUnitsToTheRecipientsAlreadyWrittenOnEveryOpening()
         SeedUser("mp1", "選取者")
         LoginTests.Query("delete from stc01 where orgid in ('X01','X02'); insert into stc01 (orgid,chiname,ipmail) values ('X01',N'甲單位','a@mail.test'),('X02',N'乙單位','b1@mail.test|b2@mail.test')")
         Dim lMenu As garvavanMenu = LoginTests.TryLogin("mp1", "Pwd#2026").loginMenu
         Invoke(lMenu, "sendMsg_DoubleClick")
         Using lMsg As garvavanMessage = subCom.messageForm
             Invoke(lMsg, "cmdAdd_Click")
-            lMsg.recnm.Text = "甲單位(a@mail.test)"
             Dim lListed As String = ""
-            DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
-                                                     lListed = lPick.selOrg.Nodes(0).Text
-                                                     lPick.treeOrg.SelectedNode = lPick.treeOrg.Nodes("X02").Nodes("X0202")
-                                                     Invoke(lPick, "cmdRtn_Click")
-                                                 End Sub)
-            common.sshowMsg = 0
-            Try
-                Invoke(lMsg, "recnm_Click")
-            Finally
-                common.sshowMsg = 1
-            End Try
-            Assert.Equal("甲單位(a@mail.test)", lListed)
-            Assert.Equal("甲單位(a@mail.test)、乙單位(b2@mail.test)", lMsg.recnm.Text)
+            For Each lPicked In {"X02/X0202", "X01"}
+                DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
+                                                         If lPick.selOrg.Nodes.Count > 0 Then lListed = lPick.selOrg.Nodes(0).Text
+                                                         lPick.treeOrg.Nodes("X02").Expand()
+                                                         Dim lNode As System.Windows.Forms.TreeNode = lPick.treeOrg.Nodes(Split(lPicked, "/")(0))
+                                                         If lPicked.Contains("/") Then lNode = lNode.Nodes(Split(lPicked, "/")(1))
+                                                         ClickNode(lNode)
+                                                         Invoke(lPick, "cmdRtn_Click")
+                                                     End Sub)
+                common.sshowMsg = 0
+                Try
+                    Invoke(lMsg, "recnm_Click")
+                Finally
+                    common.sshowMsg = 1
+                End Try
+            Next
+            Assert.Equal("乙單位(b2@mail.test)", lListed)
+            Assert.Equal("乙單位(b2@mail.test)、甲單位(a@mail.test)", lMsg.recnm.Text)
             Assert.True(lMsg.Enabled)
             Invoke(lMenu, "cmdEnd_Click")
         End Using

@@ -14,8 +14,8 @@ Public Class sdMailList
 
     Private Sub treeOrg_AfterSelect(sender As Object, e As System.Windows.Forms.TreeViewEventArgs) Handles treeOrg.AfterSelect
         ' Only nodes carrying "(address)" are picked, so multi-address parent nodes are never
-        ' added; bitMk=0 ignores the first selection after selectMail.
-        If bitMk > 0 And InStr(e.Node.Text, "(") > 0 Then
+        ' added; only the user's selections count (mouse or keyboard), not the tree's own.
+        If e.Action <> TreeViewAction.Unknown And InStr(e.Node.Text, "(") > 0 Then
             selOrg.addItem(0, e.Node.Name, e.Node.Text)
         End If
         bitMk += 1

@@ -147,6 +147,16 @@ Public Class MailTests
             Assert.Equal(9, CInt(LoginTests.Query("select sendkind from stn11 where sendid='md1'")))
             Invoke(lMenu, "cmdEnd_Click")
         End Using
+        ' 同一執行中再次登入: 訊息中心重新開啟, 共用資料集 2 已換新
+        lMenu = LoginTests.TryLogin("md1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            Invoke(lMsg, "cmdAdd_Click")
+            lMsg.subject.Text = "再次登入"
+            Invoke(lMsg, "cmdSave_Click")
+            Assert.Equal(1, CInt(LoginTests.Query("select count(*) from stn11 where sendid='md1' and sendkind=9 and subject=N'再次登入'")))
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
     End Sub
 
     ' 以滑鼠點選樹狀節點 (按下及放開), 如使用者所為

@@ -563,7 +563,7 @@ hSkip:
             subject.Focus()
         End If
 
-        If TblSet(2) Is Nothing Then
+        If Not tableExists(2) Then
             Call tableOpen(1, 2, "select * from stn11 where sendkind=9 and sendmail='" & sUserid & "' and 0=1 ", "stn11")
         End If
         curData = tableGetSource(2).NewRow

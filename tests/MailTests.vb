@@ -159,6 +159,29 @@ Public Class MailTests
         End Using
     End Sub
 
+    ' 關鍵字: 主旨, 內容或傳送者名稱含關鍵字之郵件; 空白列出全部
+    <Fact>
+    Public Sub KeywordNarrowsTheInboxToSubjectTextOrSenderName()
+        SeedUser("mk1", "查詢者")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("mk1", "Pwd#2026").loginMenu
+        LoginTests.Query("delete from stn11 where recmail='mk1'")
+        For Each lRow In {"1|甲|預算會議|下午開會", "2|乙|人事|年度預算", "3|預算室|通知|請回覆", "4|丙|其他|無"}
+            Dim lPart() As String = Split(lRow, "|")
+            LoginTests.Query("insert into stn11 (senddt,sendtime,sendseq,sendkind,sendmark,sendid,sendmail,sendnm,recmail,recnm,subject,msgtext,attachcnt,rettext,retid,retdt,rettime) values (" &
+                             common.sDate & ",1," & lPart(0) & ",1,1,'x','x@mail.test',N'" & lPart(1) & "','mk1',N'查詢者',N'" & lPart(2) & "',N'" & lPart(3) & "',0,'','',0,0)")
+        Next
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            lMsg.readMailBox(10)
+            For Each lKey In {"預算|3", "zzz|0", "|4"}
+                lMsg.keyWord.Text = Split(lKey, "|")(0)
+                Invoke(lMsg, "keyWord_KeyDown", New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Enter))
+                Assert.Equal(CInt(Split(lKey, "|")(1)), lMsg.mailGrid.RowCount)
+            Next
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+    End Sub
+
     ' 以滑鼠點選樹狀節點 (按下及放開), 如使用者所為
     Private Shared Sub ClickNode(lNode As System.Windows.Forms.TreeNode)
         Dim lAt As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, lNode.Bounds.X + 5, lNode.Bounds.Y + 5, 0)

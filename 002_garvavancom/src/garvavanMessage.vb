@@ -182,13 +182,14 @@ Public Class garvavanMessage
             End Select
         End If
 
+        If Len(keyWord.Tag) > 0 Then dataSql &= " and (subject like @p0 or msgtext like @p0 or sendnm like @p0) "
         dataSql &= " order by senddt desc, sendtime desc, sendseq desc "
         maxData = 0
 
         Call gridClear(mailGrid)
 
-        If tableOpen(1, 1, dataSql, "stn11") <> 0 Then
-            recTable = tableGetSource(1)
+        recTable = tableOpenParm(1, dataSql, "%" & keyWord.Tag & "%")
+        If recTable.Rows.Count <> 0 Then
             mailGrid.readBegin()
             maxData = recTable.Rows.Count
             mailGrid.RowCount = maxData

@@ -182,6 +182,25 @@ Public Class MailTests
         End Using
     End Sub
 
+    ' 未讀筆數: 讀取收件後登出, 再收到一封, 下次登入只計這一封
+    <Fact>
+    Public Sub UnreadCountAfterTheNextLoginHoldsOnlyMailsAfterTheLastReading()
+        SeedUser("mu1", "未讀者")
+        LoginTests.Query("delete from stn11 where recmail='mu1'; delete from stl06 where pgmid='msglog'")
+        Dim lInsert As String = "insert into stn11 (senddt,sendtime,sendseq,sendkind,sendmark,sendid,sendmail,sendnm,recmail,recnm,subject,msgtext,attachcnt,rettext,retid,retdt,rettime) values ({0},{1},{2},1,1,'x','x@mail.test',N'甲','mu1',N'未讀者',N'通知','',0,'','',0,0)"
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("mu1", "Pwd#2026").loginMenu
+        LoginTests.Query(String.Format(lInsert, common.sDate, 1, 11) & "; " & String.Format(lInsert, common.sDate, 2, 12))
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            lMsg.readMailBox(10)
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+        LoginTests.Query(String.Format(lInsert, common.sDate, common.gMessageReadTime + 1, 13))
+        lMenu = LoginTests.TryLogin("mu1", "Pwd#2026").loginMenu
+        Assert.StartsWith("未讀訊息 1 筆", lMenu.Controls.Find("sendMsg", True)(0).Text)
+        Invoke(lMenu, "cmdEnd_Click")
+    End Sub
+
     ' 以滑鼠點選樹狀節點 (按下及放開), 如使用者所為
     Private Shared Sub ClickNode(lNode As System.Windows.Forms.TreeNode)
         Dim lAt As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, lNode.Bounds.X + 5, lNode.Bounds.Y + 5, 0)

@@ -97,6 +97,7 @@ Partial Public Class valsaNor
         If Len(curDb.parm) > 0 Then logMsg = logMsg + " " & curDb.parm
         sLogFirst = 0   '每次登入都寫入登入紀錄 (目錄在同一程式中開啟)
         getUserName()   '使用者名稱, 單位信箱及權限 (目錄在同一程式中, 如 sysInit)
+        sorgUserid = sUserid   '原始登入者 (登入紀錄 user_agent, 訊息讀取紀錄 msglog; 如 sysInit)
         setLogin()
         loadSysMenu()
         loginMenu.setLoginForm(Me, loginMsg)

@@ -237,6 +237,7 @@ Public Class garvavanMessage
         common.gMessageReadDate = common.sDate
         common.gMessageReadTime = ServerDateTime
         common.gMessageReadCount = 0
+        If tableOpenParm(1, "select userid from " & sLogFile & " where userid=@p0 and pgmid='msglog'", sorgUserid & "").Rows.Count = 0 Then executeParm(1, "insert into " & sLogFile & " (userid,pgmid,indates,intimes,outtimes) values (@p0,'msglog',0,0,0)", sorgUserid & "")
         common.updateLog(2, "msglog", common.gMessageReadDate, common.gMessageReadTime, common.gMessageReadTime)
 
         setMessage(3)

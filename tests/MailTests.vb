@@ -21,7 +21,7 @@ Public Class MailTests
             If Not lText.Contains("X-Envelope-To: <" & lTo & ">") Then Continue For
             lText = Regex.Replace(lText, "=\?utf-8\?Q\?(.*?)\?=", Function(m) Text.Encoding.UTF8.GetString(Regex.Matches(m.Groups(1).Value, "=([0-9A-F]{2})|(.)").Cast(Of Match).Select(Function(x) If(x.Groups(1).Success, Convert.ToByte(x.Groups(1).Value, 16), CByte(AscW(x.Groups(2).Value)))).ToArray))
             lText = Regex.Replace(lText, "=\?utf-8\?B\?(.*?)\?=", Function(m) Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Groups(1).Value)))
-            Dim lBody = Regex.Match(lText, "Content-Transfer-Encoding: base64\r\n\r\n([A-Za-z0-9+/=\r\n]+)")
+            Dim lBody = Regex.Match(lText, "Content-Transfer-Encoding: base64\r\n\r\n([A-Za-z0-9+/=\r\n]+)", RegexOptions.IgnoreCase)
             If lBody.Success Then lText &= Text.Encoding.UTF8.GetString(Convert.FromBase64String(lBody.Groups(1).Value.Replace(vbCrLf, "")))
             lList.Add(lText)
         Next
@@ -97,7 +97,7 @@ Public Class MailTests
         Invoke(lMsg, "cmdAdd_Click")
         lMsg.recnm.Text = "收件甲(mr1@mail.test)、收件乙(mr2@mail.test)"
         lMsg.subject.Text = "會議通知"
-        lMsg.msgText.Text = "明天開會"
+        lMsg.msgText.Text = "明天開會" & vbLf & "請準時"   ' Mono 的文字框以 LF 分行
         lMsg.subFile = {"", lFile}
         lMsg.subMax = 1
         Invoke(lMsg, "CmdExe_Click")
@@ -109,6 +109,7 @@ Public Class MailTests
         Assert.Contains("會議通知", lSent(0))
         Assert.Contains("X-Envelope-To: <mr1@mail.test>", lSent(0))
         Assert.Contains("附件1.txt", lSent(0))
+        Assert.Contains("明天開會<br>請準時", lSent(0))
         lMsg.readMailBox(20)
         Assert.Equal(2, lMsg.mailGrid.RowCount)
 

@@ -447,9 +447,9 @@ L1:
                         Next
 
                         .Subject = RTrim(lSubject) & sWork
-                        ' The body is sent as HTML, so the line-break marker must become <br> or
-                        ' lines would run together.
-                        lContent = getReplace(lContent, sRtnMark, "<br>")
+                        ' The body is sent as HTML, so the line-break marker (or LF alone, as Mono's
+                        ' text box gives) must become <br> or lines would run together.
+                        lContent = getReplace(getReplace(lContent, sRtnMark, "<br>"), vbLf, "<br>")
                         .Body = RTrim(lContent)
                         .IsBodyHtml = True
                         .Priority = MailPriority.Normal

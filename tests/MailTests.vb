@@ -210,7 +210,7 @@ Public Class MailTests
         Next
     End Sub
 
-    ' 第一次及第二次開啟選取畫面: 只加入點選的單位, 加在已寫的收件者之後
+    ' 第一次及第二次開啟選取畫面: 只加入點選的單位, 加在已寫的收件者之後; 清除收件者後再點選同一單位亦加入
     <Fact>
     Public Sub PickerAddsExactlyTheClickedUnitsToTheRecipientsAlreadyWrittenOnEveryOpening()
         SeedUser("mp1", "選取者")
@@ -219,14 +219,13 @@ Public Class MailTests
         Invoke(lMenu, "sendMsg_DoubleClick")
         Using lMsg As garvavanMessage = subCom.messageForm
             Invoke(lMsg, "cmdAdd_Click")
-            Dim lListed As String = ""
-            For Each lPicked In {"X02/X0202", "X01"}
+            lMsg.recnm.Text = "甲單位(a@mail.test)"
+            Dim lListed As New List(Of String)
+            For Each lExpected In {"甲單位(a@mail.test)、乙單位(b2@mail.test)", "乙單位(b2@mail.test)"}
                 DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
-                                                         If lPick.selOrg.Nodes.Count > 0 Then lListed = lPick.selOrg.Nodes(0).Text
+                                                         lListed.Add(String.Join("、", lPick.selOrg.Nodes.Cast(Of System.Windows.Forms.TreeNode).Select(Function(x) x.Text)))
                                                          lPick.treeOrg.Nodes("X02").Expand()
-                                                         Dim lNode As System.Windows.Forms.TreeNode = lPick.treeOrg.Nodes(Split(lPicked, "/")(0))
-                                                         If lPicked.Contains("/") Then lNode = lNode.Nodes(Split(lPicked, "/")(1))
-                                                         ClickNode(lNode)
+                                                         ClickNode(lPick.treeOrg.Nodes("X02").Nodes("X0202"))
                                                          Invoke(lPick, "cmdRtn_Click")
                                                      End Sub)
                 common.sshowMsg = 0
@@ -235,9 +234,10 @@ Public Class MailTests
                 Finally
                     common.sshowMsg = 1
                 End Try
+                Assert.Equal(lExpected, lMsg.recnm.Text)
+                lMsg.recnm.Text = ""
             Next
-            Assert.Equal("乙單位(b2@mail.test)", lListed)
-            Assert.Equal("乙單位(b2@mail.test)、甲單位(a@mail.test)", lMsg.recnm.Text)
+            Assert.Equal({"甲單位(a@mail.test)", ""}, lListed)
             Assert.True(lMsg.Enabled)
             Invoke(lMenu, "cmdEnd_Click")
         End Using

@@ -12,10 +12,10 @@ Public Class sdMailList
         treeOrg.search(searchOrg.Text)
     End Sub
 
-    Private Sub treeOrg_AfterSelect(sender As Object, e As System.Windows.Forms.TreeViewEventArgs) Handles treeOrg.AfterSelect
+    Private Sub treeOrg_NodeMouseClick(sender As Object, e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles treeOrg.NodeMouseClick
         ' Only nodes carrying "(address)" are picked, so multi-address parent nodes are never
-        ' added; only the user's selections count (mouse or keyboard), not the tree's own.
-        If e.Action <> TreeViewAction.Unknown And InStr(e.Node.Text, "(") > 0 Then
+        ' added; each click counts, even on the selected node, but not the tree's own selection.
+        If e.Button = MouseButtons.Left And InStr(e.Node.Text, "(") > 0 Then
             selOrg.addItem(0, e.Node.Name, e.Node.Text)
         End If
         bitMk += 1

@@ -21,7 +21,7 @@ Public Class MailTests
             If Not lText.Contains("X-Envelope-To: <" & lTo & ">") Then Continue For
             lText = Regex.Replace(lText, "=\?utf-8\?Q\?(.*?)\?=", Function(m) Text.Encoding.UTF8.GetString(Regex.Matches(m.Groups(1).Value, "=([0-9A-F]{2})|(.)").Cast(Of Match).Select(Function(x) If(x.Groups(1).Success, Convert.ToByte(x.Groups(1).Value, 16), CByte(AscW(x.Groups(2).Value)))).ToArray))
             lText = Regex.Replace(lText, "=\?utf-8\?B\?(.*?)\?=", Function(m) Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Groups(1).Value)))
-            Dim lBody = Regex.Match(lText, "Content-Transfer-Encoding: base64\r\n\r\n([A-Za-z0-9+/=\r\n]+)")
+            Dim lBody = Regex.Match(lText, "Content-Transfer-Encoding: base64\r\n\r\n([A-Za-z0-9+/=\r\n]+)", RegexOptions.IgnoreCase)
             If lBody.Success Then lText &= Text.Encoding.UTF8.GetString(Convert.FromBase64String(lBody.Groups(1).Value.Replace(vbCrLf, "")))
             lList.Add(lText)
         Next
@@ -97,7 +97,7 @@ Public Class MailTests
         Invoke(lMsg, "cmdAdd_Click")
         lMsg.recnm.Text = "收件甲(mr1@mail.test)、收件乙(mr2@mail.test)"
         lMsg.subject.Text = "會議通知"
-        lMsg.msgText.Text = "明天開會"
+        lMsg.msgText.Text = "明天開會" & vbLf & "請準時"   ' Mono 的文字框以 LF 分行
         lMsg.subFile = {"", lFile}
         lMsg.subMax = 1
         Invoke(lMsg, "CmdExe_Click")
@@ -109,6 +109,7 @@ Public Class MailTests
         Assert.Contains("會議通知", lSent(0))
         Assert.Contains("X-Envelope-To: <mr1@mail.test>", lSent(0))
         Assert.Contains("附件1.txt", lSent(0))
+        Assert.Contains("明天開會<br>請準時", lSent(0))
         lMsg.readMailBox(20)
         Assert.Equal(2, lMsg.mailGrid.RowCount)
 
@@ -147,10 +148,71 @@ Public Class MailTests
             Assert.Equal(9, CInt(LoginTests.Query("select sendkind from stn11 where sendid='md1'")))
             Invoke(lMenu, "cmdEnd_Click")
         End Using
+        ' 同一執行中再次登入: 訊息中心重新開啟, 共用資料集 2 已換新
+        lMenu = LoginTests.TryLogin("md1", "Pwd#2026").loginMenu
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            Invoke(lMsg, "cmdAdd_Click")
+            lMsg.subject.Text = "再次登入"
+            Invoke(lMsg, "cmdSave_Click")
+            Assert.Equal(1, CInt(LoginTests.Query("select count(*) from stn11 where sendid='md1' and sendkind=9 and subject=N'再次登入'")))
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
     End Sub
 
+    ' 關鍵字: 主旨, 內容或傳送者名稱含關鍵字之郵件; 空白列出全部
     <Fact>
-    Public Sub PickerAddsUnitsToTheRecipientsAlreadyWritten()
+    Public Sub KeywordNarrowsTheInboxToSubjectTextOrSenderName()
+        SeedUser("mk1", "查詢者")
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("mk1", "Pwd#2026").loginMenu
+        LoginTests.Query("delete from stn11 where recmail='mk1'")
+        For Each lRow In {"1|甲|預算會議|下午開會", "2|乙|人事|年度預算", "3|預算室|通知|請回覆", "4|丙|其他|無"}
+            Dim lPart() As String = Split(lRow, "|")
+            LoginTests.Query("insert into stn11 (senddt,sendtime,sendseq,sendkind,sendmark,sendid,sendmail,sendnm,recmail,recnm,subject,msgtext,attachcnt,rettext,retid,retdt,rettime) values (" &
+                             common.sDate & ",1," & lPart(0) & ",1,1,'x','x@mail.test',N'" & lPart(1) & "','mk1',N'查詢者',N'" & lPart(2) & "',N'" & lPart(3) & "',0,'','',0,0)")
+        Next
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            lMsg.readMailBox(10)
+            For Each lKey In {"預算|3", "zzz|0", "|4"}
+                lMsg.keyWord.Text = Split(lKey, "|")(0)
+                Invoke(lMsg, "keyWord_KeyDown", New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Enter))
+                Assert.Equal(CInt(Split(lKey, "|")(1)), lMsg.mailGrid.RowCount)
+            Next
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+    End Sub
+
+    ' 未讀筆數: 讀取收件後登出, 再收到一封, 下次登入只計這一封
+    <Fact>
+    Public Sub UnreadCountAfterTheNextLoginHoldsOnlyMailsAfterTheLastReading()
+        SeedUser("mu1", "未讀者")
+        LoginTests.Query("delete from stn11 where recmail='mu1'; delete from stl06 where pgmid='msglog'")
+        Dim lInsert As String = "insert into stn11 (senddt,sendtime,sendseq,sendkind,sendmark,sendid,sendmail,sendnm,recmail,recnm,subject,msgtext,attachcnt,rettext,retid,retdt,rettime) values ({0},{1},{2},1,1,'x','x@mail.test',N'甲','mu1',N'未讀者',N'通知','',0,'','',0,0)"
+        Dim lMenu As garvavanMenu = LoginTests.TryLogin("mu1", "Pwd#2026").loginMenu
+        LoginTests.Query(String.Format(lInsert, common.sDate, 1, 11) & "; " & String.Format(lInsert, common.sDate, 2, 12))
+        Invoke(lMenu, "sendMsg_DoubleClick")
+        Using lMsg As garvavanMessage = subCom.messageForm
+            lMsg.readMailBox(10)
+            Invoke(lMenu, "cmdEnd_Click")
+        End Using
+        LoginTests.Query(String.Format(lInsert, common.sDate, common.gMessageReadTime + 1, 13))
+        lMenu = LoginTests.TryLogin("mu1", "Pwd#2026").loginMenu
+        Assert.StartsWith("未讀訊息 1 筆", lMenu.Controls.Find("sendMsg", True)(0).Text)
+        Invoke(lMenu, "cmdEnd_Click")
+    End Sub
+
+    ' 以滑鼠點選樹狀節點 (按下及放開), 如使用者所為
+    Private Shared Sub ClickNode(lNode As System.Windows.Forms.TreeNode)
+        Dim lAt As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, lNode.Bounds.X + 5, lNode.Bounds.Y + 5, 0)
+        For Each lName In {"OnMouseDown", "OnMouseUp"}
+            lNode.TreeView.GetType.GetMethod(lName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lNode.TreeView, {lAt})
+        Next
+    End Sub
+
+    ' 第一次及第二次開啟選取畫面: 只加入點選的單位, 加在已寫的收件者之後; 清除收件者後再點選同一單位亦加入
+    <Fact>
+    Public Sub PickerAddsExactlyTheClickedUnitsToTheRecipientsAlreadyWrittenOnEveryOpening()
         SeedUser("mp1", "選取者")
         LoginTests.Query("delete from stc01 where orgid in ('X01','X02'); insert into stc01 (orgid,chiname,ipmail) values ('X01',N'甲單位','a@mail.test'),('X02',N'乙單位','b1@mail.test|b2@mail.test')")
         Dim lMenu As garvavanMenu = LoginTests.TryLogin("mp1", "Pwd#2026").loginMenu
@@ -158,20 +220,24 @@ Public Class MailTests
         Using lMsg As garvavanMessage = subCom.messageForm
             Invoke(lMsg, "cmdAdd_Click")
             lMsg.recnm.Text = "甲單位(a@mail.test)"
-            Dim lListed As String = ""
-            DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
-                                                     lListed = lPick.selOrg.Nodes(0).Text
-                                                     lPick.treeOrg.SelectedNode = lPick.treeOrg.Nodes("X02").Nodes("X0202")
-                                                     Invoke(lPick, "cmdRtn_Click")
-                                                 End Sub)
-            common.sshowMsg = 0
-            Try
-                Invoke(lMsg, "recnm_Click")
-            Finally
-                common.sshowMsg = 1
-            End Try
-            Assert.Equal("甲單位(a@mail.test)", lListed)
-            Assert.Equal("甲單位(a@mail.test)、乙單位(b2@mail.test)", lMsg.recnm.Text)
+            Dim lListed As New List(Of String)
+            For Each lExpected In {"甲單位(a@mail.test)、乙單位(b2@mail.test)", "乙單位(b2@mail.test)"}
+                DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
+                                                         lListed.Add(String.Join("、", lPick.selOrg.Nodes.Cast(Of System.Windows.Forms.TreeNode).Select(Function(x) x.Text)))
+                                                         lPick.treeOrg.Nodes("X02").Expand()
+                                                         ClickNode(lPick.treeOrg.Nodes("X02").Nodes("X0202"))
+                                                         Invoke(lPick, "cmdRtn_Click")
+                                                     End Sub)
+                common.sshowMsg = 0
+                Try
+                    Invoke(lMsg, "recnm_Click")
+                Finally
+                    common.sshowMsg = 1
+                End Try
+                Assert.Equal(lExpected, lMsg.recnm.Text)
+                lMsg.recnm.Text = ""
+            Next
+            Assert.Equal({"甲單位(a@mail.test)", ""}, lListed)
             Assert.True(lMsg.Enabled)
             Invoke(lMenu, "cmdEnd_Click")
         End Using

@@ -182,13 +182,14 @@ Public Class garvavanMessage
             End Select
         End If
 
+        If Len(keyWord.Tag) > 0 Then dataSql &= " and (subject like @p0 or msgtext like @p0 or sendnm like @p0) "
         dataSql &= " order by senddt desc, sendtime desc, sendseq desc "
         maxData = 0
 
         Call gridClear(mailGrid)
 
-        If tableOpen(1, 1, dataSql, "stn11") <> 0 Then
-            recTable = tableGetSource(1)
+        recTable = tableOpenParm(1, dataSql, "%" & keyWord.Tag & "%")
+        If recTable.Rows.Count <> 0 Then
             mailGrid.readBegin()
             maxData = recTable.Rows.Count
             mailGrid.RowCount = maxData
@@ -236,6 +237,7 @@ Public Class garvavanMessage
         common.gMessageReadDate = common.sDate
         common.gMessageReadTime = ServerDateTime
         common.gMessageReadCount = 0
+        If tableOpenParm(1, "select userid from " & sLogFile & " where userid=@p0 and pgmid='msglog'", sorgUserid & "").Rows.Count = 0 Then executeParm(1, "insert into " & sLogFile & " (userid,pgmid,indates,intimes,outtimes) values (@p0,'msglog',0,0,0)", sorgUserid & "")
         common.updateLog(2, "msglog", common.gMessageReadDate, common.gMessageReadTime, common.gMessageReadTime)
 
         setMessage(3)
@@ -563,7 +565,7 @@ hSkip:
             subject.Focus()
         End If
 
-        If TblSet(2) Is Nothing Then
+        If Not tableExists(2) Then
             Call tableOpen(1, 2, "select * from stn11 where sendkind=9 and sendmail='" & sUserid & "' and 0=1 ", "stn11")
         End If
         curData = tableGetSource(2).NewRow

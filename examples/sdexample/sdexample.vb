@@ -91,6 +91,13 @@ Public Class sdexample
         Select Case gJob
             Case "print"   '報表輸出 (sysPrint)
                 dataGrid1.Print(Me, 0, Me.Text, "單位: 件")
+            Case "xls"     '表格選單 (輸出: 表格寫入 Excel)
+                dataGrid1.ContextMenuStrip = contentToolGrid2
+            Case "template" 'Excel 範本輸出 (std17 類 99, 檔案代號 11)
+                dataGrid1.Print(Me, 11, Me.Text, "單位: 件")
+            Case "xlsmain" 'Excel 範本維護 (sdcomExcel)
+                Dim lDlg As New sdcomExcel
+                showResult(lDlg.xlsMain(99, "", "", Me))
             Case "chart"   '圖形 (sdcharts): 選取的儲存格
                 dataGrid1.SelectAll()
                 Dim lChart As New sdcharts

@@ -13,7 +13,8 @@ Module Seed
         exec("delete from std10 where userid='demo'")
         exec("insert into std10 (userid,username,pwd,adnm,orgid,email,status,updmk,startfunid,lmtdate,errcnt,lastlogindt,lastlogintime,lastip,cerkey,wrktext) values ('demo',@p0,@p1,'','A01','demo@mail.test',0,0,'demo',0,0,0,0,'','','')", "示範使用者", common.getQxeEncode(20, "Demo#2026"))
         Dim lMenu As String = "10|sys|統計資料庫系統|||||||1||||!70|m2|範例程式|||||||2||||!10|q|範例程式|||||||0||||!"
-        For Each lItem As String In {"|表格", "print pjpg=1|報表輸出", "chart|圖形", "kendo|圖形網頁", "search|定義查詢", "fldid|欄位選取", "date|日期選單", "selcode|機關選取",
+        For Each lItem As String In {"|表格", "print pjpg=1|報表輸出", "print prtcsv=1|報表輸出 CSV", "xls|表格輸出", "template|範本輸出", "xlsmain|範本維護",
+                                     "chart|圖形", "kendo|圖形網頁", "search|定義查詢", "fldid|欄位選取", "date|日期選單", "selcode|機關選取",
                                      "content|內容編輯", "edit|文字編輯", "moveobj|版面框", "sd17000 ymf=" & Format(gYY - 1, "0") & "01 ymt=" & Format(gYY - 1, "0") & "12|檢核轉檔", "cer|憑證檢核", "help|操作說明", "info|系統資訊"}
             Dim lPart() As String = Split(lItem, "|")
             lMenu &= "80|sdexample" & If(lPart(0) = "", "", " job=" & lPart(0)) & "|" & lPart(1) & "|||||||0||||!"
@@ -78,6 +79,10 @@ Module Seed
         exec("insert into std15 (kinds,funid,content1) values (9,@p0,@p1)", Format(gYY, "0"), dayMarks(gYY))
         exec("insert into std15 (kinds,funid,content1) values (60,'chartout',@p0)", memo("TXT", kendoPage))
 
+        ' Excel 範本 (std17 類 99, 檔案代號 11: DataGridView.Print 輸出種類 11; sdcomExcel 維護)
+        exec("delete from std17 where types=99 and fileid='11'")
+        exec("insert into std17 (types,funid,fileid,cname,descs,clsid,wrkid,trsdt,trstime,trsuserid,filetype,content1) values (99,'','11',@p0,'',0,0,0,0,'',0,@p1)", "統計月報", xlsTemplate("統計月報"))
+
         ' 內容 (sdContent): 本單位 1-1-1-1 的說明
         exec("delete from aam02 where term=1 and session1=1 and seq=1 and srl=1 and unit_id='A01'")
         exec("insert into aam02 (term,session1,seq,srl,unit_id,organ_id,type,type_seq,content,post_mk,fname,user_id,trans_date) values (1,1,1,1,'A01','A01',1,1,@p0,0,'','demo',0)",
@@ -104,6 +109,16 @@ Module Seed
         Next
         comText.memoWrite(3, "", "")
         Return lRow("content")
+    End Function
+
+    ''' <summary> Excel 範本 (.xls): 工作表「報表」, A1 為標題 </summary>
+    Function xlsTemplate(lTitle As String) As Byte()
+        Dim lBook As New NPOI.HSSF.UserModel.HSSFWorkbook
+        lBook.CreateSheet("報表").CreateRow(0).CreateCell(0).SetCellValue(lTitle)
+        Using lStream As New MemoryStream
+            lBook.Write(lStream)
+            Return lStream.ToArray
+        End Using
     End Function
 
     ''' <summary> 民國 lYY 年行事曆: 週六日及 1/1, 2/28, 4/4, 10/10 為假日; 第 13 月為次年 1 月 </summary>

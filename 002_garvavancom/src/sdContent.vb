@@ -394,9 +394,9 @@ Partial Public Class sdContent
         copyContent(lKind, content1, lContent2.Text)
         ' Nothing is shown when sshowMsg is set. cmdRtn and cmdExit only hide the form, which ends
         ' ShowDialog and keeps this instance for reuse. Only 傳回 sets rtnMark to 1, which copies
-        ' the RTF back.
+        ' the text back.
         If sshowMsg = 0 Then ShowDialog()
-        If rtnMark = 1 Then lContent2.Rtf = content1.Rtf
+        If rtnMark = 1 Then lContent2.Text = content1.Text
     End Sub
 
     Public Sub editContent(ByVal lKind As Integer, ByRef lContent2 As RichTextBox)
@@ -417,7 +417,7 @@ Partial Public Class sdContent
             Case Is <= 1
                 cmdRtn.Visible = True
                 ShowDialog()
-                If rtnMark = 1 Then lContent2.Rtf = content1.Rtf
+                If rtnMark = 1 Then lContent2.Text = content1.Text
             Case 2
                 cmdRtn.Visible = False
                 Me.Show()

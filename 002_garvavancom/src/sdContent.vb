@@ -444,8 +444,8 @@ Partial Public Class sdContent
         curLen = lContent1.SelectionLength
         ' Record marks become plain line breaks and blank lines collapse. Reassigning Text also
         ' drops all earlier formatting.
-        tmpStr = getReplace(tmpStr, sRtnMark, vbCr)
-        tmpStr = getReplace(tmpStr, vbCr & vbCr, vbCr)
+        tmpStr = getReplace(tmpStr, sRtnMark, vbLf)
+        tmpStr = getReplace(tmpStr, vbLf & vbLf, vbLf)
         lContent1.Text = tmpStr
         ' The extra break ends the last line, so the indent pass below handles it too.
         tmpStr &= vbCr

@@ -47,8 +47,10 @@ Module Seed
         exec(lFld, 200000002, "商業營業額", "千元", 300000001, "行業別", "每月商業營業額")
         exec(lFld, 200000003, "就業人數", "人", 0, "", "每月就業人數")
         exec(lFld, 300000001, "行業別", "", 0, "", "行業分類")
-        ' 檢核範圍 (sd17000): 就業人數 0 至 310
-        exec("update stc07 set chkfrom=0, chkto=310 where fldid=200000003")
+        ' 進階檢核 (sd17000, chkfld 及 reltext): CT 檢核列 (模式|期數|來源|主來源|起值|迄值|說明; 模式 14: 大於起值為錯誤),
+        ' CO 各列公式 (O), SO 來源 (S: 統計項 10 位, 分類對應 5 位 × 5, 條件)
+        exec("update stc07 set chkfld=1, reltext=@p0 where fldid=200000003",
+             memo("CT", "14|0|0|1|500|0|就業人數超過 500", "CO", memo("O", "S1"), "SO", memo("S", "200000003     0    0    0    0    0 and code1=0")))
         exec("delete from stc09 where codetype in (1,6,7,9,28,300000001)")
         For Each lCode As String In {"1|1|特定欄位", "1|2|統計項目", "1|3|複分類", "1|9|全部項目(含代碼名稱查詢)", "6|1|月報", "6|2|年報", "7|1|數值", "7|2|文字",
                                      "9|1|公務統計", "9|2|調查統計", "28|1|直條圖|10", "28|2|橫條圖|7", "28|3|折線圖|3", "28|4|圓形圖|17", "28|5|區域圖|13",
@@ -64,6 +66,8 @@ Module Seed
                 exec("insert into stm02 (fldid,code1,code2,code3,code4,code5,yy,mm,dd,num,premk,postmk,transdate) values (@p0,0,0,0,0,0,@p1,@p2,0,@p3,'','',0)", lFldid, gYY - 1, lMM, (lFldid - 200000000) * 100 + lMM * 7 Mod 30)
             Next
         Next
+        ' 違反檢核: 去年 6 月就業人數 999
+        exec("update stm02 set num=999 where fldid=200000003 and yy=@p0 and mm=6", gYY - 1)
 
         ' 報表格式 (sdsearch, moveObj): 第 1 類報表 101, 102
         exec("delete from std06 where type=1 and rptid in (101,102)")

@@ -2527,8 +2527,11 @@ L9:     sysStdMsg("E000", csgn & ":" & Err.Description)
             Case 2
                 Try
                     ' ShowDialog on a visible form throws, so the preview is hidden first. If the
-                    ' modal show still fails, it is shown modeless.
+                    ' modal show still fails, it is shown modeless. Mono's ShowDialog disables every
+                    ' open form, the preview shown before among them, so it is enabled again once the
+                    ' modal loop runs.
                     PrtPreview.Hide()
+                    PrtPreview.BeginInvoke(Sub() PrtPreview.Enabled = True)
                     PrtPreview.ShowDialog()
                 Catch ex As Exception
                     Try

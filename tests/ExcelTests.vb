@@ -144,6 +144,42 @@ Public Class ExcelTests
         Assert.Equal(12.0, lSheet.GetRow(3).GetCell(1).NumericCellValue)
     End Sub
 
+    ' 表格列印的輸出對話視窗 (prtcsv=1): CSV 鈕寫出表格的 CSV; ODS 鈕之後, 呼叫端的 Excel 輸出另存 .ods
+    <Fact>
+    Public Sub OutputDialogCsvWritesTheGridAndOdsAddsOdsToExcelOutput()
+        Login()
+        WorkDir()
+        SeedTemplate(99, "11")
+        Dim lCmd As String = common.sCommand
+        common.sCommand = lCmd & " prtcsv=1"
+        common.sshowMsg = 0
+        Dim lForm As New stdForm
+        Dim lGrid As DataGridView = Grid()
+        lForm.Controls.Add(lGrid)
+        Dim lBefore As String() = Temps(".csv")
+        ' 對話視窗顯示後不再顯示訊息 (開啟 CSV 檔)
+        For Each lButton As String In {"cmdcsv_Click", "cmdODS_Click"}
+            DialogTests.WhenShown(Of sysPrint)(Sub(lPrt)
+                                                   common.sshowMsg = 1
+                                                   DialogTests.Click(lPrt, lButton)
+                                               End Sub)
+            lGrid.Print(lForm, 0, "水果", "公斤")
+            common.sshowMsg = 0
+            If lButton = "cmdcsv_Click" Then Assert.Equal({"""品名"",""數量""", """蘋果"",""12""", """香蕉"",""7""", """芭樂"",""30"""}, File.ReadAllLines(Made(lBefore, ".csv"), Text.Encoding.GetEncoding("Big5")))
+        Next
+        common.sCommand = lCmd
+        comExcel.xlsSpireMk = 0
+        Dim lXls As New comExcel, lFile As String = ""
+        lXls.read(99, "", "11", lFile)
+        lXls.open(lFile)
+        lXls.closeLink(2)
+        ' 不留給其他測試 (ODS 標記時 Excel 輸出刪除原檔)
+        sysPrint.genODSMk = 0
+        Using lOds As New Compression.ZipArchive(File.OpenRead(Path.ChangeExtension(lFile, ".ods"))), lXml As New StreamReader(lOds.GetEntry("content.xml").Open)
+            Assert.Contains("月報", lXml.ReadToEnd)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub GridSavedAsCsv()
         Dim lDir As String = WorkDir()

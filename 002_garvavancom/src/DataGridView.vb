@@ -1030,9 +1030,9 @@ L0:
         End If
         ' Device 9 ends without printing.
         If gGridPrt.curDevice = 9 Then Return 0
-        ' Device 3 writes the visible rows and columns to a CSV file with a random name and opens
-        ' it in place of printing.
-        If gGridPrt.curDevice = 3 Then
+        ' Device 3 (and the CSV button's device 7) writes the visible rows and columns to a CSV
+        ' file with a random name and opens it in place of printing.
+        If gGridPrt.curDevice = 3 OrElse gGridPrt.curDevice = sysPrint.prtDevice.Csv Then
             Dim lSW As System.Text.StringBuilder = New System.Text.StringBuilder()
             Dim lFname As String = common.getRandom(6) & ".csv"
             lBegin = lWidth(0)

@@ -812,12 +812,12 @@ Public Class sysPrint
     End Sub
 
     ''' <summary>
-    ''' ODS uses the Excel device, with genODSMk set to 2.
+    ''' ODS uses the Excel device, with genODSMk set to 1, the value comExcel reads.
     ''' </summary>
     Private Sub cmdODS_Click(sender As System.Object, e As System.EventArgs) Handles cmdODS.Click
         curDevice = prtDevice.Excel
         comCurDevice = curDevice
-        genODSMk = 2
+        genODSMk = 1
         Me.Hide()
     End Sub
 

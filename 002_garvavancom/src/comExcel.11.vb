@@ -94,7 +94,7 @@ Partial Public Class comExcel
     Dim isysFile As String
     If Len(lXlsFile) > 0 Then
       isysFile = lXlsFile
-      If InStr(isysFile, ":") = 0 Then isysFile = getOutPath() & isysFile
+      If InStr(isysFile, ":") = 0 AndAlso InStr(isysFile, "/") = 0 Then isysFile = getOutPath() & isysFile
       Call saveSPFile(isysFile, 0)
       If Len(lOrgFile) > 0 AndAlso lOrgFile <> isysFile Then killFile(lOrgFile)
       apExcelFile = isysFile
@@ -112,8 +112,8 @@ Partial Public Class comExcel
     If Len(lXlsFile) > 0 Then
       Call setTopPos()
       isysFile = lXlsFile
-      ' A path without ":" is taken as relative to the output folder.
-      If InStr(isysFile, ":") = 0 Then isysFile = getOutPath() & isysFile
+      ' A path without ":" (or "/", this system's root) is taken as relative to the output folder.
+      If InStr(isysFile, ":") = 0 AndAlso InStr(isysFile, "/") = 0 Then isysFile = getOutPath() & isysFile
 
       apExcel.Application.ActiveWorkbook.SaveAs(isysFile, FileFormat:=Excel.XlFileFormat.xlWorkbookNormal)
       ' The original file is removed only when it differs from the new one, so the file just

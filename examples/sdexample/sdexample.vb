@@ -80,6 +80,7 @@ Public Class sdexample
 
     Private Sub cmdPrint_Click(sender As Object, e As EventArgs) Handles cmdPrint.Click
         dataGrid1.Print(Me, 0, Me.Text, "單位: 件")
+        Me.Enabled = True   '如 runJob (Mono: 以 Hide 結束的對話視窗不恢復呼叫端)
     End Sub
 
     Private Sub fdate_DoubleClick(sender As Object, e As EventArgs) Handles fdate.DoubleClick

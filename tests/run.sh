@@ -38,7 +38,7 @@ for i in $(seq 300); do grep -q listening "$work/sqlstub.log" && grep -q listeni
 cert-sync --quiet --user "$SMTPSINK_DIR/smtpsink.crt"
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
-# -verbose names each test as it starts; TESTS_FILTER (e.g. "-class MenuTests") runs a part; timeout ends a run that still hangs (tests/Watchdog.vb closes windows left open)
+# -verbose names each test as it starts; TESTS_FILTER (e.g. "-class tests.MenuTests") runs a part; timeout ends a run that still hangs (tests/Watchdog.vb closes windows left open)
 timeout -k 30 1800 xvfb-run -a mono "$runner" tests/bin/Debug/tests.dll -parallel none -verbose ${TESTS_FILTER:-} | tee "$work/xunit.log"
 rc=${PIPESTATUS[0]}
 set -e

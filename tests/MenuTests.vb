@@ -94,7 +94,12 @@ Public Class MenuTests
         Seed("m4", Replace(Menu, "sd2000q", "sd2000q job=chart"))
         Dim lMenu As garvavanMenu = LoginTests.TryLogin("m4", "Pwd#2026").loginMenu
         Click(lMenu, 2)
+        Invoke(lMenu, "insFacor_Click", 16)
         Invoke(lMenu, "insFacor_Click", 17)
+        Invoke(lMenu, "cmdEnd_Click")
+        lMenu = LoginTests.TryLogin("m4", "Pwd#2026").loginMenu
+        ' 移除前面的最愛, 後面的最愛移前仍帶自己的參數
+        Invoke(lMenu, "delFavor_Click", 16)
         Invoke(lMenu, "cmdEnd_Click")
         lMenu = LoginTests.TryLogin("m4", "Pwd#2026").loginMenu
         Assert.Equal("sd2000q", lMenu.pForm.curPgmid(16).pgmid)

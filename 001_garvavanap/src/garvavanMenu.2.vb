@@ -567,6 +567,7 @@ Partial Public Class garvavanMenu
                         For ly = lx + 1 To .gTotCnt
                             .gPgmList(ly - 1).type = .gPgmList(ly).type
                             .gPgmList(ly - 1).pgmid = .gPgmList(ly).pgmid
+                            .gPgmList(ly - 1).parm = .gPgmList(ly).parm
                             .gPgmList(ly - 1).start = .gPgmList(ly).start
                             .gPgmList(ly - 1).pgmnm = .gPgmList(ly).pgmnm
                             .gPgmList(ly - 1).idNo = .gPgmList(ly).idNo

@@ -210,7 +210,7 @@ Public Class MailTests
         Next
     End Sub
 
-    ' 第一次及第二次開啟選取畫面: 只加入點選的單位, 加在已寫的收件者之後; 清除收件者後再點選同一單位亦加入
+    ' 每次開啟選取畫面: 只加入點選的單位, 加在已寫的收件者之後; 已列的單位再點選只列一次; 清除收件者後再點選同一單位亦加入
     <Fact>
     Public Sub PickerAddsExactlyTheClickedUnitsToTheRecipientsAlreadyWrittenOnEveryOpening()
         SeedUser("mp1", "選取者")
@@ -221,7 +221,8 @@ Public Class MailTests
             Invoke(lMsg, "cmdAdd_Click")
             lMsg.recnm.Text = "甲單位(a@mail.test)"
             Dim lListed As New List(Of String)
-            For Each lExpected In {"甲單位(a@mail.test)、乙單位(b2@mail.test)", "乙單位(b2@mail.test)"}
+            For Each lExpected In {"甲單位(a@mail.test)、乙單位(b2@mail.test)", "甲單位(a@mail.test)、乙單位(b2@mail.test)", "乙單位(b2@mail.test)"}
+                If lListed.Count = 2 Then lMsg.recnm.Text = ""
                 DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
                                                          lListed.Add(String.Join("、", lPick.selOrg.Nodes.Cast(Of System.Windows.Forms.TreeNode).Select(Function(x) x.Text)))
                                                          lPick.treeOrg.Nodes("X02").Expand()
@@ -235,9 +236,8 @@ Public Class MailTests
                     common.sshowMsg = 1
                 End Try
                 Assert.Equal(lExpected, lMsg.recnm.Text)
-                lMsg.recnm.Text = ""
             Next
-            Assert.Equal({"甲單位(a@mail.test)", ""}, lListed)
+            Assert.Equal({"甲單位(a@mail.test)", "甲單位(a@mail.test)、乙單位(b2@mail.test)", ""}, lListed)
             Assert.True(lMsg.Enabled)
             Invoke(lMenu, "cmdEnd_Click")
         End Using

@@ -15,8 +15,9 @@ Public Class sdMailList
     Private Sub treeOrg_NodeMouseClick(sender As Object, e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles treeOrg.NodeMouseClick
         ' Only nodes carrying "(address)" are picked, so multi-address parent nodes are never
         ' added; each click counts, even on the selected node, but not the tree's own selection.
+        ' Repeats are found by text: names written back by selectMail carry no unit id.
         If e.Button = MouseButtons.Left And InStr(e.Node.Text, "(") > 0 Then
-            selOrg.addItem(0, e.Node.Name, e.Node.Text)
+            selOrg.addItem(1, e.Node.Name, e.Node.Text)
         End If
         bitMk += 1
     End Sub

@@ -107,20 +107,22 @@ Public Class LoginTests
         Assert.Equal(0, CInt(Query("select errcnt from std10 where userid='u4'")))
     End Sub
 
-    ' 三位使用者先後登入, 下次啟動列出三位, 最後一位在前; 勾選時桌面有系統名稱的捷徑
+    ' 三位使用者先後登入, 下次啟動列出三位, 最後一位在前, 再登入者只列一次 (代號相含者不算重複); 勾選時桌面有系統名稱的捷徑
     <Fact>
     Public Sub LastUsersListKeepsEveryUserLastFirst()
-        AddUser("u5") : AddUser("u6") : AddUser("u7")
-        Dim lForm As valsaNor = TryLogin("u5", "Secret#2026", lShortcut:=True)
+        AddUser("u51") : AddUser("u52") : AddUser("u5")
+        Dim lForm As valsaNor = TryLogin("u51", "Secret#2026", lShortcut:=True)
         Dim lLnk As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), lForm.sysList.Text & ".LNK")
         Assert.Contains("TargetPath=" & System.Windows.Forms.Application.ExecutablePath, File.ReadAllText(lLnk))
         File.Delete(lLnk)
-        TryLogin("u6", "Secret#2026", lSameDir:=True)
-        TryLogin("u7", "Secret#2026", lSameDir:=True)
+        TryLogin("u5", "Secret#2026", lSameDir:=True)
+        TryLogin("u52", "Secret#2026", lSameDir:=True)
+        TryLogin("u5", "Secret#2026", lSameDir:=True)
         lForm = New valsaNor
         lForm.valsaNor_Load(lForm, EventArgs.Empty)
         Assert.Equal(3, lForm.userid.Items.Count)
-        Assert.StartsWith("u7", lForm.userid.Items(0))
+        Assert.StartsWith("u5-", lForm.userid.Items(0))
+        Assert.StartsWith("u52-", lForm.userid.Items(1))
     End Sub
 
     <Fact>

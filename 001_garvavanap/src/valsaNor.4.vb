@@ -52,7 +52,7 @@ Partial Public Class valsaNor
         Dim tmpStr As String = userid.Text
         userid.Items.Insert(0, userid.Text)
         For i = 1 To userid.Items.Count - 1
-            If InStr(userid.Items.Item(i), sUserid) > 0 Then
+            If getText3(userid.Items.Item(i)) = sUserid Then
                 userid.Items.RemoveAt(i)
                 Exit For
             End If

@@ -382,6 +382,9 @@ Partial Public Class sdContent
 
     Private Sub content1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles content1.KeyPress, btnSize1.KeyPress
         If e.KeyChar = Chr(13) Then
+            ' The text box (Mono) puts the line break in after KeyPress; it is put in here first, so
+            ' insertPar reads the line before it and the label starts the new line.
+            If sender Is content1 Then content1.SelectedText = vbLf : e.Handled = True
             insertPar(0)
         End If
     End Sub

@@ -1105,6 +1105,9 @@ L0:
         Dim pageMsg As String
         sProcPage = 0
         sProcIdx = 0
+        ' A preview leaves its print controller on PrintDoc, and Mono's preview control keeps one it
+        ' finds there: a later new preview then got no pages and a print went to that preview.
+        PrintDoc.PrintController = New System.Drawing.Printing.StandardPrintController
         If sPagelCnt = 0 AndAlso curDevice = prtDevice.Screen Then
             sRealPage = sRealPage - 1
         End If

@@ -274,6 +274,7 @@ Partial Public Class garvavanMenu
                         Case Is <= 20, 90
                             Exit For
                     End Select
+                    If lCnt >= 46 Then Exit For
                     lCnt += 1
                     .curPgmid(lCnt) = .gPgmList(lx)
                     mainFlow.Controls("maincmd" & Format(lCnt, "0")).Text = .gPgmList(lx).pgmnm
@@ -494,9 +495,8 @@ Partial Public Class garvavanMenu
                         goNext.Visible = False
                 End Select
             Case Else
-                ' lCurPgmid is still empty on this branch, so only a space and the parameters go
-                ' before the call.
-                apShell(0, lCurPgmid & " " & lPgmParm.parm)
+                ' On this branch the program id and its parameters go to the launcher.
+                apShell(0, lPgmParm.pgmid & " " & lPgmParm.parm)
         End Select
 
         sender.enabled = True
@@ -615,7 +615,7 @@ Partial Public Class garvavanMenu
 
     Private Sub chgPgmNm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chgPgmNm.Click
         Dim lstr As String
-        If gCurIdx >= 15 Then
+        If gCurIdx > 15 Then
             With pForm
                 lstr = .curPgmid(gCurIdx).pgmnm
                 lstr = InputBox("請輸入自訂功能名稱", lstr, lstr)

@@ -39,7 +39,7 @@ Partial Public Class valsaNor
             If common.getFileVer(dstPgm) > common.getFileVer(srcPgm) Then
                 comIO.fileCopy2(dstPgm, srcPgm)
             End If
-            srcPgm = dstPath & "valsanor.exe"
+            srcPgm = dstPath & "statiscom.exe"
             dstPgm = common.getWorkPath() & "garvavan\statiscom.exe"
             If common.getFileVer(dstPgm) > common.getFileVer(srcPgm) Then
                 comIO.fileCopy2(dstPgm, srcPgm)
@@ -49,7 +49,7 @@ Partial Public Class valsaNor
                 common.downLoadFile(common.getWorkPath() & "garvavan\", "statiscom")
                 common.downLoadFile(common.getWorkPath() & "garvavan\", "valsanor")
                 If common.getFileVer(dstPgm) > common.getFileVer(srcPgm) Then
-                    common.apShell(srcPgm & "   rtn=[" & srcPgm & "] ")
+                    common.apShell(dstPgm & "   rtn=[" & srcPgm & "] ")
                     End
                 End If
             End If

@@ -30,6 +30,9 @@ Partial Public Class valsaNor
         Public showmsg As Integer
     End Class
 
+    Private mForCodeExpire As Long = 0
+    Private mForCodeTries As Integer = 0
+
     Public Sub getPwdParm()
         Dim lStr As String = "select wrktext from " & gd10 & " where userid='sys0' "
 
@@ -47,7 +50,7 @@ Partial Public Class valsaNor
             gPwdForMsg = getCmdItem("pwdfor", lStr)
             gPwdMailTitle = getCmdItem("pwdmttl", lStr)
             gPwdMailText = getCmdItem("pwdmtxt", lStr)
-            gPwdMailText2 = getCmdItem("pwdmtxt", lStr)
+            gPwdMailText2 = getCmdItem("pwdmtxt2", lStr)
         End If
 
         If gPwdLen = 0 Then gPwdLen = 12
@@ -64,7 +67,7 @@ Partial Public Class valsaNor
         If Len(gPwdMailTitle) = 0 Then gPwdMailTitle = "「統計資料庫系統」密碼重設"
 
         If Len(gPwdMailText) = 0 Then gPwdMailText = "#uidnm# 你好:" & vbCrLf & _
-                                                     "「統計資料庫系統」密碼重設通知，請於提出申請後#wait#分鐘內，點擊下方網址，完成密碼重設設定，" & vbCrLf & _
+                                                     "「統計資料庫系統」密碼重設通知，請於提出申請後#lock#分鐘內，點擊下方網址，完成密碼重設設定，" & vbCrLf & _
                                                      " <a href='#URL#'>點選忘記密碼</a>  " & vbCrLf & _
                                                      "如果你未提出密碼重設的申請，請忽略並刪除這封郵件。"
         If Len(gPwdMailText2) = 0 Then gPwdMailText2 = "#uidnm# 你好:" & vbCrLf & _
@@ -225,7 +228,7 @@ Partial Public Class valsaNor
     End Sub
 
     Private Sub cmdForget2_Click(sender As Object, e As EventArgs) Handles cmdForget2.Click
-        Dim lStr As String = Trim(qxe.Text)
+        Dim lStr As String = ""
         Dim lForInd As String = ""
         Dim lUserRow As DataRow
 
@@ -339,7 +342,10 @@ Partial Public Class valsaNor
             lSql = lSql & ",trstime=" & Format(Now, "HHmmss") & ",lmtdate=" & Format(sDate - 1, "0")
             lSql = lSql & " where userid='" & Replace(sUserid, "'", "''") & "' "
 
-            executeSql(lSql)
+            If executeSql(lSql) < 0 Then
+                MsgBox("密碼重設失敗，請重新申請。")
+                Exit Sub
+            End If
 
             MsgBox(getUserMsg(5, lUserRow, ""))
 
@@ -376,12 +382,14 @@ Partial Public Class valsaNor
                     Me.Focus()
                     Exit Sub
                 Case 3
-                    lForInd0 = DateTime.Now.Ticks + (900 * tickBaseS)
+                    lForInd0 = DateTime.Now.Ticks + (900 * tickBase)
                     Call setPanel2(0)
 
                     Dim lCodeBytes(3) As Byte
                     System.Security.Cryptography.RandomNumberGenerator.Create().GetBytes(lCodeBytes)
                     gRndNum = Format(BitConverter.ToUInt32(lCodeBytes, 0) Mod 1000000UI, "000000")
+                    mForCodeExpire = lForInd0
+                    mForCodeTries = 0
 
                     If insertMail(0, lMailFrom, lMailFromNm, Trim(lUserRow.Item("email")), Trim(lUserRow.Item("username")), _
                     getUserMsg(6, lUserRow, ""), getUserMsg(8, lUserRow, lUrl), "") Then
@@ -447,13 +455,21 @@ L0:
     End Sub
 
     Private Sub cmdForget3_Click(sender As Object, e As EventArgs) Handles cmdForget3.Click
+        If Len(gRndNum) = 0 Or DateTime.Now.Ticks > mForCodeExpire Then
+            gRndNum = ""
+            MsgBox("認證碼已失效，請重新申請")
+            Exit Sub
+        End If
         If gRndNum = Trim(verid2.Text) Then
+            gRndNum = ""
             Call setPanel(-1)
             Me.Focus()
 
             If Len(userid2.Text) = 0 Then userid2.Text = getText3(userid.Text)
             apShell(0, downLoadFile(curDb.subfile, "sd8300m") & " upwd=1 gotac=1   first=1 agent=1 uid=" & getText3(userid2.Text) & SQueryMark)
         Else
+            mForCodeTries = mForCodeTries + 1
+            If mForCodeTries >= gPwdTime Then gRndNum = ""
             MsgBox("認證碼輸入錯誤")
             Exit Sub
         End If

@@ -184,7 +184,7 @@ Public Class ExcelTests
     Public Sub GridSavedAsCsv()
         Dim lDir As String = WorkDir()
         Dim lFile As String = Grid().saveCSV("水果", lDir)
-        Assert.Equal({""" "",""品名"",""數量"",", "蘋果,12,", "香蕉,7,", "芭樂,30,"}, File.ReadAllLines(lFile))
+        Assert.Equal({""" "",""品名"",""數量"",", """"",蘋果,12,", """"",香蕉,7,", """"",芭樂,30,"}, File.ReadAllLines(lFile))
     End Sub
 
     <Fact>

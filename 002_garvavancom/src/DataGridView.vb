@@ -134,6 +134,7 @@ Public Class DataGridView
     Public Function getCellEdit() As Integer
         On Error Resume Next
         If Me.RowCount <= 0 Then Return -1
+        If gCellEdit Is Nothing Then Return -1
         Dim lRow As Integer = Me.CurrentCell.RowIndex
         Dim lCol As Integer = Me.CurrentCell.ColumnIndex
         If lRow >= 0 Then
@@ -263,10 +264,15 @@ Public Class DataGridView
                 lRow0 = Me.CurrentCell.RowIndex
                 lCol0 = Me.CurrentCell.ColumnIndex
             End If
-            ' V, X and D go straight to the clipboard code. Any other key jumps to L0 unless it is
+            ' With Ctrl held, V, X and D go straight to the clipboard code and S, F and H to L0;
+            ' without Ctrl those six keys do nothing here. Any other key jumps to L0 unless it is
             ' Ctrl+C with Alt held or with clipboard copy disabled.
             Select Case lKeyCode
                 Case Keys.V, Keys.X, Keys.D
+                    If lControl = 0 Then GoTo L2
+                Case Keys.S, Keys.F, Keys.H
+                    If lControl = 0 Then GoTo L2
+                    GoTo L0
                 Case Else
                     If (lAlt = 0 AndAlso Not Me.ClipboardCopyMode = DataGridViewClipboardCopyMode.Disable) OrElse lControl = 0 OrElse lKeyCode <> Keys.C Then GoTo L0
             End Select
@@ -614,7 +620,7 @@ L3:
                 lData = InputBox("請輸入搜尋字串，搜尋字串會搜尋表格內所有符合之字串並將顏色改為紅色", "搜尋字串", gGridWord)
                 ' The find-next position is reset even when the entry is empty; an empty entry
                 ' keeps the previous search word and changes no cell.
-                gGridCurRow = 0 : gGridCurCol = 0
+                gGridCurRow = 0 : gGridCurCol = -1
                 If Len(lData) > 0 Then
                     gGridWord = lData
                     If lKind = 2 Then
@@ -664,11 +670,9 @@ L3:
                     Dim lFirst As Integer = 0
                     Dim lNowCol As Integer = gGridCurCol
                     lData = gGridWord
-                    ' (0,0) means no previous hit, so the search starts on the first cell itself;
+                    ' Column -1 means no previous hit, so the search starts on the first cell itself;
                     ' otherwise it starts one column after the last hit.
-                    If gGridCurRow > 0 OrElse gGridCurCol > 0 Then
-                        lNowCol = lNowCol + 1
-                    End If
+                    lNowCol = lNowCol + 1
                     For lInt = gGridCurRow To Me.RowCount - 1
                         With Me.Rows(lInt)
                             For lIntr = lNowCol To Me.ColumnCount - 1
@@ -690,7 +694,7 @@ L3:
                     If lFirst = 0 Then
                         MsgBox("往下已沒有資料符合，繼續搜尋會從頭找起")
                         ' After the last hit, the next F3 starts again from the top.
-                        gGridCurRow = 0 : gGridCurCol = 0
+                        gGridCurRow = 0 : gGridCurCol = -1
                     End If
                 End If
         End Select
@@ -978,10 +982,10 @@ L0:
 
             If Not Me.Columns(lInt).Visible Then lWidth(lInt + 1) = 0
             '--------若是right,center,left時，我們設正常-----
-            If Me.gAlign(lInt) = 0 Then
+            If Me.gAlign(lInt + 1) = 0 Then
                 Select Case Me.Columns(lInt).DefaultCellStyle.Alignment
                     Case DataGridViewContentAlignment.MiddleRight, DataGridViewContentAlignment.TopRight, DataGridViewContentAlignment.BottomRight
-                        Me.gAlign(lInt) = 2
+                        Me.gAlign(lInt + 1) = 2
                 End Select
             End If
             If lWidth(lInt + 1) > 0 Then
@@ -1039,8 +1043,8 @@ L0:
             If Me.ColumnHeadersVisible Then
                 If Me.RowHeadersVisible Then lSW.Append(",")
                 For lInt = 0 To Me.ColumnCount - 1
-                    If lInt > 0 Then lSW.Append(",")
                     If Me.Columns(lInt).Visible Then
+                        If lInt > 0 Then lSW.Append(",")
                         lSW.Append(ChrW(34)).Append(Me.Columns(lInt).HeaderText).Append(ChrW(34))
                     End If
                 Next
@@ -1542,6 +1546,7 @@ L0:
         ' The header line starts with a quoted blank for the row-header column, and every field,
         ' the last included, is followed by a comma.
         lSb.Append(ChrW(34) & " " & ChrW(34) & ",")
+        lWidth(0) = 10
         '-------計算每一個欄位寬度---
         For lInt = 0 To Me.ColumnCount - 1
             lWidth(lInt + 1) = getWidthLen(Me.Columns(lInt).Width)
@@ -1558,8 +1563,8 @@ L0:
             lSb.Clear()
             With Me.Rows(lInt)
                 If Me.Rows(lInt).Visible Then
-                    ' Row-header values are written only when the first row has a header; once
-                    ' set, lWidth(0) stays on for every row.
+                    ' Every line writes a row-header value, matching the header line's leading
+                    ' field; lWidth(0) is set when that field is written.
                     If lInt = 0 AndAlso Len(Trim(.HeaderCell.Value)) > 0 Then lWidth(0) = 10
                     If lWidth(0) > 0 Then lSb.Append(ChrW(34)).Append(RTrim(.HeaderCell.Value)).Append(ChrW(34)).Append(",")
                     For lIntr = 0 To Me.ColumnCount - 1
@@ -1632,7 +1637,7 @@ L0:
                 lWork &= "lvardata+=""" & lData & """;" & common.sRtnMark : lData = ""
                 For lInt = 0 To lGrid.RowCount - 1
                     If Len(Trim(lGrid.Rows(lInt).HeaderCell.Value & "")) > 0 Then
-                        lData &= "<value xid='x" & Format(lInt + 1, "") & "'>" & Trim(lGrid.Rows(lInt).HeaderCell.Value & "") & "</value>"
+                        lData &= "<value xid='x" & Format(lInt + 1, "") & "'>" & getScriptText(System.Security.SecurityElement.Escape(Trim(lGrid.Rows(lInt).HeaderCell.Value & ""))) & "</value>"
                     Else
                         ' Rows without a header are named h1, h2 and so on by position.
                         lData &= "<value xid='x" & Format(lInt + 1, "") & "'>h" & Format(lInt + 1, "") & "</value>"
@@ -1643,7 +1648,7 @@ L0:
                 lWork &= "lvardata+=""" & lData & """;" & common.sRtnMark : lData = ""
                 lData &= "<graphs>"
                 For lIntr = 0 To lGrid.ColumnCount - 1
-                    lData &= "<graph gid='y" & Format(lIntr + 1, "") & "' title='" & Trim(lGrid.Columns(lIntr).HeaderText) & "'>"
+                    lData &= "<graph gid='y" & Format(lIntr + 1, "") & "' title='" & getScriptText(System.Security.SecurityElement.Escape(Trim(lGrid.Columns(lIntr).HeaderText))) & "'>"
                     lWork &= "lvardata+=""" & lData & """;" & common.sRtnMark : lData = ""
                     For lInt = 0 To lGrid.RowCount - 1
                         lData &= "<value xid='x" & Format(lInt + 1, "") & "'>" & getValue(Trim(lGrid.Rows(lInt).Cells(lIntr).Value)) & "</value>"
@@ -1664,7 +1669,7 @@ L0:
                     For lInt = 0 To lGrid.RowCount - 1
                         ' Slices are titled column header, "/", row header; the very first slice
                         ' is pulled out.
-                        lData &= "<slice title='" & lTitle & "/" & Trim(lGrid.Rows(lInt).HeaderCell.Value) & "' "
+                        lData &= "<slice title='" & getScriptText(System.Security.SecurityElement.Escape(lTitle & "/" & Trim(lGrid.Rows(lInt).HeaderCell.Value))) & "' "
                         If lInt = 0 AndAlso lIntr = 0 Then lData &= " pull_out='true' "
                         lData &= ">" & Format(getValue(Trim(lGrid.Rows(lInt).Cells(lIntr).Value)), "") & "</slice>"
                         lWork &= "lvardata+=""" & lData & """;" & common.sRtnMark : lData = ""
@@ -1688,8 +1693,8 @@ L0:
             For lInt = 0 To lGrid.ColumnCount - 1
                 lWork = lGrid.Columns(lInt).HeaderText & ""
                 If Len(lWork) = 0 Then lWork = "C" & Format(lInt + 1, "")
-                lHtml = getReplace(lHtml, "#h" & Format(lInt, "") & "#", lWork)
-                lVar &= common.sRtnMark & "ltitle[" & Format(lInt, "") & "]=""" & lWork & """;"
+                lHtml = getReplace(lHtml, "#h" & Format(lInt, "") & "#", System.Net.WebUtility.HtmlEncode(lWork))
+                lVar &= common.sRtnMark & "ltitle[" & Format(lInt, "") & "]=""" & getScriptText(lWork) & """;"
             Next
             For lInt = 0 To lGrid.RowCount - 1
                 lWork = lGrid.Rows(lInt).HeaderCell.Value & ""
@@ -1697,7 +1702,7 @@ L0:
                 ' Each row becomes a script object such as {head:'Jan',h0:10,h1:20}, separated by
                 ' commas; empty row headers become H1, H2 and so on. #maxlen# receives the longest
                 ' value's length.
-                lData &= "{head:'" & lWork & "'"
+                lData &= "{head:'" & getScriptText(lWork) & "'"
                 For lIntr = 0 To lGrid.ColumnCount - 1
                     lWork = Format(getValue(Trim(lGrid.Rows(lInt).Cells(lIntr).Value)), "")
                     If Len(lWork) > lWidh Then lWidh = Len(lWork)
@@ -1727,6 +1732,9 @@ L0:
             Call common.showBrowser(lOutPath)
         End If
         Return -1
+    End Function
+    Private Shared Function getScriptText(ByVal lText As String) As String
+        Return lText.Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace("<", "\x3C")
     End Function
     ''' <summary>
     ''' Chart templates are looked up under kind 25 and funid "swf" plus the mode, e.g. "swf105";
@@ -2214,6 +2222,7 @@ L0:
         If Not Me.AutoSizeColumnsMode = gDefVal(1) Then Me.AutoSizeColumnsMode = gDefVal(1)
         If Not Me.AutoSizeRowsMode = gDefVal(2) Then Me.AutoSizeRowsMode = gDefVal(2)
         If Not Me.ColumnHeadersHeightSizeMode = gDefVal(3) Then Me.ColumnHeadersHeightSizeMode = gDefVal(3)
+        If Not Me.RowHeadersWidthSizeMode = gDefVal(4) Then Me.RowHeadersWidthSizeMode = gDefVal(4)
         Call autoHead()
         Me.Cursor = Cursors.Arrow
         ' Scroll positions are restored only when above 0.
@@ -2249,6 +2258,7 @@ L0:
             If Not Me.AutoSizeRowsMode = gDefVal(2) Then Me.AutoSizeRowsMode = gDefVal(2)
         End If
         If Not Me.ColumnHeadersHeightSizeMode = gDefVal(3) Then Me.ColumnHeadersHeightSizeMode = gDefVal(3)
+        If Not Me.RowHeadersWidthSizeMode = gDefVal(4) Then Me.RowHeadersWidthSizeMode = gDefVal(4)
         Call autoHead()
         Me.Enabled = True
         Me.ScrollBars = ScrollBars.Both

@@ -56,25 +56,30 @@ Partial Public Class comDB
                 m(jk) = "2"
                 jjk = 0
             ElseIf p >= "a" AndAlso p <= "z" Then
-                If UCase(Mid(lText, i, 4)) = "AND " Then
+                str = ""
+                If i > 1 Then str = Mid(lText, i - 1, 1)
+                If Not (str >= "a" AndAlso str <= "z") AndAlso UCase(Mid(lText, i, 4)) = "AND " Then
                     jjk = 0
                     If jk > 0 AndAlso Len(Trim(m2(jk))) > 0 Then
                         m(jk) = "1"
                     End If
                     i += 3
-                ElseIf UCase(Mid(lText, i, 3)) = "OR " Then
+                ElseIf Not (str >= "a" AndAlso str <= "z") AndAlso UCase(Mid(lText, i, 3)) = "OR " Then
                     jjk = 0
                     If jk > 0 AndAlso Len(Trim(m2(jk))) > 0 Then
                         m(jk) = "2"
                     End If
                     i += 2
-                ElseIf UCase(Mid(lText, i, 4)) = "NOT " Then
+                ElseIf Not (str >= "a" AndAlso str <= "z") AndAlso UCase(Mid(lText, i, 4)) = "NOT " Then
                     jjk = 0
                     m(jk) = "3"
                     i += 3
                 Else
                     If jjk = 0 Then
                         jk = jk + 1
+                    End If
+                    If jk >= 100 Then
+                        Exit For
                     End If
                     jjk += 1
                     m2(jk) += Mid(lText, i, 1)
@@ -177,12 +182,21 @@ Partial Public Class comDB
                             End If
                         Next
                     Next
-                    For j = 0 To k - 1
-                        If Len(m2(j)) > 1 Then
-                            str = "[" & m2(j) & "]"
-                            getDefWordSqlAI = getReplace(getDefWordSqlAI, m(j), str)
-                        End If
+                    t = ""
+                    jjk = 0
+                    For i = 1 To Len(getDefWordSqlAI)
+                        p = Mid(getDefWordSqlAI, i, 1)
+                        If p = "'" Then jjk = 1 - jjk
+                        str = p
+                        For j = 0 To k - 1
+                            If jjk = 1 AndAlso p = m(j) AndAlso Len(m2(j)) > 1 Then
+                                str = "[" & m2(j) & "]"
+                                Exit For
+                            End If
+                        Next
+                        t += str
                     Next
+                    getDefWordSqlAI = t
                 End If
             End If
         End If
@@ -308,10 +322,11 @@ GetSqlRangle_Error:
                 request.Timeout = 60000
             End If
 
-            Dim responseStream As StreamReader
-            responseStream = New StreamReader(request.GetResponse().GetResponseStream(), System.Text.Encoding.UTF8)
-            strReslut = responseStream.ReadToEnd
-            responseStream.Close()
+            Using response As WebResponse = request.GetResponse()
+                Using responseStream As New StreamReader(response.GetResponseStream(), System.Text.Encoding.UTF8)
+                    strReslut = responseStream.ReadToEnd
+                End Using
+            End Using
             Return strReslut
 
         Catch ex As Exception
@@ -482,6 +497,8 @@ checkXml_Error:
                 Case Else
                     WriteLog("sys:webQuery 錯誤:診斷：未分類錯誤（Status = " & ex.Status.ToString() & "）>" & bodyText & "> " & Format(lUrl) & ":" & msg)
             End Select
+            reader.Close()
+            resp.Close()
             Return 0
         End Try
         Return -1   ' 每次傳回 true 值

@@ -60,6 +60,7 @@ Partial Public Class comDB
             fileSize = 10000000
             ReDim oInData(fileSize)
 Again:
+            ret = 0
             ret = stm.Read(oOneData, 0, 1)
             oInData(lKy) = oOneData(0)
             If ret > 0 Then
@@ -72,7 +73,7 @@ Again:
                 End If
                 GoTo Again
             End If
-            fileSize = lKy + 1
+            fileSize = lKy
         Else '有CONTENT-LENGTH
             ' With a known length, exactly fileSize single-byte reads are made.
             For lKy = 0 To fileSize - 1
@@ -87,6 +88,7 @@ Again:
         If fileSize > 0 Then
             ReDim Preserve oInData(fileSize - 1)
             My.Computer.FileSystem.WriteAllBytes(lOutFile, oInData, False)
+            stm.Close()
             Return -1
         End If
 
@@ -95,6 +97,7 @@ Again:
         Dim oEncoding As System.Text.Encoding = New System.Text.UnicodeEncoding
         UnicodeText = oEncoding.GetBytes(reader.ReadToEnd)
         My.Computer.FileSystem.WriteAllBytes(lOutFile + ".log", UnicodeText, False)
+        reader.Close()
         Return 0
 ' Resume Next continues with the statement after the failing one, so a failed request runs on with
 ' empty values. Callers learn of it from sErrStr, which is cleared above.
@@ -127,6 +130,7 @@ LErr:
 
         Dim reader As New StreamReader(oReq.GetResponse().GetResponseStream, System.Text.Encoding.UTF8)
         Dim strContent As String = reader.ReadToEnd
+        reader.Close()
         Return strContent
 ' After an error, execution resumes on the next line, so a failed request returns Nothing and
 ' leaves the message in sErrStr.
@@ -404,7 +408,9 @@ LErr:
                 End Select
                 ' Any HTTP error status returns "#err#='<status text>'", the same prefix callers
                 ' get for the other failures below.
-                Return "#err#='" & response.StatusDescription & "'"
+                Dim sDesc As String = response.StatusDescription
+                response.Close()
+                Return "#err#='" & sDesc & "'"
             End If
             Dim TimeCurren As DateTime = DateTime.Now '== 20160502
             ' The timeout is recognized by a word in the exception message text, so this depends
@@ -635,6 +641,7 @@ LErr:
     Public Shared Sub bcpInit()
 
         Dim lTmp As String
+        If gBcpDb = 0 Then gBcpDb = 1
         lTmp = DBSet(gBcpDb).connect
         ' Semicolons become spaces so getCmdItem can read the source and catalog items from the
         ' connection string.

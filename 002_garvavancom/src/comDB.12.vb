@@ -79,7 +79,7 @@ Partial Public Class comDB
             ' Each column line holds, in order: the file field number, the type, the prefix
             ' length, the data length, the terminator, the server column number, the column
             ' name, and (for version 10 and up) a collation.
-            vVerStr = vVerStr & Format(I + 1, "") & vbTab & "SQLCHAR   " & vbTab
+            vVerStr = vVerStr & Format(I + 1, "") & vbTab & lFldTxt & vbTab
             vStr = LCase(gBcpDs.Columns(I).ColumnName)
             gBcpType(I) = getDataType(gBcpDs.Columns(I).DataType)
             ' sysseq columns are left out of the update list. Each entry starts with a comma,
@@ -115,7 +115,7 @@ Partial Public Class comDB
                         Case Is < 10
                             vVerStr = vVerStr & "0" & vbTab & "0"
                         Case Else
-                            vVerStr = vVerStr & "4" & vbTab & "0"
+                            vVerStr = vVerStr & "0" & vbTab & "0"
                     End Select
                     gBCPLen = gBCPLen + 500
             End Select
@@ -213,10 +213,8 @@ Partial Public Class comDB
                                 If sAmt.Length = 0 Then
                                     vBuf.Append(" ")
                                 Else
-                                    ' Quotes are stripped from the text-file value, but
-                                    ' bcpInsert doubles them instead. So the two paths store
-                                    ' different text for the same input.
-                                    sAmt = sAmt.Replace("'", "")
+                                    ' Quotes are kept as-is in the text-file value;
+                                    ' bcpInsert doubles them only inside its SQL literal.
                                     vBuf.Append(sAmt)
                                     ' Once one text field fails the Big5 round trip, the whole
                                     ' row goes through bcpInsert instead. The text already
@@ -360,10 +358,9 @@ Partial Public Class comDB
                     If IsDBNull(lRow(I)) OrElse Len(Trim(lRow(I))) = 0 Then
                         vValue.Append(",' '")
                     Else
-                        ' This writes the escaped value back into the caller's row. The N
+                        ' The escaped value is built apart from the caller's row. The N
                         ' prefix keeps characters that Big5 cannot hold.
-                        lRow(I) = Replace(lRow(I), "'", "''")
-                        vValue.Append(",N'").Append(Trim(lRow(I))).Append("'")
+                        vValue.Append(",N'").Append(Trim(Replace(lRow(I), "'", "''"))).Append("'")
                     End If
                 Case 30
                     If IsDBNull(lRow(I)) Then

@@ -30,6 +30,7 @@ Partial Public Class comDB
         Dim datestr As String
         ' This start time appears in the timeout log entry written further down.
         datestr = Format(DateAndTime.Now, "HH:mm:ss")
+        y2 = Format(Now, "yyyy/MM/dd HH:mm:ss")
         ' Every failing statement from here on is skipped silently. Failures only show up through
         ' the bcp log text, common.ErrStr or negative counts.
         On Error Resume Next
@@ -141,6 +142,7 @@ Partial Public Class comDB
                             comIO.writeFileText(1, tableFile & ".bat", cmdLine, 0)
                             ' Waits up to 600000 ms (10 minutes) for bcp to finish.
                             Shell(tableFile & ".bat", vbHide, True, 600000)
+                            Kill(tableFile & ".bat")
                         Else
                             Shell("cmd /C " & cmdLine, vbHide, True, 600000)
                         End If
@@ -220,8 +222,8 @@ gChkRight:
                                 bLen = 3500
 
                                 sshowMsg = 0
-                                comMail.insertMail(0, sSmtpMail, sSmtpName, "support@vendor.example", "", ": BCP改用 insert " & Format(TotCnt, ""), gPgmId & gBCPTable & ":" & gBcpSouFile & ":" & tableFile, _
-                                                  Mid(tt, 1, 2000) & sRtnMark & sCommand & sRtnMark & getVer, CInt(tableFile & ".txt;" & tableFile & ".fmt"))
+                                comMail.insertMail(0, sSmtpMail, sSmtpName, "support@vendor.example", "", ": BCP改用 insert " & Format(TotCnt, "") & " " & gPgmId & gBCPTable & ":" & gBcpSouFile & ":" & tableFile, _
+                                                  Mid(tt, 1, 2000) & sRtnMark & sCommand & sRtnMark & getVer, tableFile & ".txt;" & tableFile & ".fmt")
                                 ' The loop runs only while another batch marker lies at or after
                                 ' position xi.
                                 While InStr(xi, sql1, gSqlBatMark) > 0
@@ -360,8 +362,8 @@ gChkRight:
                                         ' to b's copy, e.g. 41 columns gives 20, and at most 13
                                         ' columns (0 to 12) are printed.
                                         fldct = sepTable.Columns.Count - 1
-                                        fldct = fldct / 2
-                                        fldbt = fldct
+                                        fldct = fldct \ 2
+                                        fldbt = sepTable.Columns.Count \ 2
                                         If fldct > 12 Then fldct = 12
                                         For Each dr In sepTable.Rows
                                             ' When the tt2 value changes, the previous group is

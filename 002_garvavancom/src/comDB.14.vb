@@ -411,6 +411,10 @@ L0:
             DBErrMsg = ex.Message
             writeLog("bulkcopy: 錯誤3:" & ex.Message)
             Return 0
+        Finally
+            If oBulkCopy IsNot Nothing Then oBulkCopy.Close()
+            wcn.Dispose()
+            ocn.Dispose()
         End Try
         Return -1
     End Function
@@ -608,7 +612,7 @@ L0:
                             For Each oRow In oTable.Rows
                                 If InStr(1, oRow.Item(0), "temp", vbTextCompare) > 0 OrElse InStr(1, oRow.Item(0), "tmp", vbTextCompare) > 0 OrElse InStr(1, oRow.Item(0), "wrk", vbTextCompare) > 0 Then
                                     sshowMsg = 1
-                                    executeSqlBatch(wdb, "drop table [" & oRow.Item(0) & "]")
+                                    executeSqlBatch(wdb, "drop table " & If(j > 0, "tempdb..", "") & "[" & oRow.Item(0) & "]")
                                     sshowMsg = oldSshowMsg
                                     wCount = wCount + 1
                                 End If

@@ -129,7 +129,7 @@ Partial Public Class comDB
         lTable = tableGetSource(70)
         For Each lRow In lTable.Rows
             ' Drops are batched and committed together below.
-            executeSqlBatch(lDB, "drop table [" & lRow(0) & "]")
+            executeSqlBatch(lDB, "drop table " & Replace("[" & lRow(0) & "]", "[tempdb..", "tempdb..["))
         Next
         executeSqlCommit()
         common.sshowMsg = lOld
@@ -354,7 +354,7 @@ Partial Public Class comDB
         If tableOpenNoErr(lDB, 100, lsql, "") = 0 Then
             Return ""
         End If
-        lTable = tableGetSource(20)
+        lTable = tableGetSource(100)
         getMemory = "記憶體:"
         For Each lRow In lTable.Rows
             For lColumn = 0 To lTable.Columns.Count - 1
@@ -497,7 +497,7 @@ L0:
                             lVal = lRow(lColumn)
                             Select Case common.sUnitMode
                                 Case 10
-                                    lVal = common.getReplace(lVal, """", "\\""")
+                                    lVal = common.getReplace(lVal, """", "\""")
                                 Case Else
                                     lVal = common.getReplace(lVal, """", "'")
                             End Select

@@ -146,7 +146,7 @@ Partial Public Class comDB
             tableOpenTable = lCls
         Catch ex As Exception
             ' sTimstr shows how far the open got: "A" before the load, "Ag" after it.
-            showDBMessage("tableReaderOpen Err:", gPgmId + ":" + sTimstr + ">" + ex.ToString + "> " + Format(lDb) + " > " + DBSet(lDb).connect + "   >   " + lSql + "  (" + lTable + ")")
+            showDBMessage("tableReaderOpen Err:", gPgmId + ":" + sTimstr + ">" + ex.ToString + "> " + Format(lDb) + " > " + hideParm(DBSet(lDb).connect) + "   >   " + lSql + "  (" + lTable + ")")
             ' On failure the caller gets a result with no table and a row count of 0.
             tableOpenTable = lCls
         End Try
@@ -231,7 +231,7 @@ Partial Public Class comDB
         Dim lTableDsIdx As Integer
 
         lSql = Trim(lSql)
-        lRowSql = getEncryptShaPlus(lSql)
+        lRowSql = getEncryptSha(lSql)
         setDBMsg("")
         lDupIdx = iNull
 
@@ -286,7 +286,7 @@ Partial Public Class comDB
             End If
             Return gTblRtnTable(lKind, lDupIdx)
         Catch ex As Exception
-            showDBMessage("tableOpenTableDup Err 2:", ex.ToString + "> " + Format(lDb) + " > " + DBSet(lDb).connect + "   >   " + lSql + "  (" + lTable + ")")
+            showDBMessage("tableOpenTableDup Err 2:", ex.ToString + "> " + Format(lDb) + " > " + hideParm(DBSet(lDb).connect) + "   >   " + lSql + "  (" + lTable + ")")
         End Try
         ' On a failure the entry stays cached with no table, and later calls with the same SQL
         ' return it until it is marked for reopening.

@@ -142,6 +142,7 @@ L_open:
             '2008/09/12 檢查是否為死結
             Dim lMsg234 As String, lMsg235 As String
             lErr = ex
+            If lTableCls IsNot Nothing AndAlso lTableCls.conn1 IsNot Nothing Then lTableCls.conn1.Close()
             lMsg234 = lErr.ToString()
 
             ' With sLogMode nonzero, any exception is swallowed: there is no retry, no mail and no
@@ -414,6 +415,10 @@ lErr009:
                 lReader.Reader1.Dispose()
                 lReader.Table1.Dispose()
             End If
+            If lReader.Reader2 IsNot Nothing Then
+                lReader.Reader2.Close()
+                lReader.Reader2.Dispose()
+            End If
             If lReader.conn IsNot Nothing Then
                 lReader.conn.Close()
                 lReader.conn.Dispose()
@@ -436,8 +441,8 @@ lErr009:
         ' lSql is ByRef, so the caller's variable is replaced with the comment-stripped text.
         lSql = getSqlInjection(lSql)
 
+        Dim lReader As New RowReader
         Try
-            Dim lReader As New RowReader
 
             Select Case DBSet(lDb).mode
                 Case 0, 1   'ms sql / mysql
@@ -476,7 +481,7 @@ lErr009:
                     Else
                         lComm2.CommandTimeout = lTimeOut
                     End If
-                    reader2 = lComm2.ExecuteReader
+                    reader2 = lComm2.ExecuteReader(CommandBehavior.CloseConnection)
                     lReader.Reader2 = reader2
                     lReader.Table1 = reader2.GetSchemaTable()
                     Return lReader
@@ -484,8 +489,9 @@ lErr009:
             End Select
         Catch ex As Exception
             Dim lMsg3 As String = "tableReaderOpen Err 3"
-            Dim lMsg4 As String = setDBMsg(ex.ToString()) & "> " & Format(lDb) & " > " & DBSet(lDb).connect & " > " & lSql
+            Dim lMsg4 As String = setDBMsg(ex.ToString()) & "> " & Format(lDb) & " > " & hideParm(DBSet(lDb).connect) & " > " & lSql
             showDBMessage(lMsg3, lMsg4)
+            tableReaderClose(lReader)
         End Try
         ' Failures and unlisted modes return an empty RowReader, never Nothing, so callers must
         ' test its reader fields.
@@ -587,7 +593,7 @@ lErr009:
                 End Select
             Catch ex As Exception
                 Dim lMsg3 As String = "tableReaderOpen Err 4"
-                Dim lMsg4 As String = ex.ToString() & "> " & Format(lDb) & " > " & DBSet(lDb).connect & " > " & lSql & ">" & lTable
+                Dim lMsg4 As String = ex.ToString() & "> " & Format(lDb) & " > " & hideParm(DBSet(lDb).connect) & " > " & lSql & ">" & lTable
                 showDBMessage(lMsg3, lMsg4)
             End Try
         End With
@@ -671,13 +677,13 @@ lErr009:
     End Sub
 
     Public Shared Function getTableEOF(lDsIdx As Integer) As Integer
-        ' A missing slot or table reports 0, the same value as "rows remain".
+        ' A missing slot or table reports -1, the same value as the end of the rows.
         If TblSet(lDsIdx) Is Nothing Then
-            Return 0
+            Return -1
         End If
         With TblSet(lDsIdx)
             If .curTable Is Nothing Then
-                Return 0
+                Return -1
             Else
                 ' An empty table, or a curPos of -1, reports -1.
                 If .curTable.Rows.Count > .curPos AndAlso .curPos >= 0 Then

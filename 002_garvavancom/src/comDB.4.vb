@@ -39,9 +39,12 @@ Partial Public Class comDB
 
                         lSb.Clear()
 
-                        ' A SET line whose name has no #, % or & is dropped from the output, and
+                        ' A SET line whose name has no #, % or & stays in the output as written, and
                         ' its slot is reused by the next variable.
-                        If InStr(lParm(lParmCnt), "#") <= 0 AndAlso InStr(lParm(lParmCnt), "%") <= 0 AndAlso InStr(lParm(lParmCnt), "&") <= 0 Then Continue For
+                        If InStr(lParm(lParmCnt), "#") <= 0 AndAlso InStr(lParm(lParmCnt), "%") <= 0 AndAlso InStr(lParm(lParmCnt), "&") <= 0 Then
+                            lNewSqlSb.AppendLine(Trim(Split(lSql, vbLf)(el)))
+                            Continue For
+                        End If
 
                         ' A quoted value runs to the next quote. An unquoted value ends at the
                         ' first space or semicolon.
@@ -71,7 +74,7 @@ Partial Public Class comDB
             End If
 
             'SELFDECLARE
-            If LCase(Mid(lSqlAry(el), 1, 4)) = "declare " Then Continue For
+            If LCase(Mid(lSqlAry(el), 1, 8)) = "declare " Then Continue For
 
             lNewSqlSb.AppendLine(lSqlAry(el))
         Next

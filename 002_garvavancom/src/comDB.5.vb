@@ -129,7 +129,7 @@ Partial Public Class comDB
                     db1 = DBKeyHash.Item(lTableid)
                     With db1
                         If lMode = 11 Then
-                            Return Format(i, "")
+                            Return Format(.count, "")
                         End If
                         ' The result joins this table to alias b on every key column.
                         For x = 0 To .count - 1

@@ -33,7 +33,7 @@ Partial Public Class comDB
 156:                        k = 1
 158:                        If lDataRow.Table.Columns.Contains(.keyfld(j)) Then
 160:                            If IsDBNull(lDataRow.Item(.keyfld(j))) Then
-162:                                If getDataKeyType(lDataRow.Item(.keyfld(j))) < 10 Then
+162:                                If getDataType(lDataRow.Table.Columns(.keyfld(j)).DataType) < 10 Then
 164:                                    lDataRow.Item(.keyfld(j)) = 0
                                     Else
 166:                                    lDataRow.Item(.keyfld(j)) = ""
@@ -144,6 +144,7 @@ Partial Public Class comDB
 120:                    For j = 0 To .count - 1
 122:                        If lDataRow.Table.Columns.Contains(.keyfld(j)) Then
 124:                            .attr(j) = getDataKeyType(lDataRow.Item(.keyfld(j)))
+                                If IsDBNull(lDataRow.Item(.keyfld(j))) Then .attr(j) = getDataType(lDataRow.Table.Columns(.keyfld(j)).DataType)
 126:                            If IsDBNull(lDataRow.Item(.keyfld(j))) Then
 128:                                If .attr(j) < 10 Then
 130:                                    lDataRow.Item(.keyfld(j)) = 0
@@ -180,6 +181,10 @@ Partial Public Class comDB
 168:                    For i = 0 To .Columns.Count - 1
 170:                        If i > 15 Then Exit For
 172:                        If InStr(1, .Columns(i).ColumnName, "sys") = 0 Then
+                                If IsDBNull(lDataRow.Item(i)) Then
+                                    mStr.Append(" and ").Append(.Columns(i).ColumnName).Append(" is null ")
+                                    Continue For
+                                End If
 174:                            Select Case getDataKeyType(lDataRow.Item(i))
                                     Case 0 To 9
 176:                                    mStr.Append(" and ").Append(.Columns(i).ColumnName)
@@ -353,11 +358,11 @@ Partial Public Class comDB
                         If Len(Trim(lData.Item(i))) = 0 Then
                             sBldVal.Append(",' '")
                         Else
-                            lData.Item(i) = Replace(lData.Item(i), "'", "''")
-                            If Len(lData.Item(i)) < 256 Then
-                                sBldVal.Append(",").Append(mPrechar).Append(Trim(lData.Item(i))).Append("'")
+                            mVal = Replace(lData.Item(i), "'", "''")
+                            If Len(mVal) < 256 Then
+                                sBldVal.Append(",").Append(mPrechar).Append(Trim(mVal)).Append("'")
                             Else
-                                sBldVal.Append(",").Append(mPrechar).Append(Trim(lData.Item(i))).Append("'")
+                                sBldVal.Append(",").Append(mPrechar).Append(Trim(mVal)).Append("'")
                             End If
                         End If
                     End If
@@ -477,14 +482,14 @@ Partial Public Class comDB
                         sBldField.Append("' '")
                     Else
                         lData.Item(i) = Trim(lData.Item(i))
-                        lData.Item(i) = getReplace(lData.Item(i), "'", "''")
-                        If Len(lData.Item(i)) = 0 Then
+                        mValX = getReplace(lData.Item(i), "'", "''")
+                        If Len(mValX) = 0 Then
                             sBldField.Append("' '")
                         Else
-                            If Len(lData.Item(i)) < 256 Then
-                                sBldField.Append(mPrechar).Append(lData.Item(i)).Append("'")
+                            If Len(mValX) < 256 Then
+                                sBldField.Append(mPrechar).Append(mValX).Append("'")
                             Else
-                                sBldField.Append(mPrechar).Append(lData.Item(i)).Append("'")
+                                sBldField.Append(mPrechar).Append(mValX).Append("'")
                             End If
                         End If
                     End If

@@ -41,7 +41,11 @@ Partial Public Class comDB
 
     Sql = "update " & TblSet(lDsIdx).orgtbl
     For i = 0 To ddd.Columns.Count - 1
-      If lData(i) = gOldData(i) Then Continue For
+      If IsDBNull(lData(i)) OrElse IsDBNull(gOldData(i)) OrElse TypeOf lData(i) Is Byte() OrElse TypeOf gOldData(i) Is Byte() Then
+        If Object.Equals(lData(i), gOldData(i)) Then Continue For
+      ElseIf lData(i) = gOldData(i) Then
+        Continue For
+      End If
       pUpd += 1
       cmdBuf.Append(",").Append(ddd.Columns(i).ColumnName).Append("=")
       DataType = getDataType(ddd.Columns(i).DataType)
@@ -57,20 +61,21 @@ Partial Public Class comDB
         If IsDBNull(lData(i)) = True Then
           cmdBuf.Append("' '")
         Else
-          lData(i) = Trim(lData(i))
-          lData(i) = getReplace(lData(i), "'", "''")
-          If Len(lData(i)) = 0 Then
+          TmpStr = Trim(lData(i))
+          TmpStr = getReplace(TmpStr, "'", "''")
+          If Len(TmpStr) = 0 Then
             cmdBuf.Append("' '")
-          ElseIf Len(lData(i)) < 256 Then
-            cmdBuf.Append(ParmChar).Append(lData(i)).Append("'")
+          ElseIf Len(TmpStr) < 256 Then
+            cmdBuf.Append(ParmChar).Append(TmpStr).Append("'")
           Else
-            cmdBuf.Append(ParmChar).Append(lData(i)).Append("'")
+            cmdBuf.Append(ParmChar).Append(TmpStr).Append("'")
           End If
         End If
       ElseIf DataType >= 20 And DataType <= 29 Then
         Select Case DBSet(DBIdx).mode
           Case 2
             cmdBuf.Append("?")
+            TmpParms = TmpParms + 1
           Case Else
             cmdBuf.Append("@").Append(ddd.Columns(i).ColumnName).Append("@")
             TmpParms = TmpParms + 1
@@ -84,7 +89,7 @@ Partial Public Class comDB
       Sql1 = getKeyWhere(1, lTableId, gOldData)
       If Len(Sql1) = 0 Then
         showDBMessage("資料鍵值未定義 (" & TblSet(lDsIdx).orgtbl & ")", "")
-        tableUpdate = -1
+        tableUpdate = 0
         Exit Function
       End If
       curExecSql = Sql & " set " & Mid$(Parms, 2) & " where " & Sql1
@@ -442,7 +447,12 @@ nextStep:
           waitTick += LockCount * 20
           setSleep(waitTick)
           dropSqlTempTable(ldb, tmpstr)
-          lcomm = getSqlCommand(ldb, tmpstr)
+          Select Case DBSet(ldb).mode
+            Case 0, 1, 2
+              If lcomm.connection.State <> ConnectionState.Open Then lcomm.connection.open()
+            Case Else
+              lcomm = getSqlCommand(ldb, tmpstr)
+          End Select
         Else
           Exit While
         End If

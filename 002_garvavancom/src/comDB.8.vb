@@ -31,7 +31,7 @@ Partial Public Class comDB 'Database 連結及命令執行
             If InStr(wSpt(I), "into", vbTextCompare) > 0 Then
                 If InStr(wSpt(I + 1), "tmp", vbTextCompare) > 0 OrElse
                    InStr(wSpt(I + 1), "wrk", vbTextCompare) > 0 Then
-                    executeSqlNoMsg(lDB, "drop table [" & wSpt(I + 1) & "]")
+                    executeSqlNoMsg(lDB, "drop table " & Replace("[" & wSpt(I + 1) & "]", "[tempdb..", "tempdb..["))
                     Exit For
                 End If
             End If
@@ -163,6 +163,8 @@ Partial Public Class comDB 'Database 連結及命令執行
                 ' left unchanged.
                 If InStr(1, lFile, ".asp", vbTextCompare) > 0 OrElse InStr(1, lFile, ".bat", vbTextCompare) > 0 Then
                     comMail.SendLineMessage("<LINE_USER_ID>", "imageFileSave :" & lFile & ">" & System.Net.Dns.GetHostName() & " : " & common.GetMacIp() & ")")
+                    wBinaryReader.Close()
+                    wStream.Close()
                     Exit Sub
                 End If
                 wBinaryByte = wBinaryReader.ReadBytes(wStream.Length * 4)
@@ -302,6 +304,7 @@ Partial Public Class comDB 'Database 連結及命令執行
                     Return ""
                 End If
             End If
+            If wTmp Is Nothing Then Return ""
             Return System.Text.Encoding.Default.GetString(wTmp)
         End Try
     End Function

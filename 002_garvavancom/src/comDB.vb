@@ -287,6 +287,7 @@ Partial Public Class comDB
                                 End If
                                 If Len(tmpFileNm) > 0 Then
                                     .connect = Replace(.connect, tmpFileNm, getCmdAssign("CDB"))
+                                    sConfig = Replace(.connect, ";", " ")
                                 End If
                             End If
                             .uid = getCmdItem("id", sConfig)
@@ -322,7 +323,8 @@ Partial Public Class comDB
     Public Shared Function getDateSeq() As Integer
         ' HH * 10 spans 0 to 230 and mm \ 6 is a six-minute slot from 0 to 9, so the suffix fits
         ' three digits: at 14:37 it adds 140 + 6 = 146 to sDate * 1000.
-        Return sDate * 1000 + Format(Now(), "HH") * 10 + Format(Now(), "mm") \ 6
+        Dim tNow As Date = Now()
+        Return sDate * 1000 + Format(tNow, "HH") * 10 + Format(tNow, "mm") \ 6
     End Function
     Public Shared Sub dataBaseClear()
         dataBaseClear(0)

@@ -123,7 +123,7 @@ Public Class comDate
         lm = Int(lDate / 100) Mod 100
         ld = lDate Mod 100
         ' A year under 20 (for example, a bare mmdd of 0425) is replaced by the current ROC year.
-        If lY < 20 Then lY = sDateYY
+        If lY < 20 Then lY = sDateYY : lDate = lY * 10000 + (lDate Mod 10000)
         If lm <= 0 Then lm = 1
         If lm > 12 Then lm = 12
         If ld <= 0 Then ld = 1
@@ -244,7 +244,7 @@ Public Class comDate
             getTime = tt1 - tt2
         Else
             tt1 = (Int(lTimeF / 10000) * 60 + Int(lTimeF / 100) Mod 100) * 60 + lTimeF Mod 100 + lTimeT
-            tt2 = Int(tt1 / 3600) * 10000 + Int(tt1 / 60) Mod 60 * 100 + (tt1 Mod 60)
+            tt2 = Int(tt1 / 3600) * 10000 + (Int(tt1 / 60) Mod 60) * 100 + (tt1 Mod 60)
             getTime = tt2
         End If
     End Function
@@ -259,7 +259,7 @@ Public Class comDate
         If rm <= 0 Then rm = 1
         If rm > 12 Then rm = 12
         If rd <= 0 Then rd = 1
-        If rd >= 31 Then rd = getDays(rY, rm)
+        If rd >= 31 Then rd = getDays(rY - 1911, rm)
         Try
             getDate = New Date(rY, rm, rd)
         Catch ex As Exception
@@ -706,11 +706,11 @@ ErrTab:
             If mm >= 13 Then mm = ii - 12
             For jj = tt To 31
                 If gDayMark(mm, jj) <= 1 Then
-                    Select Case gDayMark(ii, jj)
+                    Select Case gDayMark(mm, jj)
                         Case 0 : dd += 1
                         Case 1 : dd += 0.5
                     End Select
-                    If yy * 10000 + ii * 100 + jj >= lDateTo Then Return dd
+                    If yy * 10000 + mm * 100 + jj >= lDateTo Then Return dd
                 End If
             Next
         Next

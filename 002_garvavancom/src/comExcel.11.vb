@@ -115,7 +115,7 @@ Partial Public Class comExcel
       ' A path without ":" (or "/", this system's root) is taken as relative to the output folder.
       If InStr(isysFile, ":") = 0 AndAlso InStr(isysFile, "/") = 0 Then isysFile = getOutPath() & isysFile
 
-      apExcel.Application.ActiveWorkbook.SaveAs(isysFile, FileFormat:=Excel.XlFileFormat.xlWorkbookNormal)
+      apExcel.Application.ActiveWorkbook.SaveAs(isysFile, FileFormat:=If(InStr(1, isysFile, ".xlsx") > 0, Excel.XlFileFormat.xlOpenXMLWorkbook, Excel.XlFileFormat.xlWorkbookNormal))
       ' The original file is removed only when it differs from the new one, so the file just
       ' written is kept.
       If Len(lOrgFile) > 0 AndAlso lOrgFile <> isysFile Then killFile(lOrgFile)
@@ -152,7 +152,7 @@ Partial Public Class comExcel
     ' Without a "%" placeholder, "%_" is put before the file name, so sheet "A" of
     ' "C:\out\rep.xlsx" becomes "C:\out\A_rep.xlsx".
     If InStr(1, is2, "%") = 0 Then
-      is1 = Dir(is2)
+      is1 = System.IO.Path.GetFileName(is2)
       is2 = getReplace(is2, is1, "%_" & is1)
     End If
     ' Deletes earlier split files first; every "%" becomes "*", so "C:\out\%_rep.xlsx" clears
@@ -190,7 +190,7 @@ Partial Public Class comExcel
       killFile(js4)
 
       .Application.Workbooks.Add()
-      .Application.ActiveWorkbook.SaveAs(js4, FileFormat:=Excel.XlFileFormat.xlWorkbookNormal)
+      .Application.ActiveWorkbook.SaveAs(js4, FileFormat:=If(idefXls = ".xlsx", Excel.XlFileFormat.xlOpenXMLWorkbook, Excel.XlFileFormat.xlWorkbookNormal))
 
       ' Index row ii links sheet ii. Only sheets whose file exists get a row, and the link holds
       ' the bare file name, so it points into the index's own folder.

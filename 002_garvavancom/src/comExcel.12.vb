@@ -130,7 +130,7 @@ Partial Public Class comExcel
                         End If
                 End Select
             Else
-                apExcel.Quit()
+                apExcel.Visible = True
             End If
             '--------------------------
             If sysPrint.genCsvMk + sysPrint.genODSMk + sysPrint.genHtmlMk > 0 Then
@@ -395,7 +395,12 @@ L1:
             curSheet = lNewSheet
             '--------------------------------------
             gXlsSheetOrg(gXlsSheetCnt) = lOrgSheet
-            gXlsSheetOrg(gXlsSheetCnt) = lNewSheet
+            gXlsSheetNew(gXlsSheetCnt) = lNewSheet
+            gXlsSheetCnt += 1
+            If gXlsSheetCnt Mod 5 = 0 Then
+                ReDim Preserve gXlsSheetOrg(gXlsSheetCnt + 10)
+                ReDim Preserve gXlsSheetNew(gXlsSheetCnt + 10)
+            End If
             '--------------------------------------
         End If
     End Sub

@@ -89,6 +89,7 @@ Partial Public Class comExcel
                 On Error Resume Next
                 apExcel.Quit()
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(apExcel)
+                apExcel = Nothing
                 defXlsVer = ldefMode
 
                 openSP(1, apExcelFile, "")
@@ -142,7 +143,7 @@ Partial Public Class comExcel
         End If
         If mMode > 0 Then
             On Error Resume Next
-            If Not IsNothing(apExcel) Then
+            If mMode = 2 OrElse Not IsNothing(apExcel) Then
                 If mMode = 2 Then
                     saveSPFile()
                     If apExcel Is Nothing Then apExcel = New Excel.Application

@@ -59,7 +59,7 @@ Partial Public Class comExcel
                 Select Case rtn
                     Case 0, 1  '雙頁
                         temppage.CenterHeader = s & lLeft & lPrtpage
-                        temppage.EvenPage.CenterHeader.text = lLeft & lPrtpage
+                        temppage.EvenPage.CenterHeader.text = s & lLeft & lPrtpage
                     Case 2    '單頁
                         temppage.LeftHeader = s & lPrtpage & lLeft
                         temppage.EvenPage.LeftHeader.text = s & lPrtpage & lLeft
@@ -79,10 +79,10 @@ Partial Public Class comExcel
                 Select Case rtn
                     Case 0, 1    '雙頁
                         temppage.CenterFooter = s & lLeft & lPrtpage
-                        temppage.EvenPage.Centerfooter.text = s & lPrtpage
+                        temppage.EvenPage.Centerfooter.text = s & lLeft & lPrtpage
                     Case 2    '單頁
                         temppage.LeftFooter = s & lPrtpage & lLeft
-                        temppage.EvenPage.LeftHeader.text = s & lPrtpage & lLeft
+                        temppage.EvenPage.LeftFooter.text = s & lPrtpage & lLeft
                     Case 3    '右邊
                         temppage.RightFooter = s & lRight & lPrtpage
                         temppage.EvenPage.RightFooter.text = s & lRight & lPrtpage

@@ -38,7 +38,7 @@ Partial Public Class comExcel
 
         lPageNumber = lsouContent
 
-        With apExcel.ActiveSheet
+        With If(Len(lSheetName) > 0, apExcel.Worksheets(lSheetName), apExcel.ActiveSheet)
 
 
             ' lPageMode1:  0--共用不同, 1--共用相同, 2--首頁不同(位置待定)
@@ -84,7 +84,7 @@ Partial Public Class comExcel
                 End If
 
                 If lPoint > 0 Then
-                    lPageNumber = lStr & "&P"
+                    lPageNumber = lStr & "&P" & lSheetName
 
                     ' Automatic page numbering is a negative value, so a start number already set
                     ' on the sheet is kept.

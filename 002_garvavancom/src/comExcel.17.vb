@@ -130,7 +130,9 @@ Partial Public Class comExcel
                             ' n reads as 0.
                             Do While InStr(data(llRow2), "$BC") > 0 OrElse InStr(data(llRow2), "$BF") > 0
                                 Dim lang As Integer
-                                lang = Val(Mid(data(llRow2), InStr(data(llRow2), "$B") + 3, 3))
+                                Dim lPos As Integer = InStr(data(llRow2), "$BC")
+                                If lPos = 0 Then lPos = InStr(data(llRow2), "$BF")
+                                lang = Val(Mid(data(llRow2), lPos + 3, 3))
                                 If lang = 0 Then Exit Do
 
                                 If InStr(data(llRow2), "$BC") > 0 Then
@@ -154,7 +156,7 @@ Partial Public Class comExcel
                     For llCol2 = 0 To ltmp.Length - 1
                         lArea(llRow2, llCol2) = ltmp(llCol2)
                         If Len(lArea(llRow2, llCol2)) = 0 Then
-                            If String.IsNullOrEmpty(Me.apExcel.Sheets(lSheetNm).Cells(lRow + llRow2, lCol + llCol2).value) Then
+                            If Not String.IsNullOrEmpty(Me.apExcel.Sheets(lSheetNm).Cells(lRow + llRow2, lCol + llCol2).value) Then
                                 If Me.apExcel.Sheets(lSheetNm).Cells(lRow + llRow2, lCol + llCol2).value.contains("#") = 0 Then
                                     lArea(llRow2, llCol2) = Me.apExcel.Sheets(lSheetNm).Cells(lRow + llRow2, lCol + llCol2).value
                                 End If
@@ -176,6 +178,7 @@ Partial Public Class comExcel
 
                 End If
 
+                Dim lStartRow As Integer = lRow
                 ' The next row moves by one plus the number of calls skipped since the last write,
                 ' not by the number of rows written.
                 lRow = lRow + (excelPlusRow + 1)
@@ -204,7 +207,7 @@ Partial Public Class comExcel
                 Me.apExcel.Sheets(lSheetNm).Range(Me.getCellName(1, 1)).Select()
 
                 If gXlsAutoFit <> 0 Then
-                    Me.apExcel.Sheets(lSheetNm).Range(Me.getCellName(1, lRow) & ": " & Me.getCellName(50, lRow + data.Length - 1)).Rows.AutoFit
+                    Me.apExcel.Sheets(lSheetNm).Range(Me.getCellName(1, lStartRow) & ": " & Me.getCellName(50, lStartRow + data.Length - 1)).Rows.AutoFit
                 End If
 
                 Me.apExcel.ScreenUpdating = True
@@ -324,11 +327,13 @@ Partial Public Class comExcel
                         lName2 = Mid(lName2, 1, 30)
                     End If
                     ' lAdd holds names as ",a,b,", so only whole names match. On a clash the last
-                    ' two characters become a two-digit number, lExit * 10 + ll. lExit stays 0
-                    ' here, so "report" as sheet 1 becomes "repo01".
-                    If InStr(lAdd, "," & lName2 & ",") > 0 Then
-                        lName2 = Mid(lName2, 1, Len(lName2) - 2) & Format(lExit * 10 + ll, "00")
-                    End If
+                    ' two characters become a two-digit number, lExit * 10 + ll. lExit starts at 0,
+                    ' so a first clash of "report" as sheet 1 becomes "repo01". lExit rises on each
+                    ' clash until the name is unused.
+                    Do While InStr(lAdd, "," & lName2 & ",") > 0
+                        lName2 = Mid(lName2, 1, Math.Max(Len(lName2) - 2, 0)) & Format(lExit * 10 + ll, "00")
+                        lExit += 1
+                    Loop
 
                     lAdd = lAdd & lName2 & ","
 

@@ -415,7 +415,7 @@ Partial Public Class comExcel
                 ' copied defaults.
                 .RowCount += 1
             End With
-            Call fillGrid(dataGrid1.RowCount - 2, curData)
+            Call fillGrid(dataGrid1.RowCount - 1, curData)
             Call newForm()
             errmsg.Text = "新增資料完成"
         Else

@@ -49,6 +49,7 @@ Partial Public Class comExcel
                     apExcel.Application.ActiveWorkbook.Close()
                     apExcel.Quit()
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(apExcel)
+                    apExcel = Nothing
                 End If
 
                 If (Val(getCmdAssign("xlssp")) = 0) Then
@@ -115,6 +116,7 @@ Partial Public Class comExcel
                         apExcel.Application.ActiveWorkbook.Close()
                         apExcel.Quit()
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(apExcel)
+                        apExcel = Nothing
                     End If
                 End If
             Case 2
@@ -182,7 +184,9 @@ Partial Public Class comExcel
                             apExcel.Application.ActiveWorkbook.Close()
                             apExcel.Quit()
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(apExcel)
+                            apExcel = Nothing
                         End If
+                        killFile(sFile)
 
                 End Select
             Case 3

@@ -31,7 +31,7 @@ Partial Public Class comExcel
                             ' padded.
                             cKey = "中華民國" & Format(sDateYY, "#00年") & Format(sDateMM, "#0月") & Format(sDateDD, "#0日") & "編製"
                         Else
-                            If Len(cKey) = 0 Then
+                            If Len(cKey) = 0 OrElse (Microsoft.VisualBasic.Mid(cKey, 1, 1) = "#" AndAlso InStr(cKey, "#date", vbTextCompare) = 0) Then
                                 [cType] = 0
                                 ' An empty box is filled from a cell picked by its position. A box
                                 ' matching no range keeps cType 0 and stays empty.
@@ -80,7 +80,7 @@ Partial Public Class comExcel
                                     [cType] = Microsoft.VisualBasic.Val(Microsoft.VisualBasic.Mid(cKey, 2, 1))
                                     cLeft = Microsoft.VisualBasic.Val(Microsoft.VisualBasic.Mid(cKey, 3, 1))
                                 End If
-                                If [cType] > 0 Then
+                                If [cType] > 0 AndAlso cLeft > 0 Then
                                     cKey = lExcel.Worksheets(k).Item([cType], cLeft).Text
                                 End If
                             Else
@@ -217,6 +217,9 @@ Err1:
             Dim oExcel As Microsoft.Office.Interop.Excel.Application
             oExcel = New Microsoft.Office.Interop.Excel.Application
             gCurExcelVer = getInt(oExcel.Version)
+            oExcel.Quit()
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
+            oExcel = Nothing
             xlsFirstMk = 1
             Select Case spireVer
                 Case 2

@@ -305,6 +305,7 @@ Partial Public Class comExcel
                         End If
                     Next iCol
                 ElseIf nEnd >= 0 Then
+                    iCol = 2
                     If Len(Trim(mSheet.Item(2, iCol).Text)) > 1 Then
                         ' A row 2 that reads as a unit label ("單位" or "unit" plus a colon) is
                         ' not taken as the header.
@@ -543,7 +544,7 @@ Partial Public Class comExcel
             For iRow = 0 To lColorArr.Length - 1 Step 4 '
                 If iRow + 4 <= lColorArr.Length Then
                     With (mBook.Worksheets(0).Range(getCellName(CInt(Val(lColorArr(iRow + 1))), CInt(Val(lColorArr(iRow)))) & ":" & getCellName(CInt(Val(lColorArr(iRow + 3))), CInt(Val(lColorArr(iRow + 2))))))
-                        .Style.Color = Color.FromArgb(RGB(247, 246, 226))
+                        .Style.Color = Color.FromArgb(247, 246, 226)
                         .HorizontalAlignment = HorizontalAlignType.Center
                     End With
                 End If
@@ -582,7 +583,7 @@ Partial Public Class comExcel
 
         lWord = lWord & "#"
         ' 5-4.設定底色
-        mSheet.Range(lBaseRow & Format(iEnd, "")).Style.Color = Color.FromArgb(RGB(247, 246, 226))
+        mSheet.Range(lBaseRow & Format(iEnd, "")).Style.Color = Color.FromArgb(247, 246, 226)
         lWord = lWord & "!"
         ' 5-5.設定水平置中
         mSheet.Range(lBaseRow & Format(iEnd, "")).HorizontalAlignment = HorizontalAlignType.Center

@@ -23,7 +23,7 @@ Partial Public Class comExcel
                 ' apExcelOpen.
                 Case Is <= 5
                     apExcel.Application.Workbooks.Add()
-                    apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, -4143)
+                    apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, If(InStr(1, xlsFile, ".xlsx") > 0, 51, -4143))
                 Case Else
                     Exit Sub
             End Select
@@ -63,11 +63,11 @@ Partial Public Class comExcel
                     ' Example: for C:\out\rpt.xls, sKk2 is "rpt", the pages are rpt.htm and
                     ' rptitem.htm, and the frames point at rptitem.htm and at "rpt" plus
                     ' getDefXls().
-                    sKk2 = getReplace(sKk2, ".xls", "")
+                    sKk2 = getReplace(getReplace(sKk2, ".xlsx", ""), ".xls", "")
                     '預期的html檔名
-                    sOut = getReplace(xlsFile, ".xls", ".htm")
+                    sOut = getReplace(getReplace(xlsFile, ".xlsx", ".htm"), ".xls", ".htm")
                     '預期的itemhtml檔名
-                    sOut2 = getReplace(xlsFile, ".xls", "item.htm")
+                    sOut2 = getReplace(getReplace(xlsFile, ".xlsx", "item.htm"), ".xls", "item.htm")
                     '刪除以上檔案
                     Kill(sOut)
                     Kill(sOut2)
@@ -347,7 +347,7 @@ Partial Public Class comExcel
                 ' A missing "#pt" mark returns 0 here and also skips the clamp, leaving row and
                 ' column at 0.
                 Return 0
-            ElseIf Len(excelMarkListN) = 0 OrElse InStr(1, excelMarkListN, lXlsMark, CompareMethod.Text) = 0 Then
+            ElseIf Len(excelMarkListN) = 0 OrElse InStr(1, "|" & excelMarkListN, "|" & lXlsMark & "|", CompareMethod.Text) = 0 Then
                 Dim mb As Integer
                 For mb = 0 To apExcel2.Worksheets.Count - 1
                     ranges = apExcel2.Worksheets(mb).FindAllString(lXlsMark, False, False)

@@ -47,6 +47,7 @@ Partial Public Class comExcel
             lRow = xlsMarkRow
             lCol = xlsMarkCol
             rtnMarkValue = xlsMarkValue
+            iStr = 1
         Else
             excelCurMark = ""
             excelPlusRow = 0
@@ -82,8 +83,8 @@ Partial Public Class comExcel
             End If
             If iStr = 0 Then
                 ' excelMarkListN lists marks already missed on every sheet, separated by "|". The
-                ' test is a substring match, so "#A" is also skipped once "#AB|" is listed.
-                If InStr(1, excelMarkListN, lXlsMark, CompareMethod.Text) = 0 Then
+                ' test matches whole entries, so "#A" is still searched once "#AB|" is listed.
+                If InStr(1, "|" + excelMarkListN, "|" + lXlsMark + "|", CompareMethod.Text) = 0 Then
                     Dim x As Integer
                     For x = 1 To apExcel.Sheets.Count
                         Dim apSheet1 As Object = apExcel.Sheets.Item(x)

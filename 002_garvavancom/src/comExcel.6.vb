@@ -186,6 +186,8 @@ Partial Public Class comExcel
                     Select Case gXlsSouMk
                         Case 0, 1
                             sLink = getHrefDecode(lLink)
+                        Case Else
+                            sLink = lLink
                     End Select
                     If gXlsSouMk = 0 Then   '2022.08.11  增加判断
                         sLink = gXlsLink + "?sys=239&sql=" & sLink & "&r=" & getRandom(2)  '金融2.0
@@ -229,6 +231,10 @@ Partial Public Class comExcel
                 End If
                 If lFontBold <> 0 Then se.Font.Bold = lFontBold
                 If lFontItalic <> 0 Then se.Font.Italic = lFontItalic
+                If lColor <> 0 Then se.Font.Color = System.Drawing.ColorTranslator.ToOle(sysPrint.getColor(lColor))
+            End If
+            If lBColor <> 0 Then  '设置背景色
+                se.Interior.Color = System.Drawing.ColorTranslator.ToOle(sysPrint.getColor(lBColor))
             End If
             se = Nothing
         End With

@@ -58,6 +58,8 @@ Partial Public Class comExcel
             If lFontItalic <> 0 Then
                 .Font.Italic = lFontItalic
             End If
+            If lColor <> 0 Then .Font.Color = System.Drawing.ColorTranslator.ToOle(sysPrint.getColor(lColor))
+            If lBColor <> 0 Then .Interior.Color = System.Drawing.ColorTranslator.ToOle(sysPrint.getColor(lBColor))
         End With
     End Sub
 
@@ -240,6 +242,12 @@ Partial Public Class comExcel
                     If .font.italic <> lFontItalic Then
                         .Font.Italic = lFontItalic
                     End If
+                    If lColor <> 0 Then
+                        .Font.Color = System.Drawing.ColorTranslator.ToOle(sysPrint.getColor(lColor))
+                    End If
+                    If lBColor <> 0 Then
+                        .Interior.Color = System.Drawing.ColorTranslator.ToOle(sysPrint.getColor(lBColor))
+                    End If
 
                 End With
                 Return 1
@@ -247,9 +255,8 @@ Partial Public Class comExcel
             Case 2
                 If gXlsBuf Is Nothing Then gXlsBuf = New System.Text.StringBuilder()
                 gXlsBuf.Clear()
-                ' This key holds underline but no colours. Cells that differ only in colour share
-                ' one entry, which keeps the colours of the first cell seen.
-                gXlsBuf.Append(lFormat).Append(lFontName).Append(lFontSize).Append(lFontBold).Append(lFontItalic).Append(lFontUnderLine)
+                ' This key holds underline and both colours, separated by "_".
+                gXlsBuf.Append(lFormat).Append(lFontName).Append(lFontSize).Append(lFontBold).Append(lFontItalic).Append(lFontUnderLine).Append("_").Append(lColor).Append("_").Append(lBColor)
                 Dim s As String = gXlsBuf.ToString()
                 For k = 0 To gXlsRangeCnt - 1
                     With gXlsRange(k)

@@ -175,13 +175,15 @@ Partial Public Class comExcel
                 ' Calculation is always set back to automatic afterwards, whatever mode it had
                 ' before.
                 .Application.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationManual
-                ' This inserts wCnt + 1 rows. Rows 5 to 8 give new rows 6:9.
-                .Rows(lOrgRowF + 1 & ":" & lOrgRowF + wCnt + 1).Insert()
-                Dim selection As Microsoft.Office.Interop.Excel.Range = .Rows(lOrgRowF)
-                Dim insertedRange As Microsoft.Office.Interop.Excel.Range = .Range(.Rows(lOrgRowF + 1), .Rows(lOrgRowF + wCnt + 1))
+                ' This inserts wCnt rows. Rows 5 to 8 give new rows 6:8.
+                If wCnt > 0 Then
+                    .Rows(lOrgRowF + 1 & ":" & lOrgRowF + wCnt).Insert()
+                    Dim selection As Microsoft.Office.Interop.Excel.Range = .Rows(lOrgRowF)
+                    Dim insertedRange As Microsoft.Office.Interop.Excel.Range = .Range(.Rows(lOrgRowF + 1), .Rows(lOrgRowF + wCnt))
 
-                selection.Copy()
-                insertedRange.PasteSpecial(Microsoft.Office.Interop.Excel.XlPasteType.xlPasteAll, Microsoft.Office.Interop.Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone, , )
+                    selection.Copy()
+                    insertedRange.PasteSpecial(Microsoft.Office.Interop.Excel.XlPasteType.xlPasteAll, Microsoft.Office.Interop.Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone, , )
+                End If
                 .ScreenUpdating = True
                 .EnableEvents = True
                 .Application.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationAutomatic
@@ -190,7 +192,7 @@ Partial Public Class comExcel
                     .Rows(Format(lOrgRowF)).Select()
                     .Application.Selection.Copy()
                     .Rows(Format(lOrgRowF + 1) & ":" &
-                        Format(lOrgRowT + 1)).Select()
+                        Format(lOrgRowT)).Select()
                     .Paste()
                 End If
                 .Application.CutCopyMode = False

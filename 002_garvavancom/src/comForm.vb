@@ -84,9 +84,9 @@ Public Class comForm
             If (ans <> vbOK) Then
                 GoTo EXIT_PROC_set
             End If
-            lField.Focus()
-            GoTo EXIT_PROC_set
         End If
+        lField.Focus()
+        GoTo EXIT_PROC_set
 
 ' Both paths end here. The wait cursor is cleared, and checkMode and sLostFocus are put back.
 EXIT_PROC_set:

@@ -7,7 +7,7 @@ Public Class comGrid
         Public curRow As Integer = 0
         Public maxRow As Integer = 0
         Public Function getIndex() As Integer
-            If row.Length > curRow Then
+            If curRow < maxRow AndAlso row.Length > curRow Then
                 Return row(curRow)
             End If
             Return -1
@@ -213,6 +213,10 @@ Public Class comGrid
     End Sub
 
 
+    Private Shared Function deEscape(ByVal lStr As String) As String
+        Return lStr.Replace("#q@", "!").Replace("#p@", "}").Replace("#m@", "$$")
+    End Function
+
     Private Shared Sub EnsureListSize(list As List(Of String), index As Integer)
         While list.Count <= index
             list.Add(String.Empty)
@@ -247,7 +251,7 @@ Public Class comGrid
                 Case "$"c
                     ' A single "$" stays in the text. Only "$$" ends the key.
                     If k + 1 < len AndAlso lStr(k + 1) = "$"c Then
-                        Dim cellValue As String = sb.ToString().TrimEnd()
+                        Dim cellValue As String = deEscape(sb.ToString().TrimEnd())
                         ' Pads the row so index lIdx exists. A large lIdx pushes the cells that
                         ' follow past that index.
                         While currentRowCells.Count <= lIdx
@@ -261,11 +265,11 @@ Public Class comGrid
                     End If
 
                 Case "|"c, "}"c
-                    currentRowCells.Add(sb.ToString().TrimEnd())
+                    currentRowCells.Add(deEscape(sb.ToString().TrimEnd()))
                     sb.Clear()
 
                 Case "!"c
-                    currentRowCells.Add(sb.ToString().TrimEnd())
+                    currentRowCells.Add(deEscape(sb.ToString().TrimEnd()))
                     rowList.Add(currentRowCells.ToArray())
                     If currentRowCells.Count > maxFoundCols Then maxFoundCols = currentRowCells.Count
                     currentRowCells.Clear()
@@ -281,7 +285,7 @@ Public Class comGrid
 
         ' Keeps a last row that has no closing "!" if it holds any cell or pending text.
         If currentRowCells.Count > preFill OrElse sb.Length > 0 Then
-            currentRowCells.Add(sb.ToString().TrimEnd())
+            currentRowCells.Add(deEscape(sb.ToString().TrimEnd()))
             rowList.Add(currentRowCells.ToArray())
             If currentRowCells.Count > maxFoundCols Then maxFoundCols = currentRowCells.Count
         End If
@@ -368,7 +372,7 @@ Public Class comGrid
                 ' one is read as cells.
                 If rowString.Contains("$$") Then
                     Dim parts = rowString.Split(New String() {"$$"}, StringSplitOptions.None)
-                    Dim exgValue = parts(0)
+                    Dim exgValue = deEscape(parts(0))
                     If lIdx >= 0 Then
                         dataCache(i, lIdx) = exgValue
                     Else
@@ -444,9 +448,9 @@ Public Class comGrid
         ReDim isCombo(lGrid.ColumnCount + 1)
         Dim row As DataGridViewRow
 
-        ' Below 90, lIdx is a 1-based key column and becomes 0-based here; it is never less than
+        ' Below 99, lIdx is a 1-based key column and becomes 0-based here; it is never less than
         ' 0.
-        If lIdx < 90 Then lIdx -= 1
+        If lIdx < 99 Then lIdx -= 1
         If lIdx < 0 Then lIdx = 0
         On Error GoTo err
         k = lGrid.ColumnCount - 1
@@ -468,7 +472,7 @@ Public Class comGrid
         For vbi = 0 To maxRow
             row = lGrid.Rows(vbi)
             If lIdx < 99 Then
-                If lGrid.ColumnCount > 8 Then
+                If lGrid.ColumnCount > 9 Then
                     ' In this mode a row whose column 9 is empty is left out of the output
                     ' entirely.
                     If Len(row.Cells(9).Value) > 0 Then

@@ -161,6 +161,7 @@ Public Class comIO
                 Else
                     readFileTextAuto = My.Computer.FileSystem.ReadAllText(lFile)
                 End If
+                sr.Close()
             End If
         Catch ex As Exception
             readFileTextAuto = ""
@@ -189,7 +190,9 @@ Public Class comIO
         ' reader keeps the system ANSI code page, so Big5 is picked only on a Big5 system for
         ' files with no byte order mark.
         sr.Read()
-        If sr.CurrentEncoding.BodyName = "big5" Then
+        Dim lBig As Boolean = (sr.CurrentEncoding.BodyName = "big5")
+        sr.Close()
+        If lBig Then
             Return readFileOpen(3, lIdx, lFile)
         Else
             Return readFileOpen(2, lIdx, lFile)
@@ -205,7 +208,7 @@ Public Class comIO
 
         ' The array only grows when a higher slot is requested, and Preserve keeps readers already
         ' open. The first call with lIdx 3 gives slots 0 to 4.
-        If gReadMax < lIdx Then
+        If gReadMax < lIdx OrElse gReadStream Is Nothing Then
             gReadMax = lIdx
             ReDim Preserve gReadStream(gReadMax + 1)
         End If
@@ -276,7 +279,7 @@ Loop1:
     End Sub
 
     Public Shared Function writeFileOpen(lIdx As Integer, lFile As String) As Integer
-        If gWriteMax < lIdx Then
+        If gWriteMax < lIdx OrElse gWriteStream Is Nothing Then
             gWriteMax = lIdx
             ReDim Preserve gWriteStream(gWriteMax + 1)
         End If
@@ -466,8 +469,8 @@ L0:
         Catch ex As Exception
             common.writeLog("無法下載檔案(" & lFtpUrl & ":" & lPath & ":" & lFile & ")" & ex.ToString)
         End Try
-        ' The returned path is built from lFptFile, not from the local name lFile.
-        Return lPath + lFptFile
+        ' The returned path is built from the local name lFile.
+        Return lPath + lFile
     End Function
 
     Public Shared Function ftpDownLoad(lFtpUrl As String, lDir As String, lFptPath As String, lFtpUid As String, lFtpPwd As String) As String()
@@ -489,6 +492,8 @@ L0:
             response = reqFTP.GetResponse()
             Dim reader As New StreamReader(response.GetResponseStream())
             mystr = reader.ReadToEnd()
+            reader.Close()
+            response.Close()
             ' Line breaks are normalised to CR before splitting, so CRLF and LF listings split the
             ' same way.
             mystr = common.getReplace(mystr, vbCrLf, vbCr)
@@ -554,10 +559,10 @@ L0:
 
         lBuffer = comDB.sXmlBuf
         lFile = lOrgFile
+        Dim fs As System.IO.FileStream = Nothing
         Try
             Dim lFirst As Boolean = True
             Dim lPath As String
-            Dim fs As System.IO.FileStream
             fs = New System.IO.FileStream(lOrgFile, System.IO.FileMode.Open, System.IO.FileAccess.Read)
             Dim br As New System.IO.BinaryReader(fs)
             Dim lData(1)() As Byte
@@ -582,6 +587,7 @@ L0:
             fs.Close()
             If lFile <> lOrgFile AndAlso Len(Dir(lOrgFile)) = 0 Then Rename(lFile, lOrgFile)
         Catch ex As Exception
+            If fs IsNot Nothing Then fs.Close()
             common.writeLog("上傳檔案! (" & lStr & ">" & lDestFile & ":" & lStr & ")")
             common.sysStdMsg("E000", "上傳檔案錯誤! (" & lDestFile & ") >> " & ex.ToString)
             Return False

@@ -19,6 +19,7 @@ Public Class comMail
     Public Shared mailRow2 As DataRow
     Public Shared mailCnt As Integer
     Public Shared mailOpenMark As Integer = 0 '郵箱開啟訂記
+    Private Shared lineSending As Boolean = False
     ''' <summary>
     ''' Settings load only while sSmtpId is empty. If the sys0 email has no "|" part, sSmtpId stays
     ''' empty and every call reloads. Example sys0 email "box|host:587:user:pw" gives sSmtpMail
@@ -188,7 +189,9 @@ Public Class comMail
         ' Treating sDate as a yyyymmdd number, the window normally starts two days back. On day
         ' 01, sDate - 100 moves to day 01 of the previous month and +27 makes it the 28th, so rows
         ' queued late last month are still retried.
-        If (sDate Mod 100) = 1 Then
+        If (sDate Mod 10000) = 101 Then
+            sSql &= " and senddt>=" & Format(sDate - 10000 + 1100 + 27, "")
+        ElseIf (sDate Mod 100) = 1 Then
             sSql &= " and senddt>=" & Format(sDate - 100 + 27, "")
         Else
             sSql &= " and senddt>=" & Format(sDate - 2, "")
@@ -476,7 +479,7 @@ L1:
                         ' Timeout is in milliseconds, so sending gives up after 30 seconds.
                         mySmtp2.Timeout = 30000
                         mySmtp2.Send(mailMsg)
-                        mySmtp2 = Nothing
+                        mySmtp2.Dispose()
                     Catch ex As Exception
                         writeLog("電子郵件傳送錯誤1 (" & ex.Message & ")" & sWork2 & ":" & sSmtpName & ":" & lRecMail & ":" & sSmtpId)
                         Return 0
@@ -486,6 +489,9 @@ L1:
                     writeLog("電子郵件傳送錯誤2 (" & ex.Message & ")" & sWork2 & ":" & sSmtpName & ":" & sSmtpId)
                     Return 0
 
+                Finally
+                    mailMsg.Dispose()
+                    mySmtp.Dispose()
                 End Try
 
             End If
@@ -617,7 +623,7 @@ L1:
 
         ' A command-line lineid always triggers a chat notice. Otherwise a notice goes out only
         ' for important mail (limpMark > 0) that has both a token and an id.
-        If Len(getCmdAssign("lineid")) > 0 Then
+        If Len(getCmdAssign("lineid")) > 0 AndAlso Not lineSending Then
             SendLineMessage(getCmdAssign("lineid"), lSubject)
         ElseIf limpMark > 0 AndAlso Len(sLineToken) > 0 AndAlso Len(sLineId) > 0 Then
             SendLineMessage(sLineId, lSubject)
@@ -810,7 +816,7 @@ L1:
             Case 3
                 sendMail()
             Case Else
-                sendMail(sMailSendIP, sUserName, sMailRecIP, lRecNm, Trim(lSubject), Trim(lContent), iAttachCnt, sMailAttach)
+                sendMail(sMailSendIP, lSendNm, sMailRecIP, lRecNm, Trim(lSubject), Trim(lContent), iAttachCnt, sMailAttach)
         End Select
 
         curExecSql = sSql
@@ -880,7 +886,9 @@ L1:
     ''' </summary>
     Public Shared Function SendLineMessage(ByVal lLineId As String, ByVal lMessage As String) As Integer
         On Error GoTo L0
+        lineSending = True
         insertMail(0, "calrimex@vendor.example", "處理異常", lMessage, "")
+        lineSending = False
         If DBSet(4) Is Nothing Then
             With DBSet(4)
                 If .connect Then

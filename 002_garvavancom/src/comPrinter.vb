@@ -115,6 +115,7 @@ Public Class comPrinter
             basGrp.PageUnit = GraphicsUnit.Pixel
         End If
 
+        If basFont IsNot Nothing Then basFont.Dispose()
         basFont = New Font(common.setFontNamePlus(lText, lFont, 0), lSize)
         ' The extra "i" makes even empty text measure wider than zero. lBold plays no part here.
         sRtn = basGrp.MeasureString(lText + "i", basFont).Width * sysPrint.textUnit

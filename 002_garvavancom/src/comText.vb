@@ -169,6 +169,7 @@ Public Class comText
             Dim lTmp As Integer
             Dim lBaseLen As Integer
             Dim lIdx2 As Integer
+            Dim lStartPos As Integer
 
             ' Mode 0 carries no hanging indent. Any mode above 0 keeps the indent computed from
             ' the first line of the paragraph.
@@ -203,6 +204,7 @@ Public Class comText
                 .firstLine = -1
             End If
 
+            lStartPos = .curPos
             For lIdx2 = .curPos + 1 To .orglen
                 '-- 如果早有catch vbLf
                 If (lIdx2 < .orglen) AndAlso Mid(.orgtext, lIdx2, 1) = vbLf Then
@@ -246,7 +248,7 @@ Public Class comText
                                     Exit Do
                             End Select
                         Loop
-                        If lIdx2 - Len(.curText) + lCnt - 2 <= .curPos Then
+                        If lIdx2 - Len(.curText) + lCnt - 2 <= lStartPos Then
                             Exit For
                         End If
                         .curPos = lIdx2 - Len(.curText) + lCnt - 1
@@ -304,7 +306,7 @@ Public Class comText
                             ' Select Case takes the first matching branch, so a character listed
                             ' in two branches is handled by the earlier one.
                             Select Case Mid(.curText, lIdx2, 1)
-                                Case "(", "[", "}"
+                                Case "(", "[", "{"
                                     lCnt = lIdx2
                                     lIdenSum += lIdenCnt
                                 ' Moving the loop variable past lLen ends the scan after this
@@ -324,7 +326,7 @@ Public Class comText
                                      "一", "二", "三", "四", "五", "六", "七", "八", "九", "十",
                                      "壹", "貳", "參", "肆", "伍", "陸", "柒", "捌", "玖", "拾",
                                      "甲", "乙", "丙", "丁", "戊", "己", "庚", "辛", "壬", "癸",
-                                     "子", "丑", "寅", "卯", "辰", "巳", "午", "未", "申", "酉", "戊", "亥"
+                                     "子", "丑", "寅", "卯", "辰", "巳", "午", "未", "申", "酉", "戌", "亥"
                                     lCnt = lIdx2
                                     lIdenSum += lIdenCnt
                                 Case "、", "‧", "）", "〕", "｝", "﹞"
@@ -345,7 +347,7 @@ Public Class comText
                         ' A prefix of 4 columns gives two full-width spaces, since the loop runs
                         ' for 1 and 3. An odd sum also adds one half-width space.
                         If lCnt > 0 And lTmp > 0 Then
-                            For lIdx2 = 1 To lIdenSum Step 2
+                            For lIdx2 = 1 To lIdenSum - 1 Step 2
                                 .ident &= "　"
                             Next
                             If lIdenSum Mod 2 = 1 Then
@@ -467,12 +469,14 @@ Public Class comText
 
             End If
             .dataType = comDB.getDataType(lDataRow(lFldid).GetType)
-            Select Case .dataType
-                Case 20 To 29
-                    .orgText = System.Text.Encoding.Unicode.GetString(.dataRow(.fldid))
-                Case Else
-                    .orgText = .dataRow(.fldid)
-            End Select
+            If Not IsDBNull(.dataRow(.fldid)) Then
+                Select Case .dataType
+                    Case 20 To 29
+                        .orgText = System.Text.Encoding.Unicode.GetString(.dataRow(.fldid))
+                    Case Else
+                        .orgText = .dataRow(.fldid)
+                End Select
+            End If
 
             If InStr(.orgText, vbNullChar) > 0 Then
                 .orgText = Replace(.orgText, vbNullChar, "")
@@ -884,6 +888,7 @@ exitSub:
                             Case "0" To "9"
                                 lVal2 = lVal2 * 10 + Val(Mid(sFrmStr(lIdx), sFrmPos(lIdx), 1))
                             Case Else
+                                sFrmPos(lIdx) -= 1
                                 lTerm = lVal2
                                 Exit Do
                         End Select
@@ -919,11 +924,11 @@ exitSub:
                                     lVal2 *= -1
                                     lMinusMk = -1
                                 Else
-                                    lVal = lVal2
+                                    lVal = If(lMinusMk = -1, -lVal2, lVal2)
                                     Exit Do
                                 End If
                             Case Else
-                                lVal = lVal2
+                                lVal = If(lMinusMk = -1, -lVal2, lVal2)
                                 Exit Do
                         End Select
                     Loop
@@ -975,6 +980,7 @@ exitSub:
                 lGrid.Rows(0).Cells(lSouIdx2 - 1).Value = "1"
             End If
         End With
+        lTermCnt = lGrid.RowCount
         Return termParse(lGrid, lOptTerm, lTermCnt, lBasDate, lSouIdx, lSouIdx2)
     End Function
     ''' <summary>
@@ -1027,7 +1033,7 @@ exitSub:
                         Select Case lStr3
                             Case "END"
                                 Exit Do
-                            Case "S", " ", ""
+                            Case "S", "F", " ", ""
                                 ' Plain numbers become "S" fields; zero or no number keeps only
                                 ' the operator and brackets. Example: "+12)" becomes "+S12)".
                                 If (lVal2 > 0) Then
@@ -1088,7 +1094,7 @@ exitSub:
                                         Select Case lStr2
                                             Case "M2O", "M5O", "M6O", "M20"
                                                 If Mid(lStr2, 3, 1) <> "O" Then
-                                                    lStr2 = Mid(lTerm4(lIdx5), lIdx3, 4)
+                                                    lStr2 = Mid(lTerm4(lIdx5), lIdx3, 3)
                                                     lIdx3 += 1
                                                 Else
                                                     lStr2 = Mid(lTerm4(lIdx5), lIdx3, 3)

@@ -177,7 +177,7 @@ Partial Public Class common
 err:
 
         MsgBox("compressFile:" & inputFile & ":" & Err.Description)
-        Resume Next
+        Return ""
     End Function
 
     Public Shared Function deCompressFile(ByVal inputFile As String) As String
@@ -200,7 +200,7 @@ err:
 err:
 
         MsgBox("compressFile:" & inputFile & ":" & Err.Description)
-        Resume Next
+        Return ""
     End Function
     Public Shared Function getSvrDynamicCer() As String
 

@@ -464,7 +464,7 @@ Partial Public Class common
                     End If
                 End If
             End If
-            If lSize < 10000000 Then
+            If lSize < 1000000000 Then
                 sWorkPath = Trim(Environ("TEMP"))
                 If Len(Trim(sWorkPath)) = 0 Then
                     sWorkPath = Trim(Environ("TMP"))

@@ -246,7 +246,7 @@ L0:
         sPgmValueMark(lIdx) = -1
         sPgmData(lIdx) = lData
 
-        If sPgmMark = 0 AndAlso lIdx < 5 Then
+        If sPgmMark = 0 AndAlso lIdx <= 5 Then
             vCmd = "select top(1) * from stl25 where userid='" & Replace(sUserid, "'", "''") & "' and funid='" & Replace(lFile, "'", "''") & "' order by trsdate desc,trstime desc"
             ' The newest row for this user and function is updated by its key. If there is none, a
             ' new row is inserted.
@@ -269,7 +269,10 @@ L0:
             End If
         Else
             Dim vPath As String
-            vPath = getWorkPath() & lFile
+            vPath = lFile
+            If InStr(vPath, "\") = 0 AndAlso InStr(vPath, "/") = 0 Then
+                vPath = getWorkPath() & vPath
+            End If
             If InStr(1, vPath, ".wrk") = 0 Then
                 vPath = vPath & ".wrk"
             End If
@@ -348,7 +351,7 @@ L0:
             vWork3 = vWork Mod 31                   '   日
             vWork = vWork \ 31 Mod 12               '   月
             If vWork3 = 0 Then vWork3 = 31 : vWork = vWork - 1
-            If vWork <= 0 Then vWork2 = vWork2 - 1 : vWork = 12 - vWork
+            If vWork <= 0 Then vWork2 = vWork2 - 1 : vWork = 12 + vWork
             lCmd = getReplace(lCmd, "%dt" & Format(i, "#") & "%", Format(vWork2 * 10000 + vWork * 100 + vWork3))
             ' Only the year Mod 4 is kept, so 20240312 becomes 312.
             lCmd = getReplace(lCmd, "%trsdt" & Format(i, "#") & "%", Format((vWork2 Mod 4) * 10000 + vWork * 100 + vWork3))
@@ -451,6 +454,7 @@ L0:
 
         Dim hasChinese As Boolean = False
         Dim hasEnglish As Boolean = False
+        Dim vHigh As Char = Nothing
 
         ' Digits set no flag, so digits alone return 3. One ideograph makes the result 1 whatever
         ' else appears.
@@ -471,6 +475,9 @@ L0:
 
                 Case Else
                     Dim vCode As Integer = AscW(c)
+                    If Char.IsHighSurrogate(c) Then vHigh = c : Continue For
+                    If Char.IsLowSurrogate(c) AndAlso Char.IsHighSurrogate(vHigh) Then vCode = Char.ConvertToUtf32(vHigh, c)
+                    vHigh = Nothing
                     If (vCode >= &H4E00 AndAlso vCode <= &H9FFF) OrElse ' CJK Unified Ideographs
                        (vCode >= &H3400 AndAlso vCode <= &H4DBF) OrElse ' CJK Unified Ideographs Extension A
                        (vCode >= &H20000 AndAlso vCode <= &H2A6DF) OrElse ' CJK Unified Ideographs Extension B

@@ -308,6 +308,7 @@ Partial Public Class common
                     lStr = lStr & Mid(sCommand, lInd, 1)
             End Select
         Next
+        If Len(lStr) > 0 Then sysDecodeAssign(lCmd, lStr)
         Exit Sub
 L1:
         MsgBox("decodecmd:" & lp & ":" & Err.Description)

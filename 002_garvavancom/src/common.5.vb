@@ -403,8 +403,8 @@ Partial Public Class common
         For i As Integer = 0 To str.Length - 1
             Select Case str(i)
                 Case "+"c, "-"c
-                    If i > 0 AndAlso state = 0 Then Return 0 ' 符號只能出現在開頭或指數後
-                    If hasSign AndAlso state = 0 Then Return 0 ' 不允許重複符號
+                    If i > 0 AndAlso state <> 1 Then Return 0 ' 符號只能出現在開頭或指數後
+                    If hasSign Then Return 0 ' 不允許重複符號
                     hasSign = True
                 Case "."c
                     If hasDot OrElse state > 0 Then Return 0 ' 小數點不能重複或在指數後
@@ -483,7 +483,7 @@ Partial Public Class common
                         If sIs32B Then
                             Tmp = Tmp & Mid(WkNo, Val(Mid(lNum, I, 1)) + 1, 1)
                         Else
-                            Tmp = Tmp & Mid(WkNo, Val(Mid(lNum, I, 1)) * 2 + 1, 2)
+                            Tmp = Tmp & Mid(WkNo, Val(Mid(lNum, I, 1)) + 1, 1)
                         End If
                     Else
                         If mNum2 = "-" Then Tmp = Tmp & "－"

@@ -107,7 +107,7 @@ Partial Public Class common
             If lFtime > 19110000 Then lFtime = lFtime - 19110000
             If lFtime > 0 Then
                 If lFtime < lDate Then
-                    If Len(Dir(getWorkPath + lFile)) > 0 Then
+                    If File.Exists(getWorkPath + lFile) Then
                         Kill(getWorkPath + lFile)
                     End If
                 End If
@@ -223,6 +223,7 @@ lErr1:
             lTmp = lTmp + " and userid=N'" + Replace(sUserid, "'", "''") + "' "
             comDB.executeSqlNoMsg(1, lTmp)
         End If
+        lPgmVer = Mid(lPgmVer, 1, 197)
         lBuf = System.Text.Encoding.Unicode.GetBytes(lPgmVer)
         ' The check digit is the sum of the UTF-16 bytes mod 10. For example, "AB" gives bytes
         ' 65,0,66,0, a sum of 131, and a suffix of "(1)".
@@ -238,8 +239,8 @@ lErr1:
         lSelSql.Append(",").Append(Format(lIndates, "0"))
         lSelSql.Append(",").Append(Format(lInTimes, "0"))
         lSelSql.Append(",").Append(Format(lOutTimes, "0"))
-        ' The check suffix is added before this 200-character cut, so a version string that is
-        ' already near 200 characters loses it.
+        ' The version text is cut to 197 characters before the check suffix is added, so the
+        ' suffix fits within this 200-character cut.
         lSelSql.Append(",'").Append(Mid(getDBReplace(lPgmVer), 1, 200)).Append("'")
         ' The MAC value is appended as "ip:mac" only when it is not already contained in the IP
         ' text.
@@ -437,7 +438,7 @@ lErr1:
         Return lSeq
 lErr1:
         MsgBox(Err.Description)
-        Resume Next
+        Return 0
     End Function
 
     ''' <summary>
@@ -590,10 +591,10 @@ lErr1:
         Dim lPut As Integer
         Dim lRnd As Integer
         Dim lPrgid As String
+        lPut = gSPLogMark
         lTime = comDB.getServerDateTime()
         lPrgid = "A"
         If lDBIdx = 0 Then lDBIdx = 1
-        lPut = gSPLogMark
         gSPLogMark = 1
         '轉換使用者
         If Len(gchgUserid) > 0 Then
@@ -606,7 +607,7 @@ lErr1:
                 ' A repeated alert for the same curSql returns here, so the stl07 row is skipped
                 ' as well as the mail. A Nothing curSql is stored as "" and counts as equal to a
                 ' later Nothing.
-                If gPrvLogSql = curSql Then Exit Sub
+                If gPrvLogSql = curSql Then gSPLogMark = lPut : Exit Sub
                 gPrvLogSql = If(curSql, "")
                 comMail.insertMail(0, "alerts@mailhost.example", gPreLog + " 處理有問題 (" + lPgmId + ")", lText + sRtnMark + " : " + curSql + "  :  " + gPgmId + ":" + hideParm(sCommand + ":" + comDB.DBSet(1).connect), "")
             End If
@@ -614,7 +615,7 @@ lErr1:
         ' The same text as the previous call is dropped until comDB.tickBaseTag ticks have passed
         ' since that write.
         If gPrvLogText = lText Then
-            If gPrvLogTick > Now.Ticks Then Exit Sub
+            If gPrvLogTick > Now.Ticks Then gSPLogMark = lPut : Exit Sub
         End If
         gPrvLogTick = Now.Ticks + comDB.tickBaseTag
         gPrvLogText = lText
@@ -635,7 +636,6 @@ lErr1:
         If Len(gPgmFunid) > 0 AndAlso InStr(lText, gPgmFunid, CompareMethod.Text) = 0 Then
             lText = "(" + gPgmFunid + ")" + lText
         End If
-        lText = Replace(lText, "'", "''")
         lText = Replace(lText, """", """""")
         lText = Replace(lText, "--", "~~")
         lText = Replace(lText, "curl", "cu@rl")
@@ -643,7 +643,7 @@ lErr1:
         lText = Replace(lText, "socket", "sock_et")
         lText = Replace(lText, ".net", "n_et")
 
-        lRnd = Rnd() * 10 Mod 10
+        lRnd = Int(Rnd() * 10) Mod 10
         If gLogSeq = 0 Then gLogSeq = Format(Now(), "ff")
         ' gLogSeq is wrapped below 3000 before the pieces are numbered. It starts from the current
         ' hundredths of a second.
@@ -656,7 +656,7 @@ lErr1:
         For I = 1 To Len(lText) Step 4000
             gLogSeq = gLogSeq + 1
             lTmp2 = lTmp + "," + Format(gLogSeq)
-            lTmp2 = lTmp2 + Format(lRnd, "0") + ",N'" + Mid(lText, I, 4000) + "')"
+            lTmp2 = lTmp2 + Format(lRnd, "0") + ",N'" + Replace(Mid(lText, I, 4000), "'", "''") + "')"
             comDB.executeSqlBatch(lDBIdx, lTmp2)
         Next
         comDB.executeSqlCommit(lDBIdx)
@@ -666,6 +666,8 @@ lErr1:
 lErr1:
         ' A failure here goes to a local file with a random name rather than the database, so a
         ' logging error cannot call back into this method.
+        gSPLogMark = lPut
+        comDB.sLogMode = 0
         comIO.writeFileText(getRandom(7) + ".log", "writelogitem:" + lPrgid + ">" + Err.Description)
     End Sub
 

@@ -163,7 +163,7 @@ Partial Public Class common
         '处理千分位分隔符的情况 - 先移除逗号和空格,再判断是否为数字
         Dim lNoSeparators As String = lField.Replace(" ", "").Replace(",", "")
         If IsNumeric(lNoSeparators) Then
-            Return Val(lNoSeparators).ToString()
+            Return CDbl(lNoSeparators).ToString()
         End If
 
         '日期
@@ -213,7 +213,7 @@ L0:
                        Not IsNumeric(lField.Substring(i + 1, Math.Min(3, lField.Length - i - 1))) Then
                         Exit For
                     Else
-                        lSb.Append(lField.Substring(i, 4))
+                        lSb.Append(lField.Substring(i, Math.Min(4, lField.Length - i)))
                         Exit For
                     End If
 
@@ -307,7 +307,7 @@ L0:
         Dim lTemp As String = lStr.Replace(",", "").Replace(" ", "")
         If (IsNumeric(lTemp)) Then
             lPMk = "" : lLMk = ""
-            getValuePlus = Val(lTemp).ToString()
+            getValuePlus = CDbl(lTemp).ToString()
             Return getValuePlus
         Else
             lStr = lStr.Trim()

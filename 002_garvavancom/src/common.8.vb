@@ -91,7 +91,7 @@ Partial Public Class common
             iLen = Len(lSheetName)
         End If
         lNoWord = "ZZZZZZZZZZXX"
-        If InStr(lSheetName, "?") > 0 Then
+        If InStr(lSheetNameWord, "?") > 0 Then
             lNoWord = Replace(lSheetNameWord, "?", "")
         End If
 
@@ -116,6 +116,8 @@ Partial Public Class common
             End If
             If Err.Number Then
                 stdForm.setMessage(9, "Excel 檔案錯誤, 無法開啟 (" & lFileHead & ")" & sRtnMark & Err.Description)
+                xlApp.Quit()
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
                 Return ""
             End If
             ' Suppresses Excel's overwrite prompt so SaveAs cannot block.
@@ -157,7 +159,7 @@ Partial Public Class common
             If Len(lSheetNameWord) > 0 Then
                 If InStr(lSheetNameWord, "*") = 0 AndAlso InStr(lSheetNameWord, "?") = 0 OrElse InStr(lSheetNameWord, "$") > 0 Then
                     If InStr(lSheetNameWord, "$") > 0 Then
-                        iRows = Val(Mid(lSheetNameWord, InStr(lSheetNameWord, "$") + 1))
+                        iTmp = Val(Mid(lSheetNameWord, InStr(lSheetNameWord, "$") + 1))
                         If iTmp <= 0 Then iTmp = 1
                         iTmp = iTmp - 1
                         iSheet = iTmp
@@ -187,6 +189,7 @@ Partial Public Class common
                 ' Sheet names are compared with their spaces removed.
                 If lSheetNameWord = lCharset Then iIsSheetMatch = -1
                 If InStr(lSheetNameWord, "#") > 0 Then iIsSheetMatch = -1
+                If InStr(lSheetNameWord, "$") > 0 Then iIsSheetMatch = -1
 
                 If iIsSheetMatch Then
                     With .Worksheets(iCol)

@@ -179,6 +179,8 @@ Partial Public Class common
             End If
             If Err.Number Then
                 Call stdForm.setMessage(9, "Excel 檔案錯誤, 無法開啟 (" & fn1 & ")" & sRtnMark & Err.Description)
+                sprExcel.Quit()
+                Marshal.ReleaseComObject(sprExcel)
                 Return ""
             End If
 
@@ -219,6 +221,7 @@ Partial Public Class common
                         wb.Sheets(fn).Cells.Replace(What:=Chr(10), Replacement:="$cr$", LookAt:=2, SearchOrder:=1, MatchCase:=False)
                         wb.Sheets(fn).Cells.Replace(What:=",", Replacement:="$s$", LookAt:=2, SearchOrder:=1, MatchCase:=False)
 
+                        wb.Sheets(fn).Activate()
                         wb.SaveAs(csvFile, 6, Type.Missing, Type.Missing, Type.Missing, False)
                         If Err.Number Then
                             Call stdForm.setMessage(9, "Excel 工作檔定義轉換錯誤 (" & fn1 & "/" & fn & ")" & sRtnMark & Err.Description)
@@ -236,22 +239,27 @@ Partial Public Class common
                         tsht = wb.Sheets(fn)
                         tvar = tsht.UsedRange.Value
 
-                        cb = New StringBuilder
-                        For r = 1 To UBound(tvar)
-                            For c = 1 To UBound(tvar, 2)
-                                tstr = tvar(r, c)
-                                tstr = Replace(tstr, Chr(10), "")
-                                tstr = Replace(tstr, Chr(9), "")
-                                tstr = Replace(tstr, ",", "$s$")
-                                tstr = Replace(tstr, "，", "$s$")
-                                tstr = Replace(tstr, """", "")
-                                If c > 1 Then cb.Append(",")
-                                cb.Append(tstr)
+                        If Err.Number Then
+                            Call stdForm.setMessage(9, "Excel 工作檔定義讀取錯誤 (" & fn1 & "/" & fn & ")" & sRtnMark & Err.Description)
+                            fSheet = ""
+                        Else
+                            cb = New StringBuilder
+                            For r = 1 To UBound(tvar)
+                                For c = 1 To UBound(tvar, 2)
+                                    tstr = tvar(r, c)
+                                    tstr = Replace(tstr, Chr(10), "")
+                                    tstr = Replace(tstr, Chr(9), "")
+                                    tstr = Replace(tstr, ",", "$s$")
+                                    tstr = Replace(tstr, "，", "$s$")
+                                    tstr = Replace(tstr, """", "")
+                                    If c > 1 Then cb.Append(",")
+                                    cb.Append(tstr)
+                                Next
+                                cb.AppendLine()
+                                Call comIO.writeFileText(1, csvFile, cb.ToString, -1)
+                                cb.Clear()
                             Next
-                            cb.AppendLine()
-                            Call comIO.writeFileText(1, csvFile, cb.ToString, -1)
-                            cb.Clear()
-                        Next
+                        End If
                         tsht = Nothing
                         Call comExcel.getSpire()
                     End If
@@ -304,9 +312,9 @@ Partial Public Class common
                         Call stdForm.setMessage(9, "Excel 工作檔定義讀取錯誤 (" & wb.Sheets(s).Name & ")" & sRtnMark & Err.Description)
                         allSheetFiles(s) = ""
                     ElseIf Val(getCmdAssign("XLSRPL")) = 0 OrElse xmlMark > 0 Then
-                        wb.Sheets(excelName).Cells.Replace(What:=vbCrLf, Replacement:="$cr$", LookAt:=2, SearchOrder:=1, MatchCase:=False)
-                        wb.Sheets(excelName).Cells.Replace(What:=Chr(10), Replacement:="$cr$", LookAt:=2, SearchOrder:=1, MatchCase:=False)
-                        wb.Sheets(excelName).Cells.Replace(What:=",", Replacement:="$s$", LookAt:=2, SearchOrder:=1, MatchCase:=False)
+                        wb.Sheets(s).Cells.Replace(What:=vbCrLf, Replacement:="$cr$", LookAt:=2, SearchOrder:=1, MatchCase:=False)
+                        wb.Sheets(s).Cells.Replace(What:=Chr(10), Replacement:="$cr$", LookAt:=2, SearchOrder:=1, MatchCase:=False)
+                        wb.Sheets(s).Cells.Replace(What:=",", Replacement:="$s$", LookAt:=2, SearchOrder:=1, MatchCase:=False)
 
                         Err.Clear()
                         wb.SaveAs(allSheetFiles(s), 6, Type.Missing, Type.Missing, Type.Missing, False)
@@ -320,7 +328,7 @@ Partial Public Class common
                         Dim r As Long, c As Long, tstr As String
                         Dim cb As StringBuilder
 
-                        tsht = wb.Sheets(excelName)
+                        tsht = wb.Sheets(s)
                         tvar = tsht.UsedRange.Value
 
                         cb = New StringBuilder
@@ -347,6 +355,8 @@ rend:
             wb.Save()
             wb.Close(False)
             wb = Nothing
+            sprExcel.Quit()
+            Marshal.ReleaseComObject(sprExcel)
 
             ' A single sheet with no name tagging is returned as is. Otherwise all sheet files are
             ' merged into a new file and each one is deleted after copying.

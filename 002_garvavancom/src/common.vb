@@ -43,6 +43,11 @@ Partial Public Class common
 
 
         sUserOrgBlg = ""
+        sUserName = ""
+        sUserTel = ""
+        sUnit_id = ""
+        sUserMail = ""
+        sOrgMail = ""
 
         sSecMark = 0
         sUserUpd = 0
@@ -286,17 +291,17 @@ Partial Public Class common
             If Len(getCmdItem("dbcon", parm)) = 0 Then
                 parm = parm & " dbcon='" & comDB.DBSet(1).connect & "' "
             End If
-            If Len(getCmdItem("bcpmk", sCommand)) > 0 Then
-                parm = parm & " bcpmk=" & getCmdItem("bcpmk", parm)
+            If Len(getCmdItem("bcpmk", sCommand)) > 0 AndAlso Len(getCmdItem("bcpmk", parm)) = 0 Then
+                parm = parm & " bcpmk=" & getCmdItem("bcpmk", sCommand)
             End If
-            If Len(getCmdItem("smsg", sCommand)) > 0 Then
-                parm = parm & " smsg=" & getCmdItem("smsg", parm)
+            If Len(getCmdItem("smsg", sCommand)) > 0 AndAlso Len(getCmdItem("smsg", parm)) = 0 Then
+                parm = parm & " smsg=" & getCmdItem("smsg", sCommand)
             End If
-            If Len(getCmdItem("autokey", sCommand)) > 0 Then
-                parm = parm & " autokey=" & getCmdItem("autokey", parm)
+            If Len(getCmdItem("autokey", sCommand)) > 0 AndAlso Len(getCmdItem("autokey", parm)) = 0 Then
+                parm = parm & " autokey=" & getCmdItem("autokey", sCommand)
             End If
-            If Len(getCmdItem("adminkey", sCommand)) > 0 Then
-                parm = parm & " adminkey=" & getCmdItem("adminkey", parm)
+            If Len(getCmdItem("adminkey", sCommand)) > 0 AndAlso Len(getCmdItem("adminkey", parm)) = 0 Then
+                parm = parm & " adminkey=" & getCmdItem("adminkey", sCommand)
             End If
         End If
         pgmType = 0
@@ -448,7 +453,7 @@ nxtShell1:
             ' URLs and documents open with their associated program using the whole original
             ' string. curl and cmd commands are excluded even when they contain http.
             If InStr(1, pgmid, "curl", CompareMethod.Text) = 0 AndAlso InStr(1, pgmid, "cmd", CompareMethod.Text) = 0 Then
-                If InStr(1, pgmid, "http", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".xls", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".csv", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".pdf", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".ppt", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".doc", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".rtf", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".png", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".od", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".xml", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".sql", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".txt", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".zip", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".rar", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".7z", CompareMethod.Text) > 0 Then
+                If InStr(1, pgmid, "http", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".xls", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".csv", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".pdf", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".ppt", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".doc", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".rtf", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".png", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".od", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".xml", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".sql", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".txt", CompareMethod.Text) > 0 OrElse (InStr(1, pgmid, ".log", CompareMethod.Text) > 0 AndAlso InStr(1, pgmid, " ifile=", CompareMethod.Text) = 0) OrElse InStr(1, pgmid, ".zip", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".rar", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".7z", CompareMethod.Text) > 0 Then
                     Process.Start(lOrgFile)
                     GoTo nxtDoevent
                 End If

@@ -96,7 +96,7 @@ Public Class ComboBox : Inherits System.Windows.Forms.ComboBox
         lStr = lStr & Me.Text & "$"
         For lIdx = 0 To Me.Items.Count - 1
             If Len(Trim(Me.Items(lIdx))) > 0 Then
-                If lStr.IndexOf(Me.Items(lIdx) & "$") < 0 Then
+                If ("$" & lStr).IndexOf("$" & Me.Items(lIdx) & "$") < 0 Then
                     lStr = lStr & Me.Items(lIdx) & "$"
                 End If
             End If
@@ -247,6 +247,10 @@ Public Class TreeView : Inherits System.Windows.Forms.TreeView
 
     End Sub
     Public Sub reBuild(lKind As Integer, lParid As String)
+        Dim lIdx As Integer
+        For lIdx = 0 To keyMax - 1
+            addmk(lIdx) = 0
+        Next lIdx
         addCnt = 0
         Me.Nodes.Clear()
         Me.BeginUpdate()
@@ -315,10 +319,10 @@ Public Class TreeView : Inherits System.Windows.Forms.TreeView
         Dim lIdx As Integer
         Dim lRes As Integer = 0
 
-        ' keyMax is overwritten with the root node count, which getName then uses as its bound on
-        ' the key arrays.
-        keyMax = Me.Nodes.Count
-        For lIdx = 0 To keyMax - 1
+        ' The root node count bounds this check; keyMax keeps the row count that getName uses as
+        ' its bound on the key arrays.
+        Dim lMax As Integer = Me.Nodes.Count
+        For lIdx = 0 To lMax - 1
             ' Kind 0 treats a root node as a duplicate by key, other kinds by text; only root
             ' nodes are checked.
             If lKind = 0 Then
@@ -340,13 +344,12 @@ Public Class TreeView : Inherits System.Windows.Forms.TreeView
     Public Function getTree(lKind As Integer, ByRef lObj As selItemCls) As String
         Dim lIdx As Integer
 
-        keyMax = Me.Nodes.Count
-        lObj.max = keyMax
+        lObj.max = Me.Nodes.Count
         ReDim lObj.name(lObj.max),
                 lObj.id(lObj.max)
 
         lObj.text = ""
-        For lIdx = 0 To keyMax - 1
+        For lIdx = 0 To lObj.max - 1
             lObj.id(lIdx) = Me.Nodes(lIdx).Name
             lObj.name(lIdx) = Me.Nodes(lIdx).Text
             lObj.text += "、" & lObj.name(lIdx)

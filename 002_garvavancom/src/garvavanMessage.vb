@@ -297,6 +297,7 @@ Public Class garvavanMessage
         subject.Text = Trim(curData("subject"))
         msgText.Text = Trim(curData("msgtext"))
         rettext.Text = Trim(curData("rettext"))
+        subject.Modified = False : msgText.Modified = False : rettext.Modified = False
 
         curExist = 1
 
@@ -537,6 +538,8 @@ hSkip:
         setMessage(1, "刪除資料中, 請稍候!")
 
         If tableDelete(2, curKey) Then
+            Call executeSQL(1, "delete from stn12 where " & curKey)
+            Call executeSQLCommit()
             Call readMailBox(curType)
         End If
     End Sub
@@ -555,6 +558,7 @@ hSkip:
         subject.Text = ""
         msgText.Text = ""
         rettext.Text = ""
+        subject.Modified = False : msgText.Modified = False : rettext.Modified = False
         retdt.Text = ""
         rettime.Text = ""
         attachFile.Text = ""
@@ -668,6 +672,7 @@ hSkip:
     End Sub
 
     Private Sub frmTimer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmTimer.Tick
+        If subject.Modified Or msgText.Modified Or rettext.Modified Then Exit Sub
         Call readMailBox(curType)
     End Sub
     Private Sub cmdFresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFresh.Click

@@ -55,6 +55,9 @@ Partial Public Class sd17000
                     End If
                 End If
                 If Len(common.getCmdAssign("FLDIDT")) > 0 Then
+                    If Len(common.getCmdAssign("FLDIDF")) = 0 AndAlso Len(common.getCmdAssign("FLDID")) > 0 Then
+                        ffldid.Text += " - "
+                    End If
                     ffldid.Text += common.getCmdAssign("FLDIDT")
                 End If
 
@@ -506,7 +509,7 @@ ErrorP:
                                 ' 5 to column 7.
                                 gXlsVal(lLvl11 + 2) = Format(lNewCode, "0") & "-" & subCom.getCodeIdName(gWCodeType(lLvl11), lNewCode)
                                 Call sd1700_P301_PrintTitle()
-                                If gFldCnt <= 1 Then
+                                If gFldCnt >= 1 Then
                                     gXlsVal(2) = Format(gComAmt(lI).amt1)
                                     If Len(lDepCode) = 0 Then
                                         gXlsVal(8) = ""

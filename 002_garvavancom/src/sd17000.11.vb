@@ -514,7 +514,8 @@ errore2:
             setSleep(10)
             gWTmpTable = "" : gTmpPre = "" : gTmpPre2 = ""
             lM02Form = getM02TmpFile()
-            GoTo tryAgain
+            lClassCnt = 0
+            Resume tryAgain
         End If
         Resume Next
     End Sub

@@ -129,12 +129,12 @@ Partial Public Class sd17000
                                     ' valTo. Example: with codes 10,20,30 at positions 0..2,
                                     ' valFrom 15 and valTo 25 give idxFrom 1. idxTo below also
                                     ' ends at 1, so the range covers code 20 only.
-                                    For i = 1 To gCodeMDef(xl).cnt
+                                    For i = 0 To gCodeMDef(xl).cnt
                                         If .valFrom <= gCodeMDef(xl).codeVal(i) Then
                                             If .valTo >= gCodeMDef(xl).codeVal(i) Then
                                                 .idxFrom = i
                                             Else
-                                                .idxFrom = i - 1
+                                                .idxFrom = Math.Max(i - 1, 0)
                                             End If
                                             Exit For
                                         End If
@@ -325,6 +325,7 @@ Partial Public Class sd17000
                             Next
                         End If
                     Next
+                Next
 
                     ' Derived rows are written with transdate 0, while source rows were read with
                     ' transdate>0. This update therefore touches only previously derived rows of
@@ -378,7 +379,6 @@ Partial Public Class sd17000
                             Next
                         Next
                     Next
-                Next
                 comDB.bcpFinish()
                 ' Puts back the mark saved on entry.
                 comDB.gBcpMark = memBcp

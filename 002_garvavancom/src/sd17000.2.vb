@@ -76,6 +76,7 @@ Partial Public Class sd17000
         '離開
         On Error Resume Next
         comDB.executeSqlCommit()
+        If Len(common.ErrStr) > 0 Then common.sysStdMsg("E000", "sd1700 exit commit err::" & common.ErrStr)
         setMessage(3, "")
         gRunMark = 1
         ' With gRunFormMk at 0 this form owns the program and ends it; otherwise it only hides so
@@ -130,7 +131,7 @@ Partial Public Class sd17000
                 tpi = InStr(tp2, mgFunid, ";")
                 If tpi > 0 Then
                     lTrsFunid = Mid(mgFunid, tp2, tpi - tp2)
-                    If Len(lTrsFunid) > 0 Then
+                    If Len(Trim(lTrsFunid)) > 0 Then
                         mgFunCnt = mgFunCnt + 1 : mgFunidx(mgFunCnt) = Trim(lTrsFunid)
                     End If
                     tp2 = tpi + 1
@@ -168,6 +169,7 @@ Partial Public Class sd17000
             End If
             ' Monthly statistic-item mode widens the range to the whole year, so 11303–11305
             ' becomes 11300–11312.
+            If mym2 = 0 Then mym2 = mym1
             If gTrsMonMode > 0 Then
                 mym1 = mym1 - (mym1 Mod 100)
                 mym2 = mym2 - (mym2 Mod 100) + 12

@@ -119,6 +119,7 @@ Partial Public Class sd17000
             ' gRunMark is cleared at the start and checked between steps, so a stop request ends
             ' the run before the next step.
             If gRunMark > 0 Then
+                cmdExe.Enabled = True
                 Return
             End If
             sd1700_P200_SetSqlItem(VB.Format(iType, ""), iYmList(iIdx, 1), iYmList(iIdx, 2))
@@ -127,6 +128,7 @@ Partial Public Class sd17000
                 sd1700_P110_Proc(iType, subCom.gM02)
             End If
             If gRunMark > 0 Then
+                cmdExe.Enabled = True
                 Return
             End If
             If fBase.Checked Then
@@ -134,6 +136,7 @@ Partial Public Class sd17000
                 sd1700_P110_Proc(iType, subCom.gM02)
             End If
             If gRunMark > 0 Then
+                cmdExe.Enabled = True
                 Return
             End If
             ' An R02 assignment redirects the master tables. The old master names become the
@@ -152,6 +155,13 @@ Partial Public Class sd17000
             If fDisk.Checked OrElse fDiskClear.Checked Then
                 sd1700_P200_Proc(1, subCom.gW02, gTmpSql & gTrsDtSql)
                 If gRunMark > 0 Then
+                    If Len(common.getCmdAssign("R02")) > 0 Then
+                        subCom.gM02 = iMj
+                        subCom.gM03 = iMj3
+                        subCom.gW02 = iWj
+                        subCom.gW03 = iWj3
+                    End If
+                    cmdExe.Enabled = True
                     Return
                 End If
                 sd1700_P110_Proc(iType, subCom.gW02)
@@ -184,6 +194,13 @@ Partial Public Class sd17000
                 End If
             End If
             If gRunMark > 0 Then
+                If Len(common.getCmdAssign("R02")) > 0 Then
+                    subCom.gM02 = iMj
+                    subCom.gM03 = iMj3
+                    subCom.gW02 = iWj
+                    subCom.gW03 = iWj3
+                End If
+                cmdExe.Enabled = True
                 Return
             End If
             setProgress(gProcBase + gProcPlus * 0.9)

@@ -244,10 +244,10 @@ Partial Public Class sd17000
             Next
         Else
             If x1(0) Mod 10 > 0 Then x1(1) = 1
-            If Int(x1(0) Mod 100) / 10 = 0 Then x1(2) = 1
-            If Int(x1(0) Mod 1000) / 100 = 0 Then x1(3) = 1
-            If Int(x1(0) Mod 10000) / 1000 = 0 Then x1(4) = 1
-            If Int(x1(0) Mod 100000) / 10000 = 0 Then x1(5) = 1
+            If Int((x1(0) Mod 100) / 10) > 0 Then x1(2) = 1
+            If Int((x1(0) Mod 1000) / 100) > 0 Then x1(3) = 1
+            If Int((x1(0) Mod 10000) / 1000) > 0 Then x1(4) = 1
+            If Int((x1(0) Mod 100000) / 10000) > 0 Then x1(5) = 1
         End If
         xTb = tableOpenDup(0, 1, xSql, "stc07")
         If xTb.Rows.Count > 0 Then
@@ -323,7 +323,7 @@ Partial Public Class sd17000
                                         If gChkCnt(xIdx) >= x2 Then
                                             gChkAtr(xIdx, x2).formula = xSouSql
                                         End If
-                                    Case "END"
+                                    Case "END", ""
                                         Exit Do
                                 End Select
                             Loop
@@ -374,7 +374,7 @@ Partial Public Class sd17000
                                             gSouAtr(xIdx, gSouCnt(xIdx)).codeVal(x2) = Val(Mid(xSouSql, x2 * 5 - 4, 5))
                                         Next
 
-                                    Case "END"
+                                    Case "END", ""
                                         Exit Do
 
                                 End Select
@@ -492,6 +492,7 @@ L2:
             With gFldList(i)
                 gFldPosLen = 0
                 xMark = .mark
+                xCnt = 0
                 yy = setFormat(.yy, "0")
                 mm = setFormat(.mm, "0")
                 dd = setFormat(.dd, "0")
@@ -513,6 +514,7 @@ L2:
                 gCodeYM = .yy * 100 + .mm
 
                 Call sd1700_P301_SetItem(lType, fldidold)
+                fldidold = gWFldid
 
                 yymm11 = 0 : yymm22 = 0
                 gFldPosLen = 0

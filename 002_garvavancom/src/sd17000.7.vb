@@ -53,6 +53,8 @@ Partial Public Class sd17000
                         Case Else
                             tyy2 = Val(lYY) + 1
                     End Select
+                Else
+                    tyy2 = Val(lYY)
                 End If
             Case Else
                 tyy2 = Val(lYY)
@@ -100,11 +102,11 @@ Partial Public Class sd17000
                     Case 1 To 6
                         If gWAutoYear2 > 0 Then
                             lYY = Format(Val(lYY) - 1, "")
-                            lWhere5 = " where fldid=" & Format(gWFldid, "0") & df & " and ((yy=" & Format((Val(lYY)), "0") & " and mm between 7 and 12 ) or (yy=" & Format(Val(lYY) + 1, "0") & " and mm between 1 and 6 ))"
+                            lWhere5 = " where fldid=" & Format(gWFldid, "0") & df & " and ((yy=" & Format((Val(lYY)), "0") & " and mm between 7 and 12 ) or (yy=" & Format(Val(lYY) + 1, "0") & " and mm between 1 and 6 )) " & gCodeAFldSql
                         Else
-                            lWhere5 = " where fldid=" & Format(gWFldid, "0") & df & " and ((yy=" & Format((Val(lYY) - 1), "0") & " and mm between 7 and 12 ) or (yy=" & lYY & " and mm between 1 and 6 ))"
+                            lWhere5 = " where fldid=" & Format(gWFldid, "0") & df & " and ((yy=" & Format((Val(lYY) - 1), "0") & " and mm between 7 and 12 ) or (yy=" & lYY & " and mm between 1 and 6 )) " & gCodeAFldSql
                         End If
-                        lWWhere = " where a.fldid=" & Format(gWFldid, "0") & "  and a.yy=" & Format(Val(lYY), "0") & " and mm=0 and dd=0 " & lCode
+                        lWWhere = " where a.fldid=" & Format(gWFldid, "0") & "  and a.yy=" & Format(Val(lYY), "0") & " and a.mm=0 and a.dd=0 " & lCode
                         lWhere6 = Val(lYY)
                     Case Else
                         lWhere5 = " where fldid=" & Format(gWFldid, "0") & df & " and ((yy=" & lYY & " and mm between 7 and 12 ) or (yy=" & Format(Val(lYY) + 1, "0") & " and mm between 1 and 6 )) " & gCodeAFldSql
@@ -124,7 +126,7 @@ Partial Public Class sd17000
         If tAutoYear2 > 0 AndAlso gWAutoYear2 = 0 Then
             If lYY = 89 OrElse (lYY = 88 AndAlso CDbl(lMM) > 6) Then
                 lWhere5 = " where fldid=" & Format(gWFldid, "0") & df & " and ((yy=89 and mm>0 ) or (yy=88 and mm>=7)) " & gCodeAFldSql
-                lWWhere = " where fldid=" & Format(gWFldid, "0") & " and yy=89 and mm=0 and dd=0 "
+                lWWhere = " where a.fldid=" & Format(gWFldid, "0") & " and a.yy=89 and a.mm=0 and a.dd=0 "
                 lWhere6 = 89
             End If
         End If

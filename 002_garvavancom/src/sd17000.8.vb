@@ -97,6 +97,7 @@ Partial Public Class sd17000
         If groupBy > 0 AndAlso gWAutoYear2 = 0 Then
             ' Year 89 forms one long period from 88/07 through every month of 89.
             If CDbl(lYY) = 89 OrElse (CDbl(lYY) = 88 AndAlso CDbl(lMM) > 6) Then
+                tmpSqlStart = " and dd=0 "
                 lSqlWhere2 = " where fldid=" + Format(gWFldid, "0") + tmpSqlStart + " and ((yy=89 and mm>0 ) or (yy=88 and mm>=7)) " + gCodeAFldSql
                 Tmp_Y = Val(lYY)
             End If

@@ -311,6 +311,7 @@ Err_Prc:
         Next j
 
         mSql = mSql & " and (" & gSouAtr(lIdx2, mSouIdx).sql & ") "
+        mSql = mSql & " order by yy, mm, dd "
         If Not tableOpen(1, 80, mSql, lFile) Then
             Exit Sub
         End If
@@ -329,7 +330,7 @@ Err_Prc:
         End Select
 
         ReDim mNum(mLen)
-        For i = 1 To mTable.Rows.Count - 1
+        For i = If(gChkAtr(lIdx2, lIdx).chkMode = 3, 1, 0) To mTable.Rows.Count - 1
             mRow = mTable.Rows(i)
             mCnt = mCnt + 1
             ' Grows the array by one when more rows come back than mLen.
@@ -347,7 +348,7 @@ Err_Prc:
             mSum = mSum + mNum(mCnt)
         Next
 
-        ' No rows after the first means there is nothing to compare.
+        ' No compared rows means there is nothing to compare.
         If mCnt <= 0 Then
             Exit Sub
         End If

@@ -365,7 +365,7 @@ Partial Public Class sdContent
                     ' Labels are checked from 25 down so that "十一、" matches before "一、", which it
                     ' contains. After 25 the next label is empty and only the prefix is inserted.
                     For lKindSeq = 25 To 1 Step -1
-                        If InStr(tStr, parNum(lPosi, lKindSeq), vbTextCompare) > 0 Then
+                        If System.Globalization.CultureInfo.CurrentCulture.CompareInfo.IndexOf(tStr, parNum(lPosi, lKindSeq), System.Globalization.CompareOptions.IgnoreWidth) >= 0 Then
                             tmpStr = tmpStr & parNum(lPosi, lKindSeq + 1)
                             kd = 1
                             Exit For
@@ -875,7 +875,7 @@ Partial Public Class sdContent
             If Len(curData(curT)) > 0 Then
                 ' Only texts that differ from the snapshot taken by contentCopy are written.
                 ' curExist decides between update and insert, and an emptied text deletes its row.
-                If orgData(curT) <> curData(curT) Then
+                If String.CompareOrdinal(orgData(curT), curData(curT)) <> 0 Then
                     objR = objTable.NewRow
                     objR("term") = lTerm
                     objR("session1") = lSession

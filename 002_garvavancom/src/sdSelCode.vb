@@ -48,7 +48,7 @@ Public Class sdSelCode
     End Sub
     ''' <summary>
     ''' lKind 1 copies the current picks into the tag fields, 2 restores them from the tag fields,
-    ''' and 0 and 3 clear the tag fields. The copy loops run from 1 to max.
+    ''' and 0 and 3 clear the tag fields. The copy loops run from 0 to max-1.
     ''' </summary>
     Sub setItemVal(ByVal lKind As Integer, ByVal lObj As TreeView.selItemCls)
         Dim I As Integer
@@ -58,7 +58,7 @@ Public Class sdSelCode
                 lObj.tagText = lObj.text
                 ReDim lObj.tagId(lObj.max)
                 ReDim lObj.tagName(lObj.max)
-                For I = 1 To lObj.max
+                For I = 0 To lObj.max - 1
                     lObj.tagId(I) = lObj.id(I)
                     lObj.tagName(I) = lObj.name(I)
                 Next
@@ -67,7 +67,7 @@ Public Class sdSelCode
                 lObj.text = lObj.tagText
                 ReDim lObj.id(lObj.max)
                 ReDim lObj.name(lObj.max)
-                For I = 1 To lObj.max
+                For I = 0 To lObj.max - 1
                     lObj.id(I) = lObj.tagId(I)
                     lObj.name(I) = lObj.tagName(I)
                 Next
@@ -136,7 +136,7 @@ Public Class sdSelCode
                             For J = 0 To .oldMax - 1
                                 If .id(I) = .oldId(J) Then loldMk = 1 : Exit For
                             Next
-                            If loldMk = 1 Then .insMk(I) = 2 : lList &= "," & lStr & Replace(.oldId(I), "'", "''") & lStr
+                            If loldMk = 1 Then .insMk(I) = 2 : lList &= "," & lStr & Replace(.id(I), "'", "''") & lStr
                         End If
                     End If
                 End If
@@ -215,7 +215,7 @@ Public Class sdSelCode
         Dim lid As String
         Dim lcode(10) As String
         ' Entries are split on "、". A trailing "、" is appended so the last entry is read, and the
-        ' first blank entry ends the list. lcode holds at most 11 entries.
+        ' first blank entry ends the list. lcode grows as entries are read.
         If Len(lText) = 0 Then Exit Sub
         lText = lText & "、" : k = 1
         Do While True
@@ -223,6 +223,7 @@ Public Class sdSelCode
             If J <= 0 Then Exit Do
             lid = Trim(Mid(lText, k, J - k))
             If Len(lid) <= 0 Then Exit Do
+            If I > UBound(lcode) Then ReDim Preserve lcode(I)
             lcode(I) = lid : I = I + 1
             k = J + 1
         Loop

@@ -21,6 +21,7 @@ Public Class sdcharts
     Dim gOrgTitle() As String
     Dim gChgTitle() As String
     Dim gchgMax As Integer = 0
+    Dim gSwapped As Boolean = False
 
     Dim fileRtnMark As Integer
     Dim fileRtnName As String = ""
@@ -73,7 +74,12 @@ Public Class sdcharts
         ' The time stamp down to hundredths of a second keeps repeated saves from overwriting each
         ' other.
         tName = common.getWorkPath(lFnm) & "graph" & Format(Now, "MMddHHmmssff") & ".png"
+        Err.Clear()
         Chart1.SaveImage(tName, DataVisualization.Charting.ChartImageFormat.Png)
+        If Err.Number <> 0 Then
+            common.sysStdMsg("E", "圖形檔儲存失敗! ( " & tName & " )")
+            Exit Sub
+        End If
         MsgBox("檔案已儲存 ( " & tName & " )")
     End Sub
     ''' <summary>
@@ -90,7 +96,7 @@ Public Class sdcharts
     End Sub
     Private Sub cmdRsv_Click(sender As Object, e As EventArgs) Handles cmdRsv.Click
         ' 將行列相調
-        setSwap()
+        If Val(grpKind.Text) < 200 Or Val(grpKind.Text) > 299 Then setSwap()
         setDataGrid()
         setGrpahic()
     End Sub
@@ -489,6 +495,7 @@ Public Class sdcharts
                   lTitle, lGrid, _
                   gXTitle, gYTitle, gData, _
                   gXDefHead, gYDefHead)
+        gSwapped = False
         ' The arrays from setGraphicData are dimensioned with the count as the upper bound, so
         ' they hold one spare slot; Length - 1 is the used count. For example, 3 selected columns
         ' give ReDim lXTitle(3), Length 4, gXMax 3.
@@ -552,6 +559,7 @@ Public Class sdcharts
         ReDim kTemp(gXMax, gYMax), kTempY(gYMax), kTempX(gXMax)
         ' The counts are captured before gXMax and gYMax are overwritten, and then exchanged.
         kDim(0) = gXMax : kDim(1) = gYMax
+        gSwapped = Not gSwapped
         For i = 0 To gYMax - 1
             kTempY(i) = gYTitle(i)
             For j = 0 To gXMax - 1
@@ -811,7 +819,7 @@ Public Class sdcharts
             Case 2
                 kStr = common.getReplace(kStr, common.sRtnMark, "")
             Case 3
-                kStr = common.getReplace(kStr, common.sRtnMark, "")
+                kStr = common.getReplace(kStr, common.sRtnMark, "").Replace("\", "\\").Replace("""", "\""")
         End Select
 
         Return kStr
@@ -921,18 +929,20 @@ Public Class sdcharts
 
     Private Sub HeadOrg_Click(sender As Object, e As EventArgs) Handles HeadOrg.Click
         Dim i, j As Integer
+        Dim kXDef() As String = If(gSwapped, gYDefHead, gXDefHead)
+        Dim kYDef() As String = If(gSwapped, gXDefHead, gYDefHead)
 
         ' The default headers are restored into the titles. Grid headers are set only where the
         ' grid has that row or column.
-        ReDim gXTitle(gXDefHead.Length), gYTitle(gYDefHead.Length)
-        For i = 0 To gXDefHead.Length - 1
-            gXTitle(i) = gXDefHead(i)
+        ReDim gXTitle(kXDef.Length - 1), gYTitle(kYDef.Length - 1)
+        For i = 0 To kXDef.Length - 1
+            gXTitle(i) = kXDef(i)
             If i < dataGrid1.ColumnCount Then
                 dataGrid1.Columns(i).HeaderCell.Value = gXTitle(i)
             End If
         Next i
-        For i = 0 To gYDefHead.Length - 1
-            gYTitle(i) = gYDefHead(i)
+        For i = 0 To kYDef.Length - 1
+            gYTitle(i) = kYDef(i)
             If i < dataGrid1.RowCount Then
                 dataGrid1.Rows(i).HeaderCell.Value = gYTitle(i)
             End If
@@ -1064,6 +1074,7 @@ Public Class sdcharts
         On Error Resume Next
         Dim i, j As Integer
         Dim kOrgTitle(), kChgTitle() As String
+        Dim kXDef(), kYDef() As String
         Dim kMax As Integer
 
         ReDim kOrgTitle(mapHead.RowCount), kChgTitle(mapHead.RowCount)
@@ -1081,8 +1092,13 @@ Public Class sdcharts
             End With
         Next i
 
-        For i = 0 To gXDefHead.Length - 1
-            gXTitle(i) = gXDefHead(i)
+        If gSwapped Then
+            kXDef = gYDefHead : kYDef = gXDefHead
+        Else
+            kXDef = gXDefHead : kYDef = gYDefHead
+        End If
+        For i = 0 To kXDef.Length - 1
+            gXTitle(i) = kXDef(i)
             ' Replacements run in grid order on substrings, so a later pair also acts on the
             ' output of earlier ones. For example, "Qty" to "Count" turns "Qty total" into "Count
             ' total".
@@ -1090,8 +1106,8 @@ Public Class sdcharts
                 gXTitle(i) = common.getReplace(gXTitle(i), kOrgTitle(j), kChgTitle(j))
             Next j
         Next i
-        For i = 0 To gYDefHead.Length - 1
-            gYTitle(i) = gYDefHead(i)
+        For i = 0 To kYDef.Length - 1
+            gYTitle(i) = kYDef(i)
             For j = 0 To kMax - 1
                 gYTitle(i) = common.getReplace(gYTitle(i), kOrgTitle(j), kChgTitle(j))
             Next j

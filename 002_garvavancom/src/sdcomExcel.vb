@@ -576,7 +576,7 @@ Public Class sdcomExcel
         If tableInsert(73, curData) Then
             sKeyPressCnt = 0
             dataGrid1.RowCount += 1
-            fillGrid(dataGrid1.RowCount - 2, curData)
+            fillGrid(dataGrid1.RowCount - 1, curData)
             errmsg.Text = "新增資料完成"
             ' tRtnFileID gets "type_fileid" without the version, and the screen is hidden.
             tRtnFileID = common.setFormat(types.Text, "0") & "_" & Trim(fileid.Text)
@@ -707,6 +707,7 @@ Public Class sdcomExcel
     ''' </summary>
     Public Sub createLink()
 
+        closeLink(9)
         apExcel = Nothing
         apExcel = New Excel.Application
         gExcelVer = getInt(apExcel.Version)
@@ -743,7 +744,11 @@ Public Class sdcomExcel
         If Len(Dir(lFile)) = 0 Then
             apExcel.Application.Workbooks.Add()
             ' FileFormat -4143 is xlWorkbookNormal.
-            apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=-4143) '97
+            If InStr(1, lFile, ".xlsx") > 0 Then
+                apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=Excel.XlFileFormat.xlOpenXMLWorkbook)
+            Else
+                apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=-4143) '97
+            End If
         Else
             apExcel.Application.Workbooks.Open(Filename:=lFile)
             ' DisplayAlerts is turned off after opening, whatever sshowMsg chose above.
@@ -790,7 +795,7 @@ Public Class sdcomExcel
             Select Case lKind
                 Case Is <= 5
                     apExcel.Application.Workbooks.Add()
-                    apExcel.Application.ActiveWorkbook.SaveAs(Filename:=atFile, FileFormat:=-4143)
+                    apExcel.Application.ActiveWorkbook.SaveAs(Filename:=atFile, FileFormat:=If(InStr(1, atFile, ".xlsx") > 0, 51, -4143))
                 Case Else
                     Exit Sub
             End Select
@@ -1266,7 +1271,7 @@ Public Class sdcomExcel
                     ' The first suggestion for "A01" is "A01(複製)". At 28 characters or more the
                     ' form "A01_n" is used instead. Each duplicate bumps the number and asks
                     ' again, and an empty entry or Cancel stops.
-                    i = Val(Mid(str1, InStr(str1, "(複製") + 1)) + 1
+                    i = Val(Mid(str1, InStr(str1, "(複製") + Len("(複製"))) + 1
                     str1 = Mid(str1, 1, InStr(str1, "(複製") - 1)
                 End If
                 Do
@@ -1338,7 +1343,7 @@ Public Class sdcomExcel
         With OpenFileDialog1
             .Multiselect = False
             .CheckFileExists = True
-            .Filter = "*.xls*|XLS"
+            .Filter = "XLS|*.xls*"
             .Title = "選取Excel來源檔"
             .FileName = "*.xls*"
             .ShowDialog()
@@ -1363,7 +1368,7 @@ Public Class sdcomExcel
         With OpenFileDialog2
             .Multiselect = False
             .CheckFileExists = True
-            .Filter = "*.xls*|XLS"
+            .Filter = "XLS|*.xls*"
             .Title = "選取Excel來源檔"
             .FileName = "**"
             .ShowDialog()
@@ -1372,13 +1377,13 @@ Public Class sdcomExcel
     End Sub
     ''' <summary>
     ''' Replaces only the working file of the current record and keeps the source extension from its
-    ''' first '.'. It reaches the database on the next save, through formToFile.
+    ''' last '.'. It reaches the database on the next save, through formToFile.
     ''' </summary>
     Public Sub OpenFileDialog2_FileOk(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog2.FileOk
         On Error Resume Next
         Dim str, ext As String
         str = OpenFileDialog2.FileName
-        ext = Mid(str, InStr(str, "."))
+        ext = Mid(str, InStrRev(str, "."))
         If Len(str) > 0 Then
             Me.xlsFilePath.Text = common.getRandom(6) & ext
             killFile(Me.xlsFilePath.Text)

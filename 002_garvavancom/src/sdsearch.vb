@@ -231,7 +231,7 @@ Public Class sdsearch
                         If gQueryOpr(j) <= 1 And iFlag2(j) Then
                             lGrp = -1
                         ElseIf gQueryOpr(j) = 2 Then
-                            If iFlag2(j) And lGrp Or j = 1 Then
+                            If iFlag2(j) And lGrp Then
                                 lGrp = -1
                             Else
                                 lGrp = 0
@@ -250,7 +250,7 @@ Public Class sdsearch
                         With qrySsp.Rows(qrySsp.RowCount - 1)
                             Select Case gMode
                                 Case 35
-                                    .Cells("vfunid").Value = Format(iFunKey, "")
+                                    .Cells("vfunid").Value = "'" & Replace(lFilKey, "'", "''") & "'"
                                 Case Else
                                     .Cells("vtype").Value = Format(lType, "")
                                     .Cells("vfunid").Value = Format(lRptid, "")

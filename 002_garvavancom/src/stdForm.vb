@@ -386,8 +386,8 @@ L0:
         ' Samples only every tenth item (1, 11, 21...) and the last one, or every item when lMax
         ' is under 10. Item 21 of 200 shows 10%.
         If lcur >= lMax OrElse lMax < 10 OrElse lcur Mod 10 = 1 Then
-            If curMsgTime + 1 < Format(Now(), "mmss") OrElse lcur >= lMax Then
-                curMsgTime = CLng(Format(Now(), "mmss"))
+            If curProTime + 10000000 < Now.Ticks OrElse lcur >= lMax Then
+                curProTime = Now.Ticks
                 ' Values beyond lMax show a full bar.
                 If lcur <= lMax Then
                     curProgress.Value = Format((lcur / lMax) * 100, "")
@@ -887,38 +887,38 @@ L0:
     Private Sub toolGridInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridInsert.Click
         ' Acts on the shared DataGridView.curGrid. The multi-row menu items pass -1 as the second
         ' argument and the single-row items pass 0.
-        DataGridView.curGrid.dataGridKeyDown(45, 0, 0)
+        DataGridView.curGrid?.dataGridKeyDown(45, 0, 0)
     End Sub
     Private Sub toolGridInsertM_Click(sender As Object, e As EventArgs) Handles toolGridInsertM.Click
-        DataGridView.curGrid.dataGridKeyDown(45, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(45, -1, 0)
     End Sub
     Private Sub toolGridDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridDelete.Click
-        DataGridView.curGrid.dataGridKeyDown(46, 0, 0)
+        DataGridView.curGrid?.dataGridKeyDown(46, 0, 0)
     End Sub
     Private Sub toolGridDeleteM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridDeleteM.Click
-        DataGridView.curGrid.dataGridKeyDown(46, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(46, -1, 0)
     End Sub
     Private Sub toolGridUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridUp.Click
-        DataGridView.curGrid.dataGridKeyDown(38, 0, 0)
+        DataGridView.curGrid?.dataGridKeyDown(38, 0, 0)
     End Sub
     Private Sub toolGridUpM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridUpM.Click
-        DataGridView.curGrid.dataGridKeyDown(38, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(38, -1, 0)
     End Sub
     Private Sub toolGridDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridDown.Click
-        DataGridView.curGrid.dataGridKeyDown(40, 0, 0)
+        DataGridView.curGrid?.dataGridKeyDown(40, 0, 0)
     End Sub
     Private Sub toolGridDownM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridDownM.Click
-        DataGridView.curGrid.dataGridKeyDown(40, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(40, -1, 0)
     End Sub
 
     Private Sub ToolGridFind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolGridFind.Click, ToolStripSearch.Click
-        DataGridView.curGrid.dataGridKeyDown(70, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(70, -1, 0)
     End Sub
     Private Sub toolGridReplace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridReplace.Click, ToolStripReplace.Click
-        DataGridView.curGrid.dataGridKeyDown(72, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(72, -1, 0)
     End Sub
     Private Sub ToolGridCompute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolGridCompute.Click, ToolCopyCompute2.Click
-        DataGridView.curGrid.dataGridKeyDown(83, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(83, -1, 0)
     End Sub
     Private Sub toolGridCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridCopy.Click, ToolStripCopy.Click
         ' Sends the keystroke to the control that has focus.
@@ -930,6 +930,10 @@ L0:
     Private Sub toolGridCopyall_Click(sender As Object, e As EventArgs) Handles ToolStripCopyAll.Click
         Dim tIRow As Integer, tICol As Integer, lCol As Integer
         Dim sb As New System.Text.StringBuilder()
+        If IsNothing(DataGridView.curGrid) Then
+            setMessage(9, "請先點選該表格後再處理相關功能")
+            Exit Sub
+        End If
         For tIRow = 0 To DataGridView.curGrid.RowCount - 1
             lCol = 0
             For tICol = 0 To DataGridView.curGrid.ColumnCount - 1
@@ -965,7 +969,7 @@ L0:
         xlsObj.open(3, xlsFile, xlsFile)
         tObject = xlsObj.getSheetName(tObject)
 
-        Dim tR1 As Integer = 1, tR2 As Integer = 2, tC1 As Integer = 1, tC2 As Integer = 0
+        Dim tR1 As Integer = 1, tR2 As Integer = If(tgridObj.ColumnHeadersVisible, 2, 1), tC1 As Integer = 1, tC2 As Integer = 0
         ' Visible row headers take an extra first column 10 wide, with an empty header cell.
         If tgridObj.RowHeadersVisible Then
             tC2 = tC2 + 1
@@ -1084,9 +1088,13 @@ L0:
     ''' </summary>
     Private mainFormMK As Integer = 0
     ''' <summary>
-    ''' Shared by setMessage and setProgress to space out refreshes.
+    ''' Used by setMessage to space out refreshes.
     ''' </summary>
     Private curMsgTime As Long
+    ''' <summary>
+    ''' Used by setProgress to space out refreshes.
+    ''' </summary>
+    Private curProTime As Long
 
     Private Sub username_Click(sender As Object, e As EventArgs) Handles username.Click
         ' Toggles the "&nsp=1" mark and reports which state is now set.

@@ -633,7 +633,7 @@ L1:
         ' Types above 10 keep a date that already has a day.
         If lType > 10 AndAlso lDate Mod 100 > 0 Then Return lDate
         yy = Int(lDate / 10000)
-        mm = Int(lDate Mod 10000 / 100)
+        mm = Int((lDate Mod 10000) / 100)
         If mm = 0 Then
             Select Case lType
                 Case 1, 11

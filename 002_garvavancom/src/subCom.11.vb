@@ -447,7 +447,7 @@ Partial Public Class subCom
                 Loop
             Next
         End If
-        If Len(wDesc1) > 0 Then
+        If Len(wWork) > 0 Then
             ' Kinds 1 and 9 get the notes without the history heading.
             Select Case lKind
                 Case 1         '報表說明

@@ -536,7 +536,7 @@ ErrResume:
         lDtaTb = tableOpenDup(0, 1, lTrmStr, "str01")
         ' The function returns -1 when the table id is found. Otherwise it returns 0 and leaves
         ' lFld as an empty definition.
-        If lDtaTb.Rows.Count > 0 Then
+        If lDtaTb IsNot Nothing AndAlso lDtaTb.Rows.Count > 0 Then
             lDtaRow = lDtaTb.Rows(0)
             getTableDefine(lType, lDtaRow, lFld, lCurDef, gOldDef, lRelDef)
             readTableMainDefine = -1

@@ -346,7 +346,7 @@ Partial Public Class subCom
                                 Select Case comText.memoGetMark(3, lChar)
                                     Case "SPSQL"
                                         .spcSql = comGrid.setArrayDeFormat(99, lChar)
-                                        .spcMax = CInt(Int(gCodeSpcSql.Length / 3))
+                                        .spcMax = CInt(Int(.spcSql.Length / 3))
                                         Exit Do
                                     Case "END", ""
                                         Exit Do
@@ -446,7 +446,7 @@ Sonota:
                     For Each lDr In lRs9.Rows
                         lckId = common.setFormat(lDr("de_seal"), "0")
                         If gMojUniCol.Contains(lckId) = False Then
-                            gMojUniCol.Add(Trim(lDr("de_idno")) & " ," & common.getPwdEncode(2, Trim(lDr("de_fullname"))), lckId)
+                            gMojUniCol.Add(Trim(lDr("de_idno")) & "," & common.getPwdEncode(2, Trim(lDr("de_fullname"))), lckId)
                         End If
                     Next
                 End If

@@ -167,6 +167,7 @@ Partial Public Class subCom
             lDes.zeroMk = .zeroMk
             lDes.zeroMk2 = .zeroMk2
             lDes.decimal1 = .decimal1
+            lDes.length = .length
             lDes.format = .format
             lDes.fldStr = .fldStr
             lDes.fldName = .fldName
@@ -461,7 +462,7 @@ L1:
                     End If
                 ' Template characters between delimiters are dropped, and only the current array
                 ' value is written. Slots past 28 write nothing.
-                Case "}", "}"
+                Case "}", "|"
                     Select Case lPosi2
                         Case 10
                             lTmp.Append(Format$(lArray(lCnt).fldId, "")).Append("}")

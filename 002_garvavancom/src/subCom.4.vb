@@ -242,14 +242,14 @@ Partial Public Class subCom
                 lDD = 0
             Case 19999 To 1999999
                 lYY = Int(lDate / 10000)
-                lMM = lDate Mod 100 - lYY * 100
-                lDD = lDate Mod 10000
+                lMM = Int(lDate / 100) Mod 100
+                lDD = lDate Mod 100
             Case Else
                 ' Only the last seven digits are kept.
                 lDate = lDate Mod 10000000
                 lYY = Int(lDate / 10000)
-                lMM = lDate Mod 100 - lYY * 100
-                lDD = lDate Mod 10000
+                lMM = Int(lDate / 100) Mod 100
+                lDD = lDate Mod 100
         End Select
     End Sub
     Public Shared Function getValueLen(ByVal lText As String) As Integer
@@ -271,6 +271,7 @@ Partial Public Class subCom
             For I = 2 To lLen
                 J = J * 70 + Asc(Mid(lText, I)) - Asc("0")
             Next
+            If Asc(Mid(lText, 1, 1)) > Asc("_") Then J = -J
             getValueLen = J
         End If
     End Function

@@ -72,6 +72,7 @@ Partial Public Class subCom
             End If
 
             If Not tableOpen(1, 14, "Select * From stc12 where seq=" & Format(lType, "0"), "stc12") Then
+                lRowErr = Nothing
                 gProtectYm(0) = 0
                 For lI = 1 To 10
                     gProtectYm(lI) = gProtectYm(0)
@@ -128,8 +129,8 @@ Partial Public Class subCom
                             ' 11310.
                             gProtectYm(lI) = (lOutYy(lI) * 100 + 12) - lPYmOper
                         Else
-                            If (lOutMm(lI) < lPYmOper) Then
-                                ' A month below lPYmOper borrows a year: year 113, month 1,
+                            If (lOutMm(lI) <= lPYmOper) Then
+                                ' A month at or below lPYmOper borrows a year: year 113, month 1,
                                 ' lPYmOper 2 gives 11211.
                                 gProtectYm(lI) = ((lOutYy(lI) - 1) * 100 + lOutMm(lI) + 12) - lPYmOper
                             Else
@@ -142,10 +143,10 @@ Partial Public Class subCom
             End If
             lYm = getCmdAssignInt("VDT")
             If lYm > 0 Then
-                ' A VDT of 1 to 99 takes validdt from lRowErr; 100 or above is used as the value
-                ' itself.
+                ' A VDT of 1 to 99 takes validdt from the stc12 row when it was read; 100 or above
+                ' is used as the value itself.
                 If lYm < 100 Then
-                    gValDtF = lRowErr("validdt")
+                    If lRowErr IsNot Nothing Then gValDtF = lRowErr("validdt")
                 Else
                     gValDtF = lYm
                 End If
@@ -347,6 +348,8 @@ Partial Public Class subCom
         Dim lStk As New List(Of String)()   '存放運算子和數字
         Dim lNumBuffer As New StringBuilder() '暫存當前數字字串
         Dim lSign = 1                      '正負號標記（+ = 1, - = -1）
+        Dim lDepth As Integer = 0
+        Dim lNegDepth As New List(Of Integer)()
 
         ' A runtime error skips the failing statement and execution continues.
         On Error GoTo L0
@@ -369,6 +372,13 @@ Partial Public Class subCom
                         lNumBuffer.Clear()
                         lSign = 1
                     End If
+                    If ch = "("c AndAlso lSign = -1 Then
+                        lStk.Add("(")
+                        lStk.Add("-1")
+                        lStk.Add("*")
+                        lNegDepth.Add(lDepth)
+                        lSign = 1
+                    End If
 
                     '' 判斷正負號處理（處理單目運算子情境
                     If ch = "+"c OrElse ch = "-"c Then
@@ -377,14 +387,22 @@ Partial Public Class subCom
                         ' sign; a sign after "(" is also a sign, while one after ")" is binary.
                         If lStk.Count = 0 OrElse IsOperator(lStk.Last()) Then
                             If ch = "-"c Then
-                                ' A unary minus is held in lSign until the next number is flushed;
-                                ' a unary plus is dropped.
+                                ' A unary minus is held in lSign until the next number is flushed,
+                                ' or negates a following parenthesised group; a unary plus is dropped.
                                 lSign = -1
                             End If
                             Continue For
                         End If
                     End If
                     lStk.Add(ch.ToString)
+                    If ch = "("c Then lDepth += 1
+                    If ch = ")"c Then
+                        lDepth -= 1
+                        If lNegDepth.Count > 0 AndAlso lNegDepth(lNegDepth.Count - 1) = lDepth Then
+                            lStk.Add(")")
+                            lNegDepth.RemoveAt(lNegDepth.Count - 1)
+                        End If
+                    End If
                 Case Else
                     lNumBuffer.Append(ch)
             End Select

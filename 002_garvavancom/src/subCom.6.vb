@@ -237,7 +237,7 @@ L1:
                 lKeyItem = lStk(lStk2(i))
                 Select Case lKeyItem
                     Case "&"
-                        If lStkAtr(lStk2(i + 1)) = 0 AndAlso lStkAtr(lStk2(i + 2)) = 0 Then
+                        If (lStkAtr(lStk2(i + 1)) = 0 OrElse IsNumeric(lStk(lStk2(i + 1)))) AndAlso (lStkAtr(lStk2(i + 2)) = 0 OrElse IsNumeric(lStk(lStk2(i + 2)))) Then
                             ' Joins the two operand texts into one token, e.g. "12" and "5" give
                             ' "125", and marks the result as an operand.
                             lStk(lStk2(i)) = Format(lStk(lStk2(i + 1)), "") & Format(lStk(lStk2(i + 2)), "")
@@ -251,6 +251,8 @@ L1:
                                 If lStk2(s) <> 0 Then
                                     j = j + 1
                                     lStk2(j) = lStk2(s)
+                                    lStkAtr2(j) = lStkAtr2(s)
+                                    lStkCnt3(j) = lStkCnt3(s)
                                 End If
                             Next
                             lStkCnt2 = lStkCnt2 - 2
@@ -308,7 +310,7 @@ L1:
                                             End If
                                         End If
                                     End If
-                                    If lTerm2 = 0 OrElse (lTerm1 = lTerm2 * -1 AndAlso gComputeDiveMk = 0) OrElse (gComputeDiveMk5 > 0 AndAlso lTerm1 = 0) Then
+                                    If lTerm2 = 0 OrElse (lTerm1 = lTerm2 * -1 AndAlso lDiveMk = 0) OrElse (gComputeDiveMk5 > 0 AndAlso lTerm1 = 0) Then
                                         ' A marker that is already set is kept; the <= " " test
                                         ' catches empty and blank strings.
                                         If lPreMk <= " " Then
@@ -503,7 +505,7 @@ L1:
         End If
         If lStk.Length > 0 Then
             If lStopPt < 9 Then
-                Return getTermComputeExact(lStk(lStk2(1)), -1, lStopPt)
+                Return getTermComputeExact(lStk(lStk2(1)), 1, lStopPt)
             Else
                 Return Val(lStk(lStk2(1)))
             End If

@@ -39,7 +39,7 @@ Partial Public Class subCom
                     Else
                         lYF = lYT : lMF = 1
                         If Math.Abs(lTerm) >= 100 Then
-                            lYF = lYF + lTerm / 100 : lYT = lYT + lTerm / 100
+                            lYF = lYF + lTerm \ 100 : lYT = lYT + lTerm \ 100
                             lTerm = lTerm Mod 100
                         End If
                     End If

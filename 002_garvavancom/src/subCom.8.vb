@@ -173,6 +173,9 @@ Partial Public Class subCom
         sChiYear(137) = "一三七"
         sChiYear(138) = "一三八"
         sChiYear(139) = "一三九"
+        For li = 121 To 200
+            sChiYear(li) = Mid("○一二三四五六七八九", li \ 100 + 1, 1) & Mid("○一二三四五六七八九", (li \ 10) Mod 10 + 1, 1) & Mid("○一二三四五六七八九", li Mod 10 + 1, 1)
+        Next
 
         ' In unit mode 3, years 11 to 99 lose the 十 character and multiples of ten lose their
         ' padding. For example, 21 becomes 二一 and 20 becomes 二十. These entries are then shorter

@@ -110,13 +110,13 @@ Partial Public Class subCom
             monthF = 12
         End If
         If dayF > 31 Then
-            monthF = 31
+            dayF = 31
         End If
         If monthT > 12 Then
             monthT = 12
         End If
         If dayT > 31 Then
-            monthT = 31
+            dayT = 31
         End If
         ' A start without a day borrows the end's day, so both ends show days.
         If dayT > 0 And dayF = 0 Then
@@ -386,7 +386,7 @@ Partial Public Class subCom
                         End If
                     End If
                     If Mid(fromStr, Len(fromStr)) = "　" Then
-                        fromStr = Mid(fromStr, 1, Len(fromStr))
+                        fromStr = Mid(fromStr, 1, Len(fromStr) - common.sChiLen)
                     End If
                 End If
                 If monthT > 0 AndAlso yearF <> yearT Then
@@ -469,7 +469,7 @@ Partial Public Class subCom
                             toStr = toStr & sEngMonth2(monthT)
                         End If
                     End If
-                    If dayT > 0 AndAlso yearF <> yearT AndAlso monthF <> monthT Then
+                    If dayT > 0 Then
                         toStr = toStr & sEngDay(dayT)
                     End If
                     If attr = 3 Then

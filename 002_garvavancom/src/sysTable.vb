@@ -8,9 +8,9 @@ Public Class sysTable
     Public Function openConnect() As Integer
 
         '连接数据库
+        Dim MyConnection As New SqlConnection
         Try
 
-            Dim MyConnection As New SqlConnection
             MyConnection.ConnectionString = "data source=dbserver.example;initial catalog=QUERYNET;user id=appuser;password=YOUR_PASSWORD"
             With MyConnection
                 '打开数据库连接
@@ -23,11 +23,13 @@ Public Class sysTable
 
         Catch ex As Exception
             MsgBox("error" & ex.ToString)
-
+            Return 0
+        Finally
+            MyConnection.Close()
         End Try
 
 
-        ' Returns -1 on every path, whether the table loaded or an error was shown.
+        ' Returns -1 when the table loaded; 0 is returned after an error was shown.
         Return -1
 
     End Function

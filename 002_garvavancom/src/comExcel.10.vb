@@ -60,6 +60,7 @@ Partial Public Class comExcel
                 apExcel.Application.ActiveWorkbook.Close()
                 apExcel.Quit()
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(apExcel)
+                apExcel = Nothing
                 apExcelFile = ""
             Case Else
                 sLog = sLog & "SP"

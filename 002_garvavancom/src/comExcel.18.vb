@@ -323,7 +323,7 @@ Err_Line:
         lFile = lFileNm
         If Len(lFile) = 0 Then lFile = getRandom(3) & getDefXls()
         If InStr(lFile, ":") = 0 AndAlso InStr(lFile, "/") = 0 Then lFile = getOutPath() & lFile
-        If InStr(1, lFile, "%") = 0 Then lFile = getReplace(lFile, Dir(lFile), "%_" & Dir(lFile))
+        If InStr(1, lFile, "%") = 0 Then lFile = getReplace(lFile, System.IO.Path.GetFileName(lFile), "%_" & System.IO.Path.GetFileName(lFile))
         apExcel2.SaveToFile(apExcelFile, If(InStr(1, apExcelFile, ".xlsx") > 0, FileFormat.Version2013, FileFormat.Version97to2003))
         For lIdx = 0 To apExcel2.Worksheets.Count - 1
             lSheet = New Workbook

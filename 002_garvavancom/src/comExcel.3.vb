@@ -395,8 +395,8 @@ L0:
         apExcel.Sheets(1).Range("A1").Select()
         If Len(Dir(lFile)) = 0 Then
             apExcel.Application.Workbooks.Add()
-            ' -4143 is the Excel workbook-normal (.xls) format.
-            apExcel.Application.ActiveWorkbook.SaveAs(lFile, -4143, ,
+            ' -4143 is the Excel workbook-normal (.xls) format, 51 the .xlsx one.
+            apExcel.Application.ActiveWorkbook.SaveAs(lFile, If(InStr(1, lFile, ".xlsx") > 0, 51, -4143), ,
                                             , , , Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange)
         Else
             apExcel.Application.Workbooks.Open(lFile)
@@ -503,10 +503,10 @@ L0:
                     ' Example: "C:\out\r1.xls" gives #file# "r1", frame page "C:\out\r1.htm"
                     ' and item page "C:\out\r1item.htm".
                     xlsFile = Dir(apFile1)
-                    xlsFile = getReplace(xlsFile, ".xls", "")
+                    xlsFile = getReplace(getReplace(xlsFile, ".xlsx", ""), ".xls", "")
 
-                    hFile = getReplace(apFile1, ".xls", ".htm")
-                    hFile2 = getReplace(apFile1, ".xls", "item.htm")
+                    hFile = getReplace(getReplace(apFile1, ".xlsx", ".htm"), ".xls", ".htm")
+                    hFile2 = getReplace(getReplace(apFile1, ".xlsx", "item.htm"), ".xls", "item.htm")
                     ' Errors from missing old pages are ignored here.
                     Kill(hFile) 'Delete the generated file
                     Kill(hFile2) 'Delete the generated file

@@ -219,7 +219,10 @@ Public Class ExcelTests
         Dim lDlg As New sdcomExcel
         Assert.Equal("A01", lDlg.xlsMain(5, "", "A01", Nothing))
         lDlg.apExcel.ActiveWorkbook.Sheets(1).Cells(2, 1).Value = "改過"
+        lDlg.cname.Text = "Mary's"
         Click(lDlg, "cmdExe_Click")
+        Assert.Equal("Mary's", lDlg.dataGrid1.Rows(0).Cells("vcname").Value)
+        Assert.Equal("Mary's", CStr(LoginTests.Query("select cname from std17 where types=5 and fileid='A01'")).Trim())
         Dim lFile As String = ""
         Assert.Equal(-1, New comExcel().read(5, "", "A01", lFile))
         Assert.Equal("改過", ReadBook(lFile).GetSheet("報表").GetRow(1).GetCell(0).StringCellValue)

@@ -80,6 +80,14 @@ Public Class MailTests
             Assert.Equal(1, CInt(LoginTests.Query("select count(*) from stn11 where recmail='fp1@mail.test' and subject like N'%密碼重設%'")))
             Assert.Equal(lKept + 1, SinkMails("fp1@mail.test").Count)
             Assert.Contains("點選忘記密碼", SinkMails("fp1@mail.test")(0))
+            ' 亂數新密碼 (for=1): 密碼欄留有的文字不入新密碼
+            Dim lCmd As String = common.sCommand
+            common.sCommand &= " for=1"
+            lForm.qxe.Text = "typed#1"
+            Answer(Sub() Invoke(lForm, "cmdForget2_Click"))
+            common.sCommand = lCmd
+            Assert.Equal(lKept + 2, SinkMails("fp1@mail.test").Count)
+            Assert.DoesNotContain("typed#1", SinkMails("fp1@mail.test")(0))
         End Using
     End Sub
 

@@ -79,6 +79,13 @@ Public Class MenuTests
         Click(lMenu, 2)
         Click(lMenu, 16)
         Assert.Contains("sd9000t.exe ifile=", Started(lMark))
+        ' 其他類別的項目 (如 30) 以其程式代號及參數啟動
+        Seed("m2", Replace(Menu, "80|sd9000t|", "30|" & Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../storeprog/bin/Debug/sd9000t.exe")) & "|"))
+        File.Delete(lMark)
+        lMenu = LoginTests.TryLogin("m2", "Pwd#2026").loginMenu
+        Click(lMenu, 2)
+        Click(lMenu, 16)
+        Assert.Contains("sd9000t.exe ifile=", Started(lMark))
     End Sub
 
     <Fact>
@@ -87,6 +94,16 @@ Public Class MenuTests
         Dim lMenu As garvavanMenu = LoginTests.TryLogin("m3", "Pwd#2026").loginMenu
         Click(lMenu, 2)
         Assert.Equal("查詢作業二", lMenu.mainFlow.Controls("maincmd17").Text)
+        ' 超過 31 項的子目錄: 顯示前 31 項, 目錄仍可使用
+        Dim lLong As String = Replace(Menu, "10|r|報表作業|||||||0||||!", "")
+        For i = 1 To 32
+            lLong &= "80|p" & i & "|項目" & i & "|||||||0||||!"
+        Next
+        Seed("m3", lLong)
+        lMenu = LoginTests.TryLogin("m3", "Pwd#2026").loginMenu
+        Click(lMenu, 2)
+        Assert.True(lMenu.mainFlow.Enabled)
+        Assert.Equal("項目29", lMenu.mainFlow.Controls("maincmd46").Text)
     End Sub
 
     <Fact>

@@ -54,7 +54,7 @@ Partial Public Class comExcel
                         Tstamp = getRandom(7) & getDefXls()
                         apExcel.Application.ActiveWorkbook.Save()
                         setSleep(0.1)
-                        apExcel.Application.ActiveWorkbook.SaveAs(Tstamp, 56)
+                        apExcel.Application.ActiveWorkbook.SaveAs(Tstamp, Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
                 End Select
                 printXLS2(lKind)
                 apExcel.Application.ActiveWorkbook.Close()

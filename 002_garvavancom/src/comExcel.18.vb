@@ -81,7 +81,7 @@ Partial Public Class comExcel
         Next
         apExcel.Sheets(1).Select()
         ' 51 is the Open XML workbook format (.xlsx).
-        apExcel.Application.Workbooks(1).SaveAs(lOutFile, 51)
+        apExcel.Application.Workbooks(1).SaveAs(lOutFile, Excel.XlFileFormat.xlOpenXMLWorkbook)
         apExcel.Application.Workbooks(1).Close()
         apExcel.Quit()
         Marshal.ReleaseComObject(apExcel)

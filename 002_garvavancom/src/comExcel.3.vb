@@ -395,8 +395,8 @@ L0:
         apExcel.Sheets(1).Range("A1").Select()
         If Len(Dir(lFile)) = 0 Then
             apExcel.Application.Workbooks.Add()
-            ' -4143 is the Excel workbook-normal (.xls) format, 51 the .xlsx one.
-            apExcel.Application.ActiveWorkbook.SaveAs(lFile, If(InStr(1, lFile, ".xlsx") > 0, 51, -4143), ,
+            ' A name ending in .xlsx is saved in that format, any other as a workbook-normal .xls.
+            apExcel.Application.ActiveWorkbook.SaveAs(lFile, If(InStr(1, lFile, ".xlsx") > 0, Microsoft.Office.Interop.Excel.XlFileFormat.xlOpenXMLWorkbook, Microsoft.Office.Interop.Excel.XlFileFormat.xlWorkbookNormal), ,
                                             , , , Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange)
         Else
             apExcel.Application.Workbooks.Open(lFile)
@@ -406,10 +406,10 @@ L0:
                 Case Is >= 15
                     ' Same path, but format 51 (.xlsx); versions 12–14 use 56, the 97–2003
                     ' format.
-                    apExcel.Application.ActiveWorkbook.SaveAs(lFile, 51, ,
+                    apExcel.Application.ActiveWorkbook.SaveAs(lFile, Microsoft.Office.Interop.Excel.XlFileFormat.xlOpenXMLWorkbook, ,
                                             , , , Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange)
                 Case 12 To 14
-                    apExcel.Application.ActiveWorkbook.SaveAs(lFile, 56, ,
+                    apExcel.Application.ActiveWorkbook.SaveAs(lFile, Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8, ,
                                             , , , Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange)
                 Case Else
                     apExcel.Application.ActiveWorkbook.SaveAs(lFile, , ,

@@ -23,7 +23,7 @@ Partial Public Class comExcel
                 ' apExcelOpen.
                 Case Is <= 5
                     apExcel.Application.Workbooks.Add()
-                    apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, If(InStr(1, xlsFile, ".xlsx") > 0, 51, -4143))
+                    apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, If(InStr(1, xlsFile, ".xlsx") > 0, Microsoft.Office.Interop.Excel.XlFileFormat.xlOpenXMLWorkbook, Microsoft.Office.Interop.Excel.XlFileFormat.xlWorkbookNormal))
                 Case Else
                     Exit Sub
             End Select
@@ -36,12 +36,12 @@ Partial Public Class comExcel
                 Select Case gExcelVer
                     Case Is >= 15
                         If InStr(1, xlsFile, ".xlsx", CompareMethod.Text) > 0 Then
-                            apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, 51)
+                            apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, Microsoft.Office.Interop.Excel.XlFileFormat.xlOpenXMLWorkbook)
                         Else
-                            apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, 56)
+                            apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
                         End If
                     Case 12 To 14
-                        apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, 56)
+                        apExcel.Application.ActiveWorkbook.SaveAs(xlsFile, Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
                 End Select
             End If
         End If

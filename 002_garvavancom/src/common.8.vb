@@ -122,7 +122,7 @@ Partial Public Class common
             End If
             ' Suppresses Excel's overwrite prompt so SaveAs cannot block.
             xlApp.DisplayAlerts = False
-            xlApp.Application.ActiveWorkbook.SaveAs(lNewFile, 51)
+            xlApp.Application.ActiveWorkbook.SaveAs(lNewFile, Excel.XlFileFormat.xlOpenXMLWorkbook)
             xlApp.Application.ActiveWorkbook.Close()
             xlApp.Quit()
             System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)

@@ -747,7 +747,7 @@ Public Class sdcomExcel
             If InStr(1, lFile, ".xlsx") > 0 Then
                 apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=Excel.XlFileFormat.xlOpenXMLWorkbook)
             Else
-                apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=-4143) '97
+                apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=Excel.XlFileFormat.xlWorkbookNormal) '97
             End If
         Else
             apExcel.Application.Workbooks.Open(Filename:=lFile)
@@ -795,7 +795,7 @@ Public Class sdcomExcel
             Select Case lKind
                 Case Is <= 5
                     apExcel.Application.Workbooks.Add()
-                    apExcel.Application.ActiveWorkbook.SaveAs(Filename:=atFile, FileFormat:=If(InStr(1, atFile, ".xlsx") > 0, 51, -4143))
+                    apExcel.Application.ActiveWorkbook.SaveAs(Filename:=atFile, FileFormat:=If(InStr(1, atFile, ".xlsx") > 0, Excel.XlFileFormat.xlOpenXMLWorkbook, Excel.XlFileFormat.xlWorkbookNormal))
                 Case Else
                     Exit Sub
             End Select
@@ -806,9 +806,9 @@ Public Class sdcomExcel
                 ' FileFormat 56, xlExcel8, the 97-2003 format.
                 Select Case gExcelVer
                     Case Is >= 15
-                        apExcel.Application.ActiveWorkbook.SaveAs(Filename:=atFile, FileFormat:=56)
+                        apExcel.Application.ActiveWorkbook.SaveAs(Filename:=atFile, FileFormat:=Excel.XlFileFormat.xlExcel8)
                     Case 12 To 14
-                        apExcel.Application.ActiveWorkbook.SaveAs(Filename:=atFile, FileFormat:=56)
+                        apExcel.Application.ActiveWorkbook.SaveAs(Filename:=atFile, FileFormat:=Excel.XlFileFormat.xlExcel8)
                 End Select
             End If
         End If

@@ -887,38 +887,38 @@ L0:
     Private Sub toolGridInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridInsert.Click
         ' Acts on the shared DataGridView.curGrid. The multi-row menu items pass -1 as the second
         ' argument and the single-row items pass 0.
-        DataGridView.curGrid?.dataGridKeyDown(45, 0, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.Insert, 0, 0)
     End Sub
     Private Sub toolGridInsertM_Click(sender As Object, e As EventArgs) Handles toolGridInsertM.Click
-        DataGridView.curGrid?.dataGridKeyDown(45, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.Insert, -1, 0)
     End Sub
     Private Sub toolGridDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridDelete.Click
-        DataGridView.curGrid?.dataGridKeyDown(46, 0, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.Delete, 0, 0)
     End Sub
     Private Sub toolGridDeleteM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridDeleteM.Click
-        DataGridView.curGrid?.dataGridKeyDown(46, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.Delete, -1, 0)
     End Sub
     Private Sub toolGridUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridUp.Click
-        DataGridView.curGrid?.dataGridKeyDown(38, 0, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.Up, 0, 0)
     End Sub
     Private Sub toolGridUpM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridUpM.Click
-        DataGridView.curGrid?.dataGridKeyDown(38, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.Up, -1, 0)
     End Sub
     Private Sub toolGridDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridDown.Click
-        DataGridView.curGrid?.dataGridKeyDown(40, 0, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.Down, 0, 0)
     End Sub
     Private Sub toolGridDownM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridDownM.Click
-        DataGridView.curGrid?.dataGridKeyDown(40, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.Down, -1, 0)
     End Sub
 
     Private Sub ToolGridFind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolGridFind.Click, ToolStripSearch.Click
-        DataGridView.curGrid?.dataGridKeyDown(70, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.F, -1, 0)
     End Sub
     Private Sub toolGridReplace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridReplace.Click, ToolStripReplace.Click
-        DataGridView.curGrid?.dataGridKeyDown(72, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.H, -1, 0)
     End Sub
     Private Sub ToolGridCompute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolGridCompute.Click, ToolCopyCompute2.Click
-        DataGridView.curGrid?.dataGridKeyDown(83, -1, 0)
+        DataGridView.curGrid?.dataGridKeyDown(Keys.S, -1, 0)
     End Sub
     Private Sub toolGridCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolGridCopy.Click, ToolStripCopy.Click
         ' Sends the keystroke to the control that has focus.

@@ -1,6 +1,6 @@
 ' Stand-in for Spire.Xls, written for this project on NPOI; it is not the vendor's library.
 ' The numbers are this stand-in's own. The callers pass 2 for an .ods file and 4 for an .xml
-' file (comExcel.10.vb, comExcel.20.vb), so ODS and XML take those values.
+' file (comExcel.PrintOutput.vb, comExcel.SaveFormats.vb), so ODS and XML take those values.
 Namespace Spire.Xls
     Public Enum FileFormat
         Version97to2003 = 0

@@ -787,7 +787,6 @@ Public Class sdcomExcel
         fileType = 0
 
         gExcelVer = apExcel.Version
-        Dim fff As Integer = Len(Dir(atFile))
         apExcel.Application.ActiveWorkbook.CheckCompatibility = False
         ' A missing file is created only for kinds up to 5. Larger kinds return with Excel started
         ' but no workbook.

@@ -26,7 +26,7 @@ if command -v cupsd >/dev/null && ! lpstat -d 2>/dev/null | grep -q "destination
   lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_noopt.ppd 2>/dev/null && lpadmin -d PDF
 fi
 export SQLSTUB_PORT=${SQLSTUB_PORT:-14330}
-mono stubs/SqlServer/bin/Debug/sqlstub.exe $SQLSTUB_PORT "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
+mono stubs/SqlServer/bin/Debug/sqlstub.exe $SQLSTUB_PORT "$work/garvavan.db" garvavan.ap/garvavan.sql > "$work/sqlstub.log" 2>&1 &
 stub=$!
 # SMTP stand-in: keeps each message in $SMTPSINK_DIR; its certificate (for STARTTLS) is trusted in a config folder of this run only
 export SMTPSINK_PORT=${SMTPSINK_PORT:-$((SQLSTUB_PORT + 1000))} SMTPSINK_DIR="$work/mail" XDG_CONFIG_HOME="$work/config"

@@ -6,14 +6,14 @@ cd "$(dirname "$0")/../.."
 export MONO_IOMAP=all
 export TEMP=${TEMP:-/tmp}
 port=${SQLSTUB_PORT:-14330}
-for p in 001_garvavanap/src/garvavanap.vbproj stubs/SqlServer/sqlstub.vbproj examples/sdexample/sdexample.vbproj examples/sdexample/seed/seed.vbproj; do
+for p in garvavan.ap/garvavanap.vbproj stubs/SqlServer/sqlstub.vbproj examples/sdexample/sdexample.vbproj examples/sdexample/seed/seed.vbproj; do
     dotnet build "$p" -nologo -v q > /dev/null
 done
 work=$(mktemp -d)
-mono stubs/SqlServer/bin/Debug/sqlstub.exe "$port" "$work/garvavan.db" 001_garvavanap/src/garvavan.sql > "$work/sqlstub.log" 2>&1 &
+mono stubs/SqlServer/bin/Debug/sqlstub.exe "$port" "$work/garvavan.db" garvavan.ap/garvavan.sql > "$work/sqlstub.log" 2>&1 &
 stub=$!
 trap 'kill $stub 2>/dev/null || true' EXIT
 sleep 2
 mono examples/sdexample/seed/bin/Debug/seed.exe "$port" examples/sdexample/bin/Debug "$work/statislist.xml"
-app=$(pwd)/001_garvavanap/src/bin/Debug/valsanor.exe
+app=$(pwd)/garvavan.ap/bin/Debug/valsanor.exe
 cd "$work" && mono "$app"

@@ -1564,8 +1564,7 @@ L0:
             With Me.Rows(lInt)
                 If Me.Rows(lInt).Visible Then
                     ' Every line writes a row-header value, matching the header line's leading
-                    ' field; lWidth(0) is set when that field is written.
-                    If lInt = 0 AndAlso Len(Trim(.HeaderCell.Value)) > 0 Then lWidth(0) = 10
+                    ' field.
                     If lWidth(0) > 0 Then lSb.Append(ChrW(34)).Append(RTrim(.HeaderCell.Value)).Append(ChrW(34)).Append(",")
                     For lIntr = 0 To Me.ColumnCount - 1
                         If lWidth(lIntr + 1) > 0 AndAlso Me.Columns(lIntr).Visible Then

@@ -744,11 +744,7 @@ Public Class sdcomExcel
         If Len(Dir(lFile)) = 0 Then
             apExcel.Application.Workbooks.Add()
             ' FileFormat -4143 is xlWorkbookNormal.
-            If InStr(1, lFile, ".xlsx") > 0 Then
-                apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=Excel.XlFileFormat.xlOpenXMLWorkbook)
-            Else
-                apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=Excel.XlFileFormat.xlWorkbookNormal) '97
-            End If
+            apExcel.Application.ActiveWorkbook.SaveAs(Filename:=lFile, FileFormat:=If(InStr(1, lFile, ".xlsx") > 0, Excel.XlFileFormat.xlOpenXMLWorkbook, Excel.XlFileFormat.xlWorkbookNormal))
         Else
             apExcel.Application.Workbooks.Open(Filename:=lFile)
             ' DisplayAlerts is turned off after opening, whatever sshowMsg chose above.

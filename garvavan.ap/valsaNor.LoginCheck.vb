@@ -135,7 +135,8 @@ Partial Public Class valsaNor
                 ipOk = 0
                 For s As Integer = 0 To ipList.Length - 1
                     If Len(Trim(ipList(s))) > 0 Then
-                        If InStr(1, ipStr, Trim(ipList(s))) > 0 Then
+                        ' A whole address, or its leading parts up to a dot (192.168.1 or 192.168.1.)
+                        If InStr(1, ipStr & ".", Trim(ipList(s)) & If(Trim(ipList(s)).EndsWith("."), "", ".")) = 1 Then
                             ipOk = 1
                         End If
                     End If

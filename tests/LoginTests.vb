@@ -79,6 +79,11 @@ Public Class LoginTests
         Assert.Equal(0, CInt(Query("select errcnt from std10 where userid='u1'")))
         Assert.True(CInt(Query("select count(*) from stl06 where userid='u1' and pgmid like '%login%'")) > 0)
 
+        ' 允許的 IP 須整個相符 (或以點結尾的前段): 只含於本機位址中者 (去掉首字) 不許登入
+        Query("update std10 set allowip='" & Mid(common.sComputerIP, 2) & "',lastlogindt=0 where userid='u1'")
+        TryLogin("u1", "Secret#2026")
+        Assert.Equal(0, CInt(Query("select lastlogindt from std10 where userid='u1'")))
+
         TryLogin("u2", "whatever")
         Assert.Equal(0, CInt(Query("select count(*) from stl06 where userid='u2'")))
     End Sub

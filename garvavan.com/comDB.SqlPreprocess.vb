@@ -162,11 +162,10 @@ Partial Public Class comDB
         lEi = 1
         lSp1 = 0
 
-        ' Scripts that define a function, procedure or view skip getSqlInjection and keep their
-        ' comments.
-        If lSql.IndexOf("function", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
-           lSql.IndexOf("procedure", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
-           lSql.IndexOf(" view ", StringComparison.OrdinalIgnoreCase) >= 0 Then
+        ' Scripts that define (create or alter) a function, procedure or view skip getSqlInjection
+        ' and keep their comments.
+        If System.Text.RegularExpressions.Regex.IsMatch(lSql, "\b(create|alter)\s+(function|procedure|view)\b",
+                                                        System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
             lSp1 = 1
         End If
 

@@ -18,10 +18,12 @@ Partial Public Class comDB
                 executeSql(lDB, lSql)
             Case Else
                 If DBSqlBatchLen > 100 Then
-                    If gSqlBat(lDB) Is Nothing Then
-                        gSqlBat(lDB) = New System.Text.StringBuilder
-                    End If
-                    gSqlBat(lDB).Append(lSql).Append(gSqlBatMark)
+                    SyncLock gSqlBat
+                        If gSqlBat(lDB) Is Nothing Then
+                            gSqlBat(lDB) = New System.Text.StringBuilder
+                        End If
+                        gSqlBat(lDB).Append(lSql).Append(gSqlBatMark)
+                    End SyncLock
                     If gSqlBat(lDB).Length > DBSqlBatchLen Then
                         executeSqlCommit(lDB)
                     End If
@@ -49,8 +51,11 @@ Partial Public Class comDB
         If gSqlBat(lDB).Length > 0 Then
             Dim lRtn As Integer = 0
             Try
-                xSql = getSqlInjection(gSqlBat(lDB).ToString())
-                gSqlBat(lDB).Clear()
+                ' executeSqlSelf commits on its own thread while this one may append
+                SyncLock gSqlBat
+                    xSql = getSqlInjection(gSqlBat(lDB).ToString())
+                    gSqlBat(lDB).Clear()
+                End SyncLock
                 common.curExecSql = xSql & ""
 
                 Select Case DBSet(lDB).mode
@@ -92,14 +97,14 @@ Partial Public Class comDB
         executeSqlCommit()
 
         gExecuteSelfSql = lSql
-        xThread = New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf executeSqlSelfItem))
+        xThread = New System.Threading.Thread(Sub() executeSqlSelfItem(lSql))
         xThread.IsBackground = True
         xThread.Priority = System.Threading.ThreadPriority.Lowest
         xThread.Start()
 
     End Sub
-    Public Shared Sub executeSqlSelfItem()
-        executeSql(gExecuteSelfSql)
+    Public Shared Sub executeSqlSelfItem(ByVal lSql As String)
+        executeSql(lSql)
         executeSqlCommit()
     End Sub
     Public Shared Function getDefSqlParseItem(ByVal lType As Integer, ByVal lPre As String, ByVal lFld As String, ByVal lText As String) As String

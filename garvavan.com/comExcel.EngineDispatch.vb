@@ -16,6 +16,7 @@ Partial Public Class comExcel
         Dim apExcel As Excel.Application
         apExcel = New Excel.Application
         Dim lBlcMark As String
+        Dim lErrMk As Integer
 
         lBlcMark = ""
 
@@ -45,6 +46,8 @@ Partial Public Class comExcel
         End If
 
         apExcelFile = lOutFile
+        ' A failure from here on (the Kill above may fail harmlessly) makes the merge report 0.
+        lErrMk = 0
         n = 0
         For i = 0 To lList.Length - 1
             lSouFile = Trim(lList(i))
@@ -84,12 +87,15 @@ Partial Public Class comExcel
         apExcel.Application.Workbooks(1).SaveAs(lOutFile, Excel.XlFileFormat.xlOpenXMLWorkbook)
         apExcel.Application.Workbooks(1).Close()
         apExcel.Quit()
+        ' The result is taken before the release, which is clean-up and no part of the merge.
+        mergeXls1 = (lErrMk = 0)
         Marshal.ReleaseComObject(apExcel)
-        Return True
+        Exit Function
 ' Errors resume at the statement after the failing one, so the merge carries on and still reaches
-' the save.
+' the save, but no longer reports success.
 Err_Line:
         '20150818 我要試圖修復此檔案，會破壞檔案所以將覆蓋...
+        lErrMk = 1
         Resume Next
         Return True
     End Function
@@ -455,6 +461,8 @@ Err_Line:
                             ' = 1234.5 becomes =A1&"1,234.50"&"元".
                             Do While InStr(1, lVal, "fixed") > 0 '20170217 可以有多個 
                                 x = InStr(1, lVal, "fixed")   '排除"双引號內的运算¨"    20160729
+                                ' fixed as text with no ")" after it is no call; it is left as is.
+                                If InStr(x + 1, lVal, ")") = 0 Then Exit Do
                                 lFirst = Mid(lVal, 1, x - 1)
                                 lLast = Mid(lVal, InStr(x + 1, lVal, ")") + 1)
                                 ' Only 10 characters after "(" are read, so the argument, comma

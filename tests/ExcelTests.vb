@@ -257,6 +257,9 @@ Public Class ExcelTests
         Assert.Equal(-1, New comExcel().mergeXls("", Path.Combine(lDir, "甲.xls") & ";" & Path.Combine(lDir, "乙.xls")))
         Dim lMerged As IWorkbook = ReadBook(Path.Combine(lDir, "甲合併.xls"))
         Assert.Equal("乙表", lMerged.GetSheet("乙").GetRow(0).GetCell(0).StringCellValue)
+        ' 無法開啟的來源: 合併不報成功
+        File.WriteAllText(Path.Combine(lDir, "丙.xls"), "not a workbook")
+        Assert.Equal(0, New comExcel().mergeXls(Path.Combine(lDir, "丙合併.xls"), Path.Combine(lDir, "甲.xls") & ";" & Path.Combine(lDir, "丙.xls")))
 
         Dim lFile As String = comExcel.writeExcel(0, 1, "表.xlsx", "水果統計" & vbCrLf & "單位：公斤" & vbCrLf & "品名,數量" & vbCrLf & "蘋果,12" & vbCrLf & "香蕉,7", "", lDir & "/")
         Dim lSheet As ISheet = ReadBook(lFile).GetSheetAt(0)
@@ -274,6 +277,8 @@ Public Class ExcelTests
         lXls.open(3, "c" & common.getRandom(9), "")
         Dim lSheet As String = lXls.getSheetName("")
         lXls.setCell(1, lSheet, 1, 1, "置中", "")
+        ' 公式中 fixed 為文字 (其後無右括號): 存檔時照常算出
+        lXls.apExcel2.Worksheets(0).Range("B1").Formula = "=""fixed (1,2 ""&A1"
         lXls.xlsShow(0)
         Dim lFile As String = lXls.apExcelFile
         lXls.closeLink(99)
@@ -282,5 +287,6 @@ Public Class ExcelTests
         Dim lBook As ISheet = ReadBook(lFile).GetSheetAt(0)
         Assert.True(lBook.HorizontallyCenter)
         Assert.Equal("置中", lBook.GetRow(0).GetCell(0).StringCellValue)
+        Assert.Equal("fixed (1,2 置中", lBook.GetRow(0).GetCell(1).StringCellValue)
     End Sub
 End Class

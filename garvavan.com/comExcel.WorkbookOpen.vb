@@ -352,6 +352,7 @@ Partial Public Class comExcel
                 If lcnt > 0 Then
                     If InStr(apExcel2.Version.ToString, "2003") > 0 Then
                         Dim lFileOri As String = lFile
+                        Dim lApFile As String = apExcelFile
                         If InStr(1, lFile, ".xlsx", CompareMethod.Text) = 0 Then
                             ' apExcelFile follows the renamed .xlsx path so later steps open
                             ' the converted file.
@@ -361,11 +362,12 @@ Partial Public Class comExcel
                         apExcel2.SaveToFile(lFile, FileFormat.Version2010)
                         Err.Clear()
                         apExcel2.LoadFromFile(lFile)
-                        ' If the converted file will not load, the original is loaded instead.
+                        ' If the converted file was not saved or will not load, the original is
+                        ' loaded instead and kept, and apExcelFile names it again.
                         If Err.Number > 0 Then
                             apExcel2.LoadFromFile(lFileOri)
-                        End If
-                        If InStr(1, lFileOri, ".xlsx", CompareMethod.Text) = 0 Then
+                            apExcelFile = lApFile
+                        ElseIf InStr(1, lFileOri, ".xlsx", CompareMethod.Text) = 0 Then
                             killFile(lFileOri)
                         End If
                     End If
@@ -485,6 +487,8 @@ L0:
                 openSP(apFile1)
             End If
         End If
+        ' openSP may have converted the file to .xlsx under a new name.
+        apFile1 = apExcelFile
         Select Case lKind
             Case Is < 10
                 Err.Clear()
@@ -503,6 +507,7 @@ L0:
                     ' Example: "C:\out\r1.xls" gives #file# "r1", frame page "C:\out\r1.htm"
                     ' and item page "C:\out\r1item.htm".
                     xlsFile = Dir(apFile1)
+                    Dim lExt As String = Mid(xlsFile, InStrRev(xlsFile, "."))
                     xlsFile = getReplace(getReplace(xlsFile, ".xlsx", ""), ".xls", "")
 
                     hFile = getReplace(getReplace(apFile1, ".xlsx", ".htm"), ".xls", ".htm")
@@ -520,12 +525,12 @@ L0:
                         '2012/11/09  增加 item.htm功能
                         fsta = "<html><frameset rows='35,*' frameborder='0' border='0' framespacing='0'>" + sRtnMark
                         fsta = fsta + "<frame src='#file#item.htm'  frameborder='0' border='0' framespacing='0' scrolling='no' >" + sRtnMark
-                        fsta = fsta + "<frame src='#file#" + getDefXls() + "'  frameborder='0'  border='0' framespacing='0'  scrolling='auto'>" + sRtnMark
+                        fsta = fsta + "<frame src='#file#" + lExt + "'  frameborder='0'  border='0' framespacing='0'  scrolling='auto'>" + sRtnMark
                         fsta = fsta + "</frameset></html>" + sRtnMark
 
                         fsta = fsta + "#item#" + sRtnMark
 
-                        fsta = fsta + "<html><a href='#file#" + getDefXls() + "' target='_blank'>下載檔案請於本處按右鍵並選另存目標</a></html>"
+                        fsta = fsta + "<html><a href='#file#" + lExt + "' target='_blank'>下載檔案請於本處按右鍵並選另存目標</a></html>"
 
                     End If
                     fsta = getReplace(fsta, "#file#", xlsFile)

@@ -214,7 +214,7 @@ Public Class comGrid
 
 
     Private Shared Function deEscape(ByVal lStr As String) As String
-        Return lStr.Replace("#q@", "!").Replace("#p@", "}").Replace("#m@", "$$")
+        Return lStr.Replace("#q@", "!").Replace("#p@", "}").Replace("#m@", "$$").Replace("#b@", "|")
     End Function
 
     Private Shared Sub EnsureListSize(list As List(Of String), index As Integer)
@@ -395,7 +395,7 @@ Public Class comGrid
                     ' The "#" check only skips the Replace calls for values that cannot hold an
                     ' escape.
                     If val.Contains("#") Then
-                        val = val.Replace("#q@", "!").Replace("#p@", "}").Replace("#m@", "$$")
+                        val = val.Replace("#q@", "!").Replace("#p@", "}").Replace("#m@", "$$").Replace("#b@", "|")
                     End If
                     dataCache(i, currentCol) = val
                     If currentCol >= lGrid.ColumnCount Then
@@ -477,10 +477,10 @@ Public Class comGrid
                     ' entirely.
                     If Len(row.Cells(9).Value) > 0 Then
                         v = RTrim(row.Cells(lIdx).Value)
-                        ' Escapes the separators: "!" ends a row, "}" ends a cell and "$$" ends
-                        ' the key, so "a!b" is stored as "a#q@b". setGridDeFormat turns these
+                        ' Escapes the separators: "!" ends a row, "}" or "|" ends a cell and "$$"
+                        ' ends the key, so "a!b" is stored as "a#q@b". setGridDeFormat turns these
                         ' back.
-                        v = v.Replace("!", "#q@").Replace("}", "#p@").Replace("$$", "#m@")
+                        v = v.Replace("!", "#q@").Replace("}", "#p@").Replace("$$", "#m@").Replace("|", "#b@")
                         rStr1.Append(v).Append("$$")
                         fIdx = 0
                         rStr2.Clear()
@@ -507,7 +507,7 @@ Public Class comGrid
                                     End If
                                 Else
                                     v = RTrim(row.Cells(zz).Value)
-                                    v = v.Replace("!", "#q@").Replace("}", "#p@").Replace("$$", "#m@")
+                                    v = v.Replace("!", "#q@").Replace("}", "#p@").Replace("$$", "#m@").Replace("|", "#b@")
                                 End If
                                 rStr2.Insert(0, v & " }")
                                 fIdx = -1
@@ -536,7 +536,7 @@ Public Class comGrid
                             End If
                         Else
                             v = RTrim(row.Cells(zz).Value)
-                            v = v.Replace("!", "#q@").Replace("}", "#p@").Replace("$$", "#m@")
+                            v = v.Replace("!", "#q@").Replace("}", "#p@").Replace("$$", "#m@").Replace("|", "#b@")
                         End If
                         rStr2.Insert(0, v & " }")
                         fIdx = -1

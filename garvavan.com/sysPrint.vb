@@ -500,7 +500,7 @@ Public Class sysPrint
         End If
         lPaperName = defPaperName.Text
         If InStr(lPaperName, "(") > 0 Then
-            lPaperName = Trim(Mid(lPaperName, InStr(lPaperName, "(") - 1))
+            lPaperName = Trim(Mid(lPaperName, 1, InStr(lPaperName, "(") - 1))
         End If
 
         With PrintDoc.PrinterSettings.PaperSizes
@@ -708,7 +708,10 @@ Public Class sysPrint
             If Len(Trim(s(i))) > 0 Then
                 sPageRangeCnt = sPageRangeCnt + 1
                 If (sPageRangeCnt Mod 5 = 0) Then
-                    ReDim Preserve sPageRange(sPageRangeCnt + 5, 2)
+                    ' Preserve may only grow the last dimension, so the ranges are copied over.
+                    Dim lRanges As Array = sPageRange
+                    ReDim sPageRange(sPageRangeCnt + 5, 2)
+                    Array.Copy(lRanges, sPageRange, lRanges.Length)
                 End If
                 t = Split(s(i), "-")
                 ' Split always returns at least one element, so the start is always set. Val of
@@ -2008,8 +2011,9 @@ L9:     sysStdMsg("E000", csgn & ":" & Err.Description)
 
         ' Text placed below the current line pulls slCnt down to it, so later feeds continue below
         ' the text.
-        If slCnt < lTop * sLineRt Then
-            slCnt = lTop * sLineRt
+        ' lTop is in twips and slCnt in sDefLine units (twips = slCnt * sDefLine).
+        If slCnt < lTop / sDefLine Then
+            slCnt = lTop / sDefLine
         End If
 
         setPrtObjArray(gPrtCnt)
@@ -2312,6 +2316,9 @@ L9:     sysStdMsg("E000", csgn & ":" & Err.Description)
                     gTo1 = GPrt(lFrmIdx).cstDef.Length - 1
                 End If
                 For i = gFrom1 To gTo1
+                    If GPrt(lFrmIdx).cstDef(i) Is Nothing Then
+                        GPrt(lFrmIdx).cstDef(i) = New PrtDefItem
+                    End If
                     GPrt(lFrmIdx).cstDef(i).alignment = lAlignment
                 Next
             Case Else
@@ -2320,6 +2327,9 @@ L9:     sysStdMsg("E000", csgn & ":" & Err.Description)
                     gTo1 = GPrt(lFrmIdx).varDef.Length - 1
                 End If
                 For i = gFrom1 To gTo1
+                    If GPrt(lFrmIdx).varDef(i) Is Nothing Then
+                        GPrt(lFrmIdx).varDef(i) = New PrtDefItem
+                    End If
                     GPrt(lFrmIdx).varDef(i).alignment = lAlignment
                 Next
         End Select

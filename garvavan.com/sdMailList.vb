@@ -48,6 +48,7 @@ Public Class sdMailList
         ' The appended "、" lets the loop catch the last name; empty names are skipped.
         Dim oldi As Integer = 1, i As Integer, lb1 As String = lRecNm & "、", j As Integer = 0
         bitMk = 0
+        rtnMode = 0
         If readMk = 0 Then
             readMailTree()
             bitMk = 1
@@ -121,10 +122,10 @@ Public Class sdMailList
                 End If
                 cn(j) = Mid(lb1, i, lmnn1 - i)
                 i = lmnn1 + 1
-                ' A ":" after the current "|" moves the start past it, dropping the text before
-                ' it.
+                ' A ":" in the next segment (before its "|") moves the start past it, dropping the
+                ' text before it.
                 lmnn1 = InStr(i, lb1, ":")
-                If lmnn1 > 0 Then
+                If lmnn1 > 0 AndAlso lmnn1 < InStr(i, lb1, "|") Then
                     i = lmnn1 + 1
                 End If
                 If Len(cn(j)) > 0 Then

@@ -222,17 +222,18 @@ Public Class MailTests
     <Fact>
     Public Sub PickerAddsExactlyTheClickedUnitsToTheRecipientsAlreadyWrittenOnEveryOpening()
         SeedUser("mp1", "選取者")
-        LoginTests.Query("delete from stc01 where orgid in ('X01','X02'); insert into stc01 (orgid,chiname,ipmail) values ('X01',N'甲單位','a@mail.test'),('X02',N'乙單位','b1@mail.test|b2@mail.test')")
+        LoginTests.Query("delete from stc01 where orgid in ('X01','X02','X03'); insert into stc01 (orgid,chiname,ipmail) values ('X01',N'甲單位','a@mail.test'),('X02',N'乙單位','b1@mail.test|b2@mail.test'),('X03',N'丙單位','c1@mail.test|c2@mail.test|主任:c3@mail.test')")
         Dim lMenu As garvavanMenu = LoginTests.TryLogin("mp1", "Pwd#2026").loginMenu
         Invoke(lMenu, "sendMsg_DoubleClick")
         Using lMsg As garvavanMessage = subCom.messageForm
             Invoke(lMsg, "cmdAdd_Click")
             lMsg.recnm.Text = "甲單位(a@mail.test)"
-            Dim lListed As New List(Of String)
+            Dim lListed As New List(Of String), lX03 As String = ""
             For Each lExpected In {"甲單位(a@mail.test)、乙單位(b2@mail.test)", "甲單位(a@mail.test)、乙單位(b2@mail.test)", "乙單位(b2@mail.test)"}
                 If lListed.Count = 2 Then lMsg.recnm.Text = ""
                 DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
                                                          lListed.Add(String.Join("、", lPick.selOrg.Nodes.Cast(Of System.Windows.Forms.TreeNode).Select(Function(x) x.Text)))
+                                                         lX03 = String.Join("、", lPick.treeOrg.Nodes("X03").Nodes.Cast(Of System.Windows.Forms.TreeNode).Select(Function(x) x.Text))
                                                          lPick.treeOrg.Nodes("X02").Expand()
                                                          ClickNode(lPick.treeOrg.Nodes("X02").Nodes("X0202"))
                                                          Invoke(lPick, "cmdRtn_Click")
@@ -246,6 +247,17 @@ Public Class MailTests
                 Assert.Equal(lExpected, lMsg.recnm.Text)
             Next
             Assert.Equal({"甲單位(a@mail.test)", "甲單位(a@mail.test)、乙單位(b2@mail.test)", ""}, lListed)
+            ' 後段帶「稱謂:」的信箱不使前段的信箱漏列
+            Assert.Equal("丙單位(c1@mail.test)、丙單位(c2@mail.test)、丙單位(c3@mail.test)", lX03)
+            ' 確定之後再開啟, 以視窗的關閉結束: 收件者不變
+            DialogTests.WhenShown(Of sdMailList)(Sub(lPick) lPick.Close())
+            common.sshowMsg = 0
+            Try
+                Invoke(lMsg, "recnm_Click")
+            Finally
+                common.sshowMsg = 1
+            End Try
+            Assert.Equal("乙單位(b2@mail.test)", lMsg.recnm.Text)
             Assert.True(lMsg.Enabled)
             Invoke(lMenu, "cmdEnd_Click")
         End Using

@@ -193,14 +193,16 @@ Partial Public Class subCom
         lmm = lYm Mod 100
         If (gChkDateTerm = 0) Then
             ' When gChkDateTerm is 0, cycle 2 steps back three months, 3 six months and 4 to 8 one
-            ' year; cycles 0, 1, 9 and 10 stay as they are. Months are subtracted without carrying
-            ' into the year, e.g. 11308 in cycle 2 gives 11305.
+            ' year; cycles 0, 1, 9 and 10 stay as they are. A month at or below 0 borrows a year,
+            ' e.g. 11308 in cycle 2 gives 11305 and 11302 gives 11211.
             Select Case lCycle
                 Case 0, 1
                 Case 2 '季
                     lmm = lmm - 3
+                    If lmm <= 0 Then lmm = lmm + 12 : lyy = lyy - 1
                 Case 3 '半年
                     lmm = lmm - 6
+                    If lmm <= 0 Then lmm = lmm + 12 : lyy = lyy - 1
                 Case 4 To 8 '年
                     lyy = lyy - 1
             End Select

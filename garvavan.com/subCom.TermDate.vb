@@ -60,7 +60,7 @@ Partial Public Class subCom
                     lDateF = lYT2 * 10000 + lMT2 * 100
                     lDateT = lDateF
                 Else '-- n日
-                    lDateF = (lYT2 + (lTerm Mod 100) - 1) * 10000
+                    lDateF = (lYT + (lTerm Mod 100) - 1) * 10000
                     lDateT = lDateF
                 End If
 

@@ -206,7 +206,7 @@ Partial Public Class comDB
                                 vBuf.Append(amt.ToString())
                             Case 30
                                 ' DirectCast needs a real Date here. Any other value throws,
-                                ' and the Catch below drops the row silently.
+                                ' and the Catch below shows the error, as bcpWriteFile does.
                                 vBuf.Append(DirectCast(amt, Date).ToString("yyyy/MM/dd"))
                             Case Else
                                 Dim sAmt As String = amt.ToString().TrimEnd()
@@ -257,6 +257,7 @@ Partial Public Class comDB
                 bcpInsert(lRow)
             End If
         Catch ex As Exception
+            MsgBox(ex.ToString)
         End Try
     End Sub
 

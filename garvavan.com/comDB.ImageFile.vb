@@ -223,6 +223,10 @@ Partial Public Class comDB 'Database 連結及命令執行
                                 Exit For
                         End Select
                     Next
+                    ' imageFileSave's field is its 12-byte header, the data and one spare byte, so
+                    ' a length that fits the field's size marks that header, and digits that
+                    ' start the data are not read into the length.
+                    If wCnt - Val(Mid(wTmp, 1, 8)) = 13 OrElse wCnt - Val(Mid(wTmp, 1, 8)) = 12 Then wLen = 12 : wNum = Mid(wTmp, 1, 8)
                     wCnt = Val(wNum)
                 Else
                     If InStr(1, lFile, ".asp", vbTextCompare) > 0 OrElse InStr(1, lFile, ".bat", vbTextCompare) > 0 Then

@@ -585,7 +585,6 @@ LErr:
             Dim oReq As WebRequest = WebRequest.Create(strToServer)
             getSslPolicy()
             Dim byteRequestBody() As Byte = System.Text.Encoding.Default.GetBytes(strBuf)
-            Clipboard.SetText(strToServer)  'test
             oReq.Method = "POST"
             oReq.ContentType = "application/x-www-form-urlencoded"
             oReq.ContentLength = byteRequestBody.Length

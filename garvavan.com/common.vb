@@ -451,9 +451,12 @@ nxtShell1:
         End If
         Try
             ' URLs and documents open with their associated program using the whole original
-            ' string. curl and cmd commands are excluded even when they contain http.
+            ' string; a document is looked for in the program part when that is an .exe, so a
+            ' program given a document as a parameter still starts as a program. curl and cmd
+            ' commands are excluded even when they contain http.
+            Dim lDoc As String = If(InStr(1, pgmid, ".exe", CompareMethod.Text) > 0, pgmid, lOrgFile)
             If InStr(1, pgmid, "curl", CompareMethod.Text) = 0 AndAlso InStr(1, pgmid, "cmd", CompareMethod.Text) = 0 Then
-                If InStr(1, pgmid, "http", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".xls", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".csv", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".pdf", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".ppt", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".doc", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".rtf", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".png", CompareMethod.Text) > 0 OrElse InStr(1, lOrgFile, ".od", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".xml", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".sql", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".txt", CompareMethod.Text) > 0 OrElse (InStr(1, pgmid, ".log", CompareMethod.Text) > 0 AndAlso InStr(1, pgmid, " ifile=", CompareMethod.Text) = 0) OrElse InStr(1, pgmid, ".zip", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".rar", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".7z", CompareMethod.Text) > 0 Then
+                If InStr(1, pgmid, "http", CompareMethod.Text) > 0 OrElse InStr(1, lDoc, ".xls", CompareMethod.Text) > 0 OrElse InStr(1, lDoc, ".csv", CompareMethod.Text) > 0 OrElse InStr(1, lDoc, ".pdf", CompareMethod.Text) > 0 OrElse InStr(1, lDoc, ".ppt", CompareMethod.Text) > 0 OrElse InStr(1, lDoc, ".doc", CompareMethod.Text) > 0 OrElse InStr(1, lDoc, ".rtf", CompareMethod.Text) > 0 OrElse InStr(1, lDoc, ".png", CompareMethod.Text) > 0 OrElse InStr(1, lDoc, ".od", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".xml", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".sql", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".txt", CompareMethod.Text) > 0 OrElse (InStr(1, pgmid, ".log", CompareMethod.Text) > 0 AndAlso InStr(1, pgmid, " ifile=", CompareMethod.Text) = 0) OrElse InStr(1, pgmid, ".zip", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".rar", CompareMethod.Text) > 0 OrElse InStr(1, pgmid, ".7z", CompareMethod.Text) > 0 Then
                     Process.Start(lOrgFile)
                     GoTo nxtDoevent
                 End If

@@ -272,13 +272,14 @@ Public Class moveObj
         curObjIdx = listFound(0)
         bFound = listFound(0)
       Case Else
-        moveList.Top = (showObj(listFound(0)).top - curPlusY + 20) * gDispRate
-        moveList.Left = (showObj(listFound(0)).left - curPlusX + 30) * gDispRate
+        ' On screen an item is at its position times gDispRate less the scroll (as in setObjPos).
+        moveList.Top = showObj(listFound(0)).top * gDispRate - curPlusY + 20
+        moveList.Left = showObj(listFound(0)).left * gDispRate - curPlusX + 30
         If moveList.Top > mainPanel.Height - moveList.Height Then
-          moveList.Top = (moveList.Top - moveList.Height - 50) * gDispRate
+          moveList.Top = moveList.Top - moveList.Height - 50
         End If
         If moveList.Left > mainPanel.Width - moveList.Width Then
-          moveList.Left = (moveList.Left - moveList.Width - 50) * gDispRate
+          moveList.Left = moveList.Left - moveList.Width - 50
         End If
         moveList.Items.Clear()
         For i = 0 To sFound - 1
@@ -891,7 +892,7 @@ Public Class moveObj
             lx = fld.left * lDotUnit
             ly = fld.top * lDotUnit
             lx2 = fld.width * lDotUnit
-            ly2 = fld.height * DotUnit + 15 * gDispRate
+            ly2 = fld.height * lDotUnit + 15 * gDispRate
             lPenx.Color = sysPrint.getColor(0)
             lPenx.Width = 3 * sysPrint.gLineDefRt * gDispRate
             grp.DrawRectangle(lPenx, lx, ly, lx2, ly2)

@@ -255,6 +255,7 @@ Partial Public Class comExcel
 
         Dim lExit As Integer
         Dim lset As String
+        Dim lFail As Integer = 0
         If Len(lOutFile2) = 0 Then
             ' "a.xls" gives "a合併.xls". An "x" is added when the first source exists only as .xlsx.
             lOutFile2 = common.getReplace(lar1(0), ".xls", "") & "合併.xls"
@@ -299,7 +300,11 @@ Partial Public Class comExcel
 
             If Len(Dir(lName3)) > 0 AndAlso Len(lName3) > 0 Then
                 Dim lname As String
+                ' A source that will not load is left out (its sheets would be the previous
+                ' source's), and the merge then reports 0.
+                Err.Clear()
                 sourceDoc.LoadFromFile(lName3)
+                If Err.Number <> 0 Then lFail = 1 : Continue For
                 lname = Dir(lName3)
                 ' The file name is cut at the first "(" and then at the first ".", so
                 ' "report(2).xls" gives "report".
@@ -350,7 +355,8 @@ Partial Public Class comExcel
         Next
 
         saveSPFile2(doc, lOutFile2, 0)
-        Return -1
+        ' saveSPFile2 traps its own errors, so a failed save shows as a missing output.
+        Return If(lFail = 0 AndAlso comIO.getFileLen(lOutFile2) > 0, -1, 0)
     End Function
 
 

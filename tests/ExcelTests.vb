@@ -260,6 +260,10 @@ Public Class ExcelTests
         ' 無法開啟的來源: 合併不報成功
         File.WriteAllText(Path.Combine(lDir, "丙.xls"), "not a workbook")
         Assert.Equal(0, New comExcel().mergeXls(Path.Combine(lDir, "丙合併.xls"), Path.Combine(lDir, "甲.xls") & ";" & Path.Combine(lDir, "丙.xls")))
+        comExcel.xlsSpireMk = 1
+        Assert.Equal(-1, New comExcel().mergeXls(Path.Combine(lDir, "乙合併.xls"), Path.Combine(lDir, "甲.xls") & ";" & Path.Combine(lDir, "乙.xls")))
+        Assert.Equal(0, New comExcel().mergeXls(Path.Combine(lDir, "丁合併.xls"), Path.Combine(lDir, "甲.xls") & ";" & Path.Combine(lDir, "丙.xls")))
+        comExcel.xlsSpireMk = 0
 
         Dim lFile As String = comExcel.writeExcel(0, 1, "表.xlsx", "水果統計" & vbCrLf & "單位：公斤" & vbCrLf & "品名,數量" & vbCrLf & "蘋果,12" & vbCrLf & "香蕉,7", "", lDir & "/")
         Dim lSheet As ISheet = ReadBook(lFile).GetSheetAt(0)

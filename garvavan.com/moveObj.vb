@@ -272,7 +272,7 @@ Public Class moveObj
         curObjIdx = listFound(0)
         bFound = listFound(0)
       Case Else
-        ' On screen an item is at its position times gDispRate less the scroll (as in setObjPos).
+        ' On screen an item is at its position times gDispRate less the scroll (as in setOjbect).
         moveList.Top = showObj(listFound(0)).top * gDispRate - curPlusY + 20
         moveList.Left = showObj(listFound(0)).left * gDispRate - curPlusX + 30
         If moveList.Top > mainPanel.Height - moveList.Height Then

@@ -889,8 +889,8 @@ Public Class moveObj
             Dim maxTitleLen As Single = 0
             Dim rowLine As Integer = 1
 
-            lx = fld.left * lDotUnit
-            ly = fld.top * lDotUnit
+            lx = fld.left * lDotUnit - curPlusX
+            ly = fld.top * lDotUnit - curPlusY
             lx2 = fld.width * lDotUnit
             ly2 = fld.height * lDotUnit + 15 * gDispRate
             lPenx.Color = sysPrint.getColor(0)

@@ -53,8 +53,8 @@ Public Class sdMailList
             readMailTree()
             bitMk = 1
         End If
-        selItem.max = 50
-        ' Index 0 to 50, so more than 51 names overflow.
+        ' One slot for each "、", so every name has its place.
+        selItem.max = UBound(Split(lb1, "、"))
         ReDim selItem.name(selItem.max), selItem.id(selItem.max)
         While InStr(oldi, lb1, "、") > 0
             i = InStr(oldi, lb1, "、")

@@ -259,6 +259,20 @@ Public Class MailTests
             End Try
             Assert.Equal("乙單位(b2@mail.test)", lMsg.recnm.Text)
             Assert.True(lMsg.Enabled)
+            ' 收件者超過 51 位亦全數列出
+            lMsg.recnm.Text = String.Join("、", Enumerable.Range(1, 52).Select(Function(n) "單位" & n & "(u" & n & "@mail.test)"))
+            Dim lCount As Integer = 0
+            DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
+                                                     lCount = lPick.selOrg.Nodes.Count
+                                                     lPick.Close()
+                                                 End Sub)
+            common.sshowMsg = 0
+            Try
+                Invoke(lMsg, "recnm_Click")
+            Finally
+                common.sshowMsg = 1
+            End Try
+            Assert.Equal(52, lCount)
             Invoke(lMenu, "cmdEnd_Click")
         End Using
     End Sub

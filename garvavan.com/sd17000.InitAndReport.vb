@@ -556,6 +556,9 @@ ErrorP:
     End Sub
 
     Sub sd1700_P410_Report2(ByVal LType3 As Integer, ByVal LFile As String, ByVal LType As Integer, ByVal LRptId As Integer, ByVal LOrgid As Integer, ByVal LFldSql As String)
+        On Error GoTo ErrorP
+        Exit Sub
+ErrorP:
         Call common.sysStdMsg("E000", "sd1700 p410_report2 err:" + Err.Description)
         Resume Next
     End Sub

@@ -229,6 +229,14 @@ Public Class MailTests
             Invoke(lMsg, "cmdAdd_Click")
             lMsg.recnm.Text = "甲單位(a@mail.test)"
             Dim lListed As New List(Of String), lX03 As String = ""
+            Dim lOpen As Action = Sub()
+                                      common.sshowMsg = 0
+                                      Try
+                                          Invoke(lMsg, "recnm_Click")
+                                      Finally
+                                          common.sshowMsg = 1
+                                      End Try
+                                  End Sub
             For Each lExpected In {"甲單位(a@mail.test)、乙單位(b2@mail.test)", "甲單位(a@mail.test)、乙單位(b2@mail.test)", "乙單位(b2@mail.test)"}
                 If lListed.Count = 2 Then lMsg.recnm.Text = ""
                 DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
@@ -238,41 +246,23 @@ Public Class MailTests
                                                          ClickNode(lPick.treeOrg.Nodes("X02").Nodes("X0202"))
                                                          Invoke(lPick, "cmdRtn_Click")
                                                      End Sub)
-                common.sshowMsg = 0
-                Try
-                    Invoke(lMsg, "recnm_Click")
-                Finally
-                    common.sshowMsg = 1
-                End Try
+                lOpen()
                 Assert.Equal(lExpected, lMsg.recnm.Text)
             Next
             Assert.Equal({"甲單位(a@mail.test)", "甲單位(a@mail.test)、乙單位(b2@mail.test)", ""}, lListed)
             ' 後段帶「稱謂:」的信箱不使前段的信箱漏列
             Assert.Equal("丙單位(c1@mail.test)、丙單位(c2@mail.test)、丙單位(c3@mail.test)", lX03)
-            ' 確定之後再開啟, 以視窗的關閉結束: 收件者不變
-            DialogTests.WhenShown(Of sdMailList)(Sub(lPick) lPick.Close())
-            common.sshowMsg = 0
-            Try
-                Invoke(lMsg, "recnm_Click")
-            Finally
-                common.sshowMsg = 1
-            End Try
-            Assert.Equal("乙單位(b2@mail.test)", lMsg.recnm.Text)
-            Assert.True(lMsg.Enabled)
-            ' 收件者超過 51 位亦全數列出
-            lMsg.recnm.Text = String.Join("、", Enumerable.Range(1, 52).Select(Function(n) "單位" & n & "(u" & n & "@mail.test)"))
-            Dim lCount As Integer = 0
+            ' 確定之後再開啟 (收件者超過 51 位), 以視窗的關閉結束: 全數列出, 收件者不變
+            Dim lMany As String = String.Join("、", Enumerable.Range(1, 52).Select(Function(n) "單位" & n & "(u" & n & "@mail.test)")), lCount As Integer = 0
+            lMsg.recnm.Text = lMany
             DialogTests.WhenShown(Of sdMailList)(Sub(lPick)
                                                      lCount = lPick.selOrg.Nodes.Count
                                                      lPick.Close()
                                                  End Sub)
-            common.sshowMsg = 0
-            Try
-                Invoke(lMsg, "recnm_Click")
-            Finally
-                common.sshowMsg = 1
-            End Try
+            lOpen()
             Assert.Equal(52, lCount)
+            Assert.Equal(lMany, lMsg.recnm.Text)
+            Assert.True(lMsg.Enabled)
             Invoke(lMenu, "cmdEnd_Click")
         End Using
     End Sub
